@@ -1,0 +1,4 @@
+Partial Public Class Console
+    Inherits System.Windows.Forms.Form
+
+End Class

@@ -1,0 +1,2 @@
+Partial Public Class secprofile_list
+End Class
