@@ -740,7 +740,7 @@ Partial Public Class Console
 #Region " System.Config Activities"
 
     Private Sub btnUpdateKey_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnUpdateKey.Click
-        Dim oAppLicense As New ApplicationLicense
+        Dim oAppLicense As New AlreRen.velveRex.Library.ApplicationLicense
 
         ' Uses the current connection string, so a database connection must already be set up.
         oAppLicense.ConnectionString = strConnectionString

@@ -24,7 +24,7 @@ Public Class ScheduledMaintenance
     Protected WithEvents lblNumRecords As System.Web.UI.WebControls.Label
     Protected WithEvents dgMaintenance As System.Web.UI.WebControls.DataGrid
     Protected WithEvents lblSysMsg As System.Web.UI.WebControls.Label
-    Private oVelveRexGlobalSettings As New GlobalSettings()
+    Private oVelveRexGlobalSettings As New AlreRen.velveRex.Library.GlobalSettings()
     Private intRegion As Integer = oVelveRexGlobalSettings.Region
     Private strConnect As String = oVelveRexGlobalSettings.ConnectionString
     Private strSQL As String

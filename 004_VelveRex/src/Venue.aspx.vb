@@ -39,7 +39,7 @@ Public Class Venue
 #End Region
 
     'Page Variables
-    Dim oVelveRexGlobalSettings As New GlobalSettings
+    Dim oVelveRexGlobalSettings As New AlreRen.velveRex.Library.GlobalSettings
     Dim intRegion As Integer = oVelveRexGlobalSettings.Region
     Dim intDefaultOwnerID As Integer = oVelveRexGlobalSettings.DefaultOwnerID
     Dim strConnect As String = oVelveRexGlobalSettings.ConnectionString
@@ -199,7 +199,7 @@ Public Class Venue
     'VENUE Subs and Functions
 
     Sub GetVenueInformation()
-        Dim dtfConvert As New DateFormatTools
+        Dim dtfConvert As New AlreRen.velveRex.Library.DateFormatTools
         dtfConvert.Region = intRegion
 
         'Set Class Properties
@@ -224,7 +224,7 @@ Public Class Venue
     End Sub
 
     Sub SaveVenueInformation()
-        Dim dtfConvert As New DateFormatTools
+        Dim dtfConvert As New AlreRen.velveRex.Library.DateFormatTools
         dtfConvert.Region = intRegion
 
         'Set Class Properties

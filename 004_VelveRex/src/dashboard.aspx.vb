@@ -28,7 +28,7 @@ Public Class reporting_dashboard : Inherits System.Web.UI.Page
 
 #Region "Variable Declarations"
 
-    Dim oVelveRexGlobalSettings As New GlobalSettings
+    Dim oVelveRexGlobalSettings As New AlreRen.velveRex.Library.GlobalSettings
     Dim strSQL As String = ""
     Dim objDataSet As New DataSet
     Dim strConnect As String = oVelveRexGlobalSettings.ConnectionString
