@@ -438,7 +438,6 @@ CREATE TABLE tbl_VCRMVenue (
     Location2 nvarchar(255) NULL,
     Location3 nvarchar(255) NULL,
     Location4 nvarchar(255) NULL,
-    AddressID uniqueidentifier NULL,
     OwningGroupID int NULL,
     ToBeDeleted bit NULL DEFAULT 0,
     ScheduledMaintenance datetime NULL,

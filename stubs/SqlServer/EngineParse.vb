@@ -164,7 +164,7 @@ Friend Class StmtParser
                                 ((strFirst = "INSERT" OrElse strFirst = "WITH") AndAlso Not blnSelect AndAlso Not blnValues)
                             blnSelect = True
                         Case "SET" : blnGo = (strFirst = "UPDATE" AndAlso Not blnSet) : blnSet = True
-                        Case "EXEC", "EXECUTE" : blnGo = (strFirst = "INSERT" AndAlso Not blnSelect AndAlso Not blnValues)
+                        Case "EXEC", "EXECUTE" : blnGo = (strFirst = "INSERT" AndAlso Not blnSelect AndAlso Not blnValues) : blnSelect = True
                         Case "WITH" : blnGo = Peek(1).IsOp("(")
                         Case "INSERT", "UPDATE", "DELETE" : blnGo = (strFirst = "WITH" AndAlso Not blnSelect)
                     End Select

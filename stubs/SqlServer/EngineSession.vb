@@ -189,6 +189,7 @@ Friend Class EngineSession
         End If
         Dim Tail = Function(strPrefix As String) strMsg.Substring(strMsg.IndexOf(strPrefix) + strPrefix.Length).Trim()
         If strMsg.Contains("no such table:") Then Return New SqlError(208, "Invalid object name '" & Tail("no such table:").Replace("main.", "") & "'.")
+        If strMsg.Contains("ambiguous column name:") Then Return New SqlError(209, "Ambiguous column name '" & Tail("ambiguous column name:") & "'.")
         If strMsg.Contains("no such column:") Then Return New SqlError(207, "Invalid column name '" & Tail("no such column:") & "'.")
         If strMsg.Contains("UNIQUE constraint failed:") Then Return New SqlError(2627, "Violation of PRIMARY KEY or UNIQUE KEY constraint. Cannot insert duplicate key (" & Tail("UNIQUE constraint failed:") & ").")
         If strMsg.Contains("NOT NULL constraint failed:") Then Return New SqlError(515, "Cannot insert the value NULL into column '" & Tail("NOT NULL constraint failed:") & "'; column does not allow nulls.")
@@ -332,7 +333,8 @@ Friend Class EngineSession
                 Dim strByName As String = If(strName = "", Nothing, NameDecl(strName))
                 Dim strFamily As String = If(strByName Is Nothing, Nothing, Family(strByName))
                 Dim strGot As String = Family(oInferred.SqlType)
-                Dim blnAllNull As Boolean = oItem.Rows.All(Function(row) IsNull(row(i)))
+                Dim intCol As Integer = i
+                Dim blnAllNull As Boolean = oItem.Rows.All(Function(row) IsNull(row(intCol)))
                 If strFamily IsNot Nothing AndAlso (blnAllNull OrElse strFamily = strGot OrElse (strFamily = "n" AndAlso strGot = "i")) Then
                     oItem.Columns.Add(ColumnFor(strName, strByName))
                 Else

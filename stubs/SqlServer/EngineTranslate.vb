@@ -259,11 +259,10 @@ Friend Class Xlat
         If lstRun.Count = 0 Then Return
         Dim lstTerms As New List(Of String), lstOps As New List(Of String)
         Dim sbTerm As New StringBuilder
-        Dim blnPrevAtom As Boolean = False, blnPlus As Boolean = False
+        Dim blnPrevAtom As Boolean = False
         For Each it As Item In lstRun
             If it.Kind = "o"c AndAlso (it.Text = "+" OrElse it.Text = "-") AndAlso blnPrevAtom Then
                 lstTerms.Add(sbTerm.ToString()) : sbTerm.Clear() : lstOps.Add(it.Text)
-                If it.Text = "+" Then blnPlus = True
                 blnPrevAtom = False
             Else
                 sbTerm.Append(" ").Append(it.Text)
@@ -273,11 +272,7 @@ Friend Class Xlat
         lstTerms.Add(sbTerm.ToString())
         Dim strAcc As String = lstTerms(0)
         For k As Integer = 0 To lstOps.Count - 1
-            If blnPlus AndAlso lstOps(k) = "+" Then
-                strAcc = "tsql_add(" & strAcc & "," & lstTerms(k + 1) & ")"
-            Else
-                strAcc = If(blnPlus, "(" & strAcc & " - " & lstTerms(k + 1) & ")", strAcc & " " & lstOps(k) & " " & lstTerms(k + 1))
-            End If
+            strAcc = If(lstOps(k) = "+", "tsql_add(", "tsql_sub(") & strAcc & "," & lstTerms(k + 1) & ")"
         Next
         If blnWrap Then strAcc = "(" & strAcc & ") COLLATE TSQL"
         sb.Append(" ").Append(strAcc)
@@ -322,6 +317,7 @@ Friend Class Xlat
             Case "STR" : Return "tsql_str(" & A(0) & "," & A(1) & "," & A(2) & ")"
             Case "ISNUMERIC", "FLOOR", "CEILING", "SPACE", "REPLICATE" : Return "tsql_" & strName.ToLowerInvariant() & "(" & Rest(0) & ")"
             Case "COUNT_BIG" : Return "count(" & Rest(0) & ")"
+            Case "REPLACE" : Return "tsql_replace(" & A(0) & "," & A(1) & "," & A(2) & ")"
         End Select
         Return strName.ToLowerInvariant() & "(" & Expr(oGroup.Kids) & ")"
     End Function
@@ -394,8 +390,8 @@ Friend Class Xlat
                 Case "char", "varchar", "nchar", "nvarchar", "text", "ntext", "sysname", "uniqueidentifier", "xml" : sb.Append(" COLLATE TSQL")
             End Select
             Select Case strBase
-                Case "datetime", "smalldatetime", "date", "datetime2", "uniqueidentifier", "bit"
-                    lstNorm.Add(Quote(strCol) & " = tsql_norm('" & strBase & "', " & Quote(strCol) & ")")
+                Case "datetime", "smalldatetime", "date", "datetime2", "uniqueidentifier", "bit", "decimal", "numeric", "money", "smallmoney"
+                    lstNorm.Add(Quote(strCol) & " = tsql_norm('" & strType & "', " & Quote(strCol) & ")")
             End Select
             lstDefs.Add(sb.ToString())
         Next

@@ -131,8 +131,8 @@ Friend Module EngineValues
                 ElseIf Not Double.TryParse(v.ToString().Trim(), NumberStyles.Float, Inv, dbl) Then
                     Throw ConvFail(v, strType)
                 End If
-                If strBase = "decimal" OrElse strBase = "numeric" Then dbl = Math.Round(dbl, TypeScale(strType), MidpointRounding.AwayFromZero)
-                If strBase.EndsWith("money") Then dbl = Math.Round(dbl, 4, MidpointRounding.AwayFromZero)
+                If strBase = "decimal" OrElse strBase = "numeric" Then dbl = CDbl(Math.Round(CDec(dbl), TypeScale(strType), MidpointRounding.AwayFromZero))
+                If strBase.EndsWith("money") Then dbl = CDbl(Math.Round(CDec(dbl), 4, MidpointRounding.AwayFromZero))
                 Return dbl
             Case "datetime", "smalldatetime", "date", "datetime2"
                 Dim dt As DateTime
@@ -378,10 +378,20 @@ Friend Module EngineValues
         Return CDbl(x) + CDbl(y)
     End Function
 
+    Public Function Subtract(a As Object, b As Object) As Object
+        If IsNull(a) OrElse IsNull(b) Then Return DBNull.Value
+        Dim dt As DateTime
+        If TypeOf a Is String AndAlso s_reNormDate.IsMatch(CStr(a)) AndAlso TryDate(a, dt) Then Return dt.AddDays(-CDbl(Num(b))).ToString(DateFmt, Inv)
+        Dim x As Object = Num(a), y As Object = Num(b)
+        If TypeOf x Is Long AndAlso TypeOf y Is Long Then Return CLng(x) - CLng(y)
+        Return CDbl(x) - CDbl(y)
+    End Function
+
     Public Sub Register(oConn As SqliteConnection)
         ' the default collation: case-insensitive, trailing spaces ignored
         oConn.CreateCollation("TSQL", Function(a As String, b As String) String.Compare(a.TrimEnd(" "c), b.TrimEnd(" "c), StringComparison.OrdinalIgnoreCase))
         oConn.CreateFunction("tsql_add", Function(a As Object, b As Object) Add(a, b))
+        oConn.CreateFunction("tsql_sub", Function(a As Object, b As Object) Subtract(a, b))
         oConn.CreateFunction("tsql_getdate", Function() DateTime.Now.ToString(DateFmt, Inv), False)
         oConn.CreateFunction("tsql_newid", Function() Guid.NewGuid().ToString().ToUpperInvariant(), False)
         oConn.CreateFunction("tsql_datediff", Function(p As String, a As Object, b As Object) DateDiff(p, a, b))
@@ -408,10 +418,16 @@ Friend Module EngineValues
                                                Dim intN As Integer = Math.Max(0, Math.Min(strS.Length, CInt(Num(n))))
                                                Return strS.Substring(strS.Length - intN)
                                            End Function)
+        oConn.CreateFunction("tsql_replace", Function(s As Object, f As Object, r As Object) As Object
+                                                 If IsNull(s) OrElse IsNull(f) OrElse IsNull(r) Then Return DBNull.Value
+                                                 Dim strFind As String = Convert.ToString(f, Inv)
+                                                 If strFind = "" Then Return Convert.ToString(s, Inv)
+                                                 Return Regex.Replace(Convert.ToString(s, Inv), Regex.Escape(strFind), Convert.ToString(r, Inv).Replace("$", "$$"), RegexOptions.IgnoreCase)
+                                             End Function)
         oConn.CreateFunction("tsql_convert", Function(t As String, v As Object, st As Object) Coerce(v, t, If(IsNull(st), 0, CInt(Num(st)))))
         oConn.CreateFunction("tsql_norm", Function(t As String, v As Object) As Object
                                               Try
-                                                  Return If(TypeOf v Is String OrElse t = "bit", Coerce(v, t), v)
+                                                  Return If(TypeOf v Is Byte(), v, Coerce(v, t))
                                               Catch ex As SqlError
                                                   Return v
                                               End Try
