@@ -693,6 +693,82 @@ Public Class AddressDetails
         objReader.Close()
         objReader = Nothing
     End Sub
+    ''' <summary>
+    ''' Updates the address (found as IsUpdateRecord finds it) or inserts it under a new AddressID, with
+    ''' the next AddressNumber when none is set. A mailing address first clears the parent's other
+    ''' mailing flags. AddressID and AddressNumber then hold the stored values.
+    ''' </summary>
+    Public Sub Set_AddressDetails()
+        Dim dbTempDatabase As New SqlDatabase(_strConnectionString)
+        Dim cmdSave As Common.DbCommand
+        Dim blnUpdate As Boolean = IsUpdateRecord()
+
+        If _blnIsMailingAddress Then Clear_IsMailingAddress_Status()
+        If blnUpdate Then
+            If _guidAddressID.Equals(Guid.Empty) Then
+                strSQL = "Select AddressID From tbl_VCRMAddresses Where ParentID = '" & _guidParentID.ToString & "'  And ParentTypeID = " & _intParentTypeID & " And AddressNumber = " & _intAddressNumber
+                Dim objReader As SqlDataReader = DirectCast(dbTempDatabase.ExecuteReader(CommandType.Text, strSQL), SqlDataReader)
+                If objReader.Read() Then _guidAddressID = CType(objReader("AddressID"), Guid)
+                objReader.Close()
+            End If
+            strSQL = "Update tbl_VCRMAddresses Set AddressTypeID = @AddressTypeID, AddressName = @AddressName, Address1 = @Address1, Address2 = @Address2, " _
+                   & "Address3 = @Address3, City = @City, StateID = @StateID, Zip = @Zip, CountryID = @CountryID, EmailAddress1 = @EmailAddress1, " _
+                   & "EmailAddress2 = @EmailAddress2, EmailAddress3 = @EmailAddress3, Telephone1 = @Telephone1, Telephone2 = @Telephone2, " _
+                   & "Telephone3 = @Telephone3, Fax1 = @Fax1, Fax2 = @Fax2, WebSiteURL = @WebSiteURL, FTPSiteURL = @FTPSiteURL, IsPrivate = @IsPrivate, " _
+                   & "IsMailingAddress = @IsMailingAddress, IsDisabled = @IsDisabled, LinkToOrganization = @LinkToOrganization, " _
+                   & "ScheduledMaintenance = @ScheduledMaintenance, ScheduledMaintenanceNotes = @ScheduledMaintenanceNotes, " _
+                   & "LastUpdatedBy = @LastUpdatedBy, LastUpdated = @LastUpdated Where AddressID = @AddressID"
+        Else
+            If _intAddressNumber < 1 Then _intAddressNumber = Get_NextAddressNumber()
+            If _guidAddressID.Equals(Guid.Empty) Then _guidAddressID = Guid.NewGuid
+            strSQL = "Insert Into tbl_VCRMAddresses (AddressID, ParentID, ParentTypeID, AddressNumber, AddressTypeID, AddressName, Address1, Address2, " _
+                   & "Address3, City, StateID, Zip, CountryID, EmailAddress1, EmailAddress2, EmailAddress3, Telephone1, Telephone2, Telephone3, Fax1, " _
+                   & "Fax2, WebSiteURL, FTPSiteURL, IsPrivate, IsMailingAddress, IsDisabled, LinkToOrganization, ScheduledMaintenance, " _
+                   & "ScheduledMaintenanceNotes, CreatedBy, LastUpdatedBy, DateEntered, LastUpdated) Values (@AddressID, @ParentID, @ParentTypeID, " _
+                   & "@AddressNumber, @AddressTypeID, @AddressName, @Address1, @Address2, @Address3, @City, @StateID, @Zip, @CountryID, " _
+                   & "@EmailAddress1, @EmailAddress2, @EmailAddress3, @Telephone1, @Telephone2, @Telephone3, @Fax1, @Fax2, @WebSiteURL, " _
+                   & "@FTPSiteURL, @IsPrivate, @IsMailingAddress, @IsDisabled, @LinkToOrganization, @ScheduledMaintenance, " _
+                   & "@ScheduledMaintenanceNotes, @CreatedBy, @LastUpdatedBy, @LastUpdated, @LastUpdated)"
+        End If
+
+        cmdSave = dbTempDatabase.GetSqlStringCommand(strSQL)
+        dbTempDatabase.AddInParameter(cmdSave, "AddressID", SqlDbType.UniqueIdentifier, _guidAddressID)
+        If Not blnUpdate Then
+            dbTempDatabase.AddInParameter(cmdSave, "ParentID", SqlDbType.UniqueIdentifier, _guidParentID)
+            dbTempDatabase.AddInParameter(cmdSave, "ParentTypeID", SqlDbType.Int, _intParentTypeID)
+            dbTempDatabase.AddInParameter(cmdSave, "AddressNumber", SqlDbType.Int, _intAddressNumber)
+            dbTempDatabase.AddInParameter(cmdSave, "CreatedBy", SqlDbType.Int, _intCreatedBy)
+        End If
+        dbTempDatabase.AddInParameter(cmdSave, "AddressTypeID", SqlDbType.Int, _intAddressTypeID)
+        dbTempDatabase.AddInParameter(cmdSave, "AddressName", SqlDbType.NVarChar, _strAddressName)
+        dbTempDatabase.AddInParameter(cmdSave, "Address1", SqlDbType.NVarChar, _strAddress1)
+        dbTempDatabase.AddInParameter(cmdSave, "Address2", SqlDbType.NVarChar, _strAddress2)
+        dbTempDatabase.AddInParameter(cmdSave, "Address3", SqlDbType.NVarChar, _strAddress3)
+        dbTempDatabase.AddInParameter(cmdSave, "City", SqlDbType.NVarChar, _strCity)
+        dbTempDatabase.AddInParameter(cmdSave, "StateID", SqlDbType.Int, _intStateID)
+        dbTempDatabase.AddInParameter(cmdSave, "Zip", SqlDbType.NVarChar, _strZip)
+        dbTempDatabase.AddInParameter(cmdSave, "CountryID", SqlDbType.Int, _intCountryID)
+        dbTempDatabase.AddInParameter(cmdSave, "EmailAddress1", SqlDbType.NVarChar, _strEmailAddress1)
+        dbTempDatabase.AddInParameter(cmdSave, "EmailAddress2", SqlDbType.NVarChar, _strEmailAddress2)
+        dbTempDatabase.AddInParameter(cmdSave, "EmailAddress3", SqlDbType.NVarChar, _strEmailAddress3)
+        dbTempDatabase.AddInParameter(cmdSave, "Telephone1", SqlDbType.NVarChar, _strTelephone1)
+        dbTempDatabase.AddInParameter(cmdSave, "Telephone2", SqlDbType.NVarChar, _strTelephone2)
+        dbTempDatabase.AddInParameter(cmdSave, "Telephone3", SqlDbType.NVarChar, _strTelephone3)
+        dbTempDatabase.AddInParameter(cmdSave, "Fax1", SqlDbType.NVarChar, _strFax1)
+        dbTempDatabase.AddInParameter(cmdSave, "Fax2", SqlDbType.NVarChar, _strFax2)
+        dbTempDatabase.AddInParameter(cmdSave, "WebSiteURL", SqlDbType.NVarChar, _strWebSiteURL)
+        dbTempDatabase.AddInParameter(cmdSave, "FTPSiteURL", SqlDbType.NVarChar, _strFTPSiteURL)
+        dbTempDatabase.AddInParameter(cmdSave, "IsPrivate", SqlDbType.Bit, _blnIsPrivate)
+        dbTempDatabase.AddInParameter(cmdSave, "IsMailingAddress", SqlDbType.Bit, _blnIsMailingAddress)
+        dbTempDatabase.AddInParameter(cmdSave, "IsDisabled", SqlDbType.Bit, _blnIsDisabled)
+        dbTempDatabase.AddInParameter(cmdSave, "LinkToOrganization", SqlDbType.Bit, _blnLinkToOrganization)
+        ' An unset date (0001-01-01) is stored as NULL, which the loader leaves unset.
+        dbTempDatabase.AddInParameter(cmdSave, "ScheduledMaintenance", SqlDbType.DateTime, If(_datScheduledMaintenance = DateTime.MinValue, DBNull.Value, CObj(_datScheduledMaintenance)))
+        dbTempDatabase.AddInParameter(cmdSave, "ScheduledMaintenanceNotes", SqlDbType.NText, _strMaintenanceNotes)
+        dbTempDatabase.AddInParameter(cmdSave, "LastUpdatedBy", SqlDbType.Int, _intLastUpdatedBy)
+        dbTempDatabase.AddInParameter(cmdSave, "LastUpdated", SqlDbType.DateTime, Now)
+        dbTempDatabase.ExecuteNonQuery(cmdSave)
+    End Sub
 #End Region
 
 

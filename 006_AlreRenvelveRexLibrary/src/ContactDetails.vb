@@ -774,6 +774,74 @@ Public Class ContactDetails
         sqlReader = Nothing
         Return blnFound
     End Function
+
+    ''' <summary>
+    ''' Updates the row for ContactID, or inserts one (under a new ContactID when it is empty). The
+    ''' password is stored through utils1.EncryptString, which Get_ContactDetails undoes.
+    ''' </summary>
+    Public Sub Set_ContactDetails()
+        Dim utils As New utils1()
+        Dim dbVCRM As New Microsoft.Practices.EnterpriseLibrary.Data.Sql.SqlDatabase(_strConnectionString)
+        Dim blnUpdate As Boolean = Not _guidContactID.Equals(Guid.Empty) AndAlso IsUpdateRecord(_guidContactID)
+
+        If blnUpdate Then
+            strSQL = "Update tbl_VCRMContact Set Username = @Username, Password = @Password, CanLogon = @CanLogon, Salutation = @Salutation, " _
+                   & "FirstName = @FirstName, MiddleName = @MiddleName, LastName = @LastName, KnownAs = @KnownAs, Postnominals = @Postnominals, " _
+                   & "SpousesName = @SpousesName, GenderID = @GenderID, MaritalID = @MaritalID, RatingID = @RatingID, ContactTypeID = @ContactTypeID, " _
+                   & "ContactMethodID = @ContactMethodID, OwningGroupID = @OwningGroupID, Anniversary = @Anniversary, Birthday = @Birthday, Notes = @Notes, " _
+                   & "DoNotPhone = @DoNotPhone, DoNotFax = @DoNotFax, DoNotMail = @DoNotMail, DoNotEmail = @DoNotEmail, IsDisabled = @IsDisabled, " _
+                   & "ToBeDeleted = @ToBeDeleted, TrackName = @TrackName, TrackJob = @TrackJob, ScheduledMaintenance = @ScheduledMaintenance, " _
+                   & "ScheduledMaintenanceNotes = @ScheduledMaintenanceNotes, LastUpdatedBy = @LastUpdatedBy, LastUpdated = @LastUpdated " _
+                   & "Where ContactID = @ContactID"
+        Else
+            If _guidContactID.Equals(Guid.Empty) Then _guidContactID = Guid.NewGuid
+            strSQL = "Insert Into tbl_VCRMContact (ContactID, Username, Password, CanLogon, Salutation, FirstName, MiddleName, LastName, KnownAs, " _
+                   & "Postnominals, SpousesName, GenderID, MaritalID, RatingID, ContactTypeID, ContactMethodID, OwningGroupID, Anniversary, Birthday, " _
+                   & "Notes, DoNotPhone, DoNotFax, DoNotMail, DoNotEmail, IsDisabled, ToBeDeleted, TrackName, TrackJob, ScheduledMaintenance, " _
+                   & "ScheduledMaintenanceNotes, CreatedBy, LastUpdatedBy, DateEntered, LastUpdated) Values (@ContactID, @Username, @Password, " _
+                   & "@CanLogon, @Salutation, @FirstName, @MiddleName, @LastName, @KnownAs, @Postnominals, @SpousesName, @GenderID, @MaritalID, " _
+                   & "@RatingID, @ContactTypeID, @ContactMethodID, @OwningGroupID, @Anniversary, @Birthday, @Notes, @DoNotPhone, @DoNotFax, " _
+                   & "@DoNotMail, @DoNotEmail, @IsDisabled, @ToBeDeleted, @TrackName, @TrackJob, @ScheduledMaintenance, @ScheduledMaintenanceNotes, " _
+                   & "@CreatedBy, @LastUpdatedBy, @LastUpdated, @LastUpdated)"
+        End If
+
+        Dim sqlCommand As Common.DbCommand = dbVCRM.GetSqlStringCommand(strSQL)
+        dbVCRM.AddInParameter(sqlCommand, "@ContactID", DbType.Guid, _guidContactID)
+        dbVCRM.AddInParameter(sqlCommand, "@Username", DbType.String, _strUsername)
+        dbVCRM.AddInParameter(sqlCommand, "@Password", DbType.String, utils.EncryptString(_strPassword))
+        dbVCRM.AddInParameter(sqlCommand, "@CanLogon", DbType.Boolean, _blnCanLogon)
+        dbVCRM.AddInParameter(sqlCommand, "@Salutation", DbType.String, _strSalutation)
+        dbVCRM.AddInParameter(sqlCommand, "@FirstName", DbType.String, _strFirstName)
+        dbVCRM.AddInParameter(sqlCommand, "@MiddleName", DbType.String, _strMiddleName)
+        dbVCRM.AddInParameter(sqlCommand, "@LastName", DbType.String, _strLastName)
+        dbVCRM.AddInParameter(sqlCommand, "@KnownAs", DbType.String, _strKnownAs)
+        dbVCRM.AddInParameter(sqlCommand, "@Postnominals", DbType.String, _strPostnominals)
+        dbVCRM.AddInParameter(sqlCommand, "@SpousesName", DbType.String, _strSpousesName)
+        dbVCRM.AddInParameter(sqlCommand, "@GenderID", DbType.Int32, _intGenderID)
+        dbVCRM.AddInParameter(sqlCommand, "@MaritalID", DbType.Int32, _intMaritalID)
+        dbVCRM.AddInParameter(sqlCommand, "@RatingID", DbType.Int32, _intRatingID)
+        dbVCRM.AddInParameter(sqlCommand, "@ContactTypeID", DbType.Int32, _intContactTypeID)
+        dbVCRM.AddInParameter(sqlCommand, "@ContactMethodID", DbType.Int32, _intContactMethodID)
+        dbVCRM.AddInParameter(sqlCommand, "@OwningGroupID", DbType.Int32, _intOwningGroupID)
+        ' An unset date (0001-01-01) is stored as NULL, which the loader leaves unset.
+        dbVCRM.AddInParameter(sqlCommand, "@Anniversary", DbType.DateTime, If(_datAnniversary = DateTime.MinValue, DBNull.Value, CObj(_datAnniversary)))
+        dbVCRM.AddInParameter(sqlCommand, "@Birthday", DbType.DateTime, If(_datBirthday = DateTime.MinValue, DBNull.Value, CObj(_datBirthday)))
+        dbVCRM.AddInParameter(sqlCommand, "@Notes", DbType.String, _strNotes)
+        dbVCRM.AddInParameter(sqlCommand, "@DoNotPhone", DbType.Boolean, _blnDoNotPhone)
+        dbVCRM.AddInParameter(sqlCommand, "@DoNotFax", DbType.Boolean, _blnDoNotFax)
+        dbVCRM.AddInParameter(sqlCommand, "@DoNotMail", DbType.Boolean, _blnDoNotMail)
+        dbVCRM.AddInParameter(sqlCommand, "@DoNotEmail", DbType.Boolean, _blnDoNotEmail)
+        dbVCRM.AddInParameter(sqlCommand, "@IsDisabled", DbType.Boolean, _blnIsDisabled)
+        dbVCRM.AddInParameter(sqlCommand, "@ToBeDeleted", DbType.Boolean, _blnToBeDeleted)
+        dbVCRM.AddInParameter(sqlCommand, "@TrackName", DbType.Boolean, _blnTrackName)
+        dbVCRM.AddInParameter(sqlCommand, "@TrackJob", DbType.Boolean, _blnTrackJob)
+        dbVCRM.AddInParameter(sqlCommand, "@ScheduledMaintenance", DbType.DateTime, If(_datScheduledMaintenance = DateTime.MinValue, DBNull.Value, CObj(_datScheduledMaintenance)))
+        dbVCRM.AddInParameter(sqlCommand, "@ScheduledMaintenanceNotes", DbType.String, _strMaintenanceNotes)
+        If Not blnUpdate Then dbVCRM.AddInParameter(sqlCommand, "@CreatedBy", DbType.Int32, _intCreatedBy)
+        dbVCRM.AddInParameter(sqlCommand, "@LastUpdatedBy", DbType.Int32, _intLastUpdatedBy)
+        dbVCRM.AddInParameter(sqlCommand, "@LastUpdated", DbType.DateTime, Now)
+        dbVCRM.ExecuteNonQuery(sqlCommand)
+    End Sub
 #End Region
 
 End Class

@@ -525,4 +525,53 @@ Public Class CorrespondenceDetails
 
     End Function
 
+    ''' <summary>
+    ''' Updates the row for CorrespondenceID, or inserts one (under a new CorrespondenceID when it is
+    ''' empty), then claims the attachments uploaded under UpdateGUID with SetAttachmentWithID.
+    ''' </summary>
+    Public Sub SetCorrepondenceDetails()
+        Dim dbSQLServer As New SqlDatabase(_strConnectionString)
+        Dim cmdSetSQLCommand As Common.DbCommand
+        Dim blnUpdate As Boolean = IsUpdateRecord()
+
+        If blnUpdate Then
+            strSQL = "Update tbl_VCRMCorrespondence Set OrganizationID = @OrganizationID, ContactID = @ContactID, ParentID = @ParentID, " & _
+                     "CorrespondenceTypeID = @CorrespondenceTypeID, CorrespondenceStatusID = @CorrespondenceStatusID, Duration = @Duration, " & _
+                     "PerformedOn = @PerformedOn, Subject = @Subject, MailFrom = @MailFrom, MailTo = @MailTo, MailCc = @MailCc, MailBcc = @MailBcc, " & _
+                     "Message = @Message, SendMail = @SendMail, LastUpdatedBy = @LastUpdatedBy, LastUpdated = @LastUpdated " & _
+                     "Where CorrespondenceID = @CorrespondenceID"
+        Else
+            If _guidCorrespondenceID.Equals(Guid.Empty) Then _guidCorrespondenceID = Guid.NewGuid
+            strSQL = "Insert Into tbl_VCRMCorrespondence (CorrespondenceID, OrganizationID, ContactID, ParentID, CorrespondenceTypeID, " & _
+                     "CorrespondenceStatusID, Duration, PerformedOn, Subject, MailFrom, MailTo, MailCc, MailBcc, Message, SendMail, CreatedBy, " & _
+                     "LastUpdatedBy, DateEntered, LastUpdated) Values (@CorrespondenceID, @OrganizationID, @ContactID, @ParentID, " & _
+                     "@CorrespondenceTypeID, @CorrespondenceStatusID, @Duration, @PerformedOn, @Subject, @MailFrom, @MailTo, @MailCc, @MailBcc, " & _
+                     "@Message, @SendMail, @CreatedBy, @LastUpdatedBy, @LastUpdated, @LastUpdated)"
+        End If
+
+        cmdSetSQLCommand = dbSQLServer.GetSqlStringCommand(strSQL)
+        dbSQLServer.AddInParameter(cmdSetSQLCommand, "CorrespondenceID", SqlDbType.UniqueIdentifier, _guidCorrespondenceID)
+        ' An empty Guid is stored as NULL, as is an unset PerformedOn.
+        dbSQLServer.AddInParameter(cmdSetSQLCommand, "OrganizationID", SqlDbType.UniqueIdentifier, If(_guidOrganizationID.Equals(Guid.Empty), DBNull.Value, CObj(_guidOrganizationID)))
+        dbSQLServer.AddInParameter(cmdSetSQLCommand, "ContactID", SqlDbType.UniqueIdentifier, If(_guidContactID.Equals(Guid.Empty), DBNull.Value, CObj(_guidContactID)))
+        dbSQLServer.AddInParameter(cmdSetSQLCommand, "ParentID", SqlDbType.UniqueIdentifier, If(_guidParentID.Equals(Guid.Empty), DBNull.Value, CObj(_guidParentID)))
+        dbSQLServer.AddInParameter(cmdSetSQLCommand, "CorrespondenceTypeID", SqlDbType.Int, _intCorrespondenceTypeID)
+        dbSQLServer.AddInParameter(cmdSetSQLCommand, "CorrespondenceStatusID", SqlDbType.Int, _intCorrespondenceStatusID)
+        dbSQLServer.AddInParameter(cmdSetSQLCommand, "Duration", SqlDbType.Int, _intDuration)
+        dbSQLServer.AddInParameter(cmdSetSQLCommand, "PerformedOn", SqlDbType.DateTime, If(_datPerformedOn = DateTime.MinValue, DBNull.Value, CObj(_datPerformedOn)))
+        dbSQLServer.AddInParameter(cmdSetSQLCommand, "Subject", SqlDbType.NVarChar, _strSubject)
+        dbSQLServer.AddInParameter(cmdSetSQLCommand, "MailFrom", SqlDbType.NVarChar, _strMailFrom)
+        dbSQLServer.AddInParameter(cmdSetSQLCommand, "MailTo", SqlDbType.NVarChar, _strMailTo)
+        dbSQLServer.AddInParameter(cmdSetSQLCommand, "MailCc", SqlDbType.NVarChar, _strMailCc)
+        dbSQLServer.AddInParameter(cmdSetSQLCommand, "MailBcc", SqlDbType.NVarChar, _strMailBcc)
+        dbSQLServer.AddInParameter(cmdSetSQLCommand, "Message", SqlDbType.NText, _strMessage)
+        dbSQLServer.AddInParameter(cmdSetSQLCommand, "SendMail", SqlDbType.Bit, _blnSendMail)
+        If Not blnUpdate Then dbSQLServer.AddInParameter(cmdSetSQLCommand, "CreatedBy", SqlDbType.Int, _intCreatedBy)
+        dbSQLServer.AddInParameter(cmdSetSQLCommand, "LastUpdatedBy", SqlDbType.Int, _intLastUpdatedBy)
+        dbSQLServer.AddInParameter(cmdSetSQLCommand, "LastUpdated", SqlDbType.DateTime, Now)
+        dbSQLServer.ExecuteNonQuery(cmdSetSQLCommand)
+
+        If Not _guidUpdateGuid.Equals(Guid.Empty) Then SetAttachmentWithID()
+    End Sub
+
 End Class

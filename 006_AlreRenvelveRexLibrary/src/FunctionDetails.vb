@@ -238,4 +238,38 @@ Public Class FunctionDetails
         cmdCheck = Nothing
         Return blnOK
     End Function
+    ''' <summary>
+    ''' Updates the row for FunctionID, or inserts one (under a new FunctionID when it is empty). An
+    ''' empty VenueID and an unset FunctionDate are stored as NULL.
+    ''' </summary>
+    Public Sub SetFunctionDetails()
+        Dim blnUpdate As Boolean = Not _guidFunctionID.Equals(Guid.Empty) AndAlso IsUpdateRecord()
+        If blnUpdate Then
+            strSQL = "Update tbl_VCRMFunction Set VenueID = @VenueID, FunctionName = @FunctionName, FunctionDescription = @FunctionDescription, " & _
+                     "FunctionNotes = @FunctionNotes, FunctionCategoryID = @FunctionCategoryID, FunctionDate = @FunctionDate, " & _
+                     "FunctionGuests = @FunctionGuests, OwningGroupID = @OwningGroupID, LastUpdatedBy = @LastUpdatedBy, LastUpdated = @LastUpdated " & _
+                     "Where FunctionID = @FunctionID"
+        Else
+            If _guidFunctionID.Equals(Guid.Empty) Then _guidFunctionID = Guid.NewGuid
+            strSQL = "Insert Into tbl_VCRMFunction (FunctionID, VenueID, FunctionName, FunctionDescription, FunctionNotes, FunctionCategoryID, " & _
+                     "FunctionDate, FunctionGuests, OwningGroupID, CreatedBy, LastUpdatedBy, DateEntered, LastUpdated) Values (@FunctionID, @VenueID, " & _
+                     "@FunctionName, @FunctionDescription, @FunctionNotes, @FunctionCategoryID, @FunctionDate, @FunctionGuests, @OwningGroupID, " & _
+                     "@CreatedBy, @LastUpdatedBy, @LastUpdated, @LastUpdated)"
+        End If
+        Dim dbSave As New SqlDatabase(_strConnectionString)
+        Dim cmdSave As System.Data.Common.DbCommand = dbSave.GetSqlStringCommand(strSQL)
+        dbSave.AddInParameter(cmdSave, "FunctionID", SqlDbType.UniqueIdentifier, _guidFunctionID)
+        If Not blnUpdate Then dbSave.AddInParameter(cmdSave, "CreatedBy", SqlDbType.Int, _intCreatedBy)
+        dbSave.AddInParameter(cmdSave, "VenueID", SqlDbType.UniqueIdentifier, If(_guidVenueID.Equals(Guid.Empty), DBNull.Value, CObj(_guidVenueID)))
+        dbSave.AddInParameter(cmdSave, "FunctionName", SqlDbType.NVarChar, _strFunctionName)
+        dbSave.AddInParameter(cmdSave, "FunctionDescription", SqlDbType.NVarChar, _strFunctionDescription)
+        dbSave.AddInParameter(cmdSave, "FunctionNotes", SqlDbType.NText, _strFunctionNotes)
+        dbSave.AddInParameter(cmdSave, "FunctionCategoryID", SqlDbType.Int, _intFunctionCategoryID)
+        dbSave.AddInParameter(cmdSave, "FunctionDate", SqlDbType.DateTime, If(_datFunctionDate = Date.MinValue, DBNull.Value, CObj(_datFunctionDate)))
+        dbSave.AddInParameter(cmdSave, "FunctionGuests", SqlDbType.Bit, _blnFunctionGuests)
+        dbSave.AddInParameter(cmdSave, "OwningGroupID", SqlDbType.Int, _intOwningGroupID)
+        dbSave.AddInParameter(cmdSave, "LastUpdatedBy", SqlDbType.Int, _intLastUpdatedBy)
+        dbSave.AddInParameter(cmdSave, "LastUpdated", SqlDbType.DateTime, Now)
+        dbSave.ExecuteNonQuery(cmdSave)
+    End Sub
 End Class

@@ -265,4 +265,45 @@ Public Class InvitationDetails
 
     End Function
 
+    ''' <summary>
+    ''' Updates the invitation of CorrespondenceID, or inserts one (under a new InvitationID when it is
+    ''' empty). Empty Guids and an unset InvitationSent are stored as NULL.
+    ''' </summary>
+    Public Sub SetInvitationDetails()
+        Dim blnUpdate As Boolean = IsUpdateRecord()
+        If blnUpdate Then
+            strSQL = "Update tbl_VCRMInvitation Set FunctionID = @FunctionID, AddressID = @AddressID, OrganizationID = @OrganizationID, " & _
+                     "InvitationSent = @InvitationSent, Attendance = @Attendance, UseSalutation = @UseSalutation, UsePostnominals = @UsePostnominals, " & _
+                     "UseTitle = @UseTitle, Replied = @Replied, Present = @Present, AttendingWith = @AttendingWith, LastUpdatedBy = @LastUpdatedBy, " & _
+                     "LastUpdated = @LastUpdated Where CorrespondenceID = @CorrespondenceID"
+        Else
+            If _guidInvitationID.Equals(Guid.Empty) Then _guidInvitationID = Guid.NewGuid
+            strSQL = "Insert Into tbl_VCRMInvitation (InvitationID, CorrespondenceID, FunctionID, AddressID, OrganizationID, InvitationSent, " & _
+                     "Attendance, UseSalutation, UsePostnominals, UseTitle, Replied, Present, AttendingWith, CreatedBy, LastUpdatedBy, DateEntered, " & _
+                     "LastUpdated) Values (@InvitationID, @CorrespondenceID, @FunctionID, @AddressID, @OrganizationID, @InvitationSent, @Attendance, " & _
+                     "@UseSalutation, @UsePostnominals, @UseTitle, @Replied, @Present, @AttendingWith, @CreatedBy, @LastUpdatedBy, @LastUpdated, @LastUpdated)"
+        End If
+        Dim oDBase As New Microsoft.Practices.EnterpriseLibrary.Data.Sql.SqlDatabase(_strConnectionString)
+        Dim oCommand As DbCommand = oDBase.GetSqlStringCommand(strSQL)
+        If Not blnUpdate Then
+            oDBase.AddInParameter(oCommand, "@InvitationID", DbType.Guid, _guidInvitationID)
+            oDBase.AddInParameter(oCommand, "@CreatedBy", DbType.Int32, _intCreatedBy)
+        End If
+        oDBase.AddInParameter(oCommand, "@CorrespondenceID", DbType.Guid, _guidCorrespondenceID)
+        oDBase.AddInParameter(oCommand, "@FunctionID", DbType.Guid, If(_guidFunctionID.Equals(Guid.Empty), DBNull.Value, CObj(_guidFunctionID)))
+        oDBase.AddInParameter(oCommand, "@AddressID", DbType.Guid, If(_guidAddressID.Equals(Guid.Empty), DBNull.Value, CObj(_guidAddressID)))
+        oDBase.AddInParameter(oCommand, "@OrganizationID", DbType.Guid, If(_guidOrganizationID.Equals(Guid.Empty), DBNull.Value, CObj(_guidOrganizationID)))
+        oDBase.AddInParameter(oCommand, "@InvitationSent", DbType.DateTime, If(_datInvitationSent = Date.MinValue, DBNull.Value, CObj(_datInvitationSent)))
+        oDBase.AddInParameter(oCommand, "@Attendance", DbType.Int32, _intAttendance)
+        oDBase.AddInParameter(oCommand, "@UseSalutation", DbType.Boolean, _blnUseSalutation)
+        oDBase.AddInParameter(oCommand, "@UsePostnominals", DbType.Boolean, _blnUsePostnominals)
+        oDBase.AddInParameter(oCommand, "@UseTitle", DbType.Boolean, _blnUseTitle)
+        oDBase.AddInParameter(oCommand, "@Replied", DbType.Boolean, _blnReplied)
+        oDBase.AddInParameter(oCommand, "@Present", DbType.Boolean, _blnPresent)
+        oDBase.AddInParameter(oCommand, "@AttendingWith", DbType.String, _strAttendingWith)
+        oDBase.AddInParameter(oCommand, "@LastUpdatedBy", DbType.Int32, _intLastUpdatedBy)
+        oDBase.AddInParameter(oCommand, "@LastUpdated", DbType.DateTime, Now)
+        oDBase.ExecuteNonQuery(oCommand)
+    End Sub
+
 End Class
