@@ -132,6 +132,11 @@ Namespace Microsoft.Practices.EnterpriseLibrary.Data
             Return ExecuteNonQuery(CreateTextCommand(commandType, commandText))
         End Function
 
+        ' Runs a stored procedure that takes no parameters.
+        Public Function ExecuteNonQuery(ByVal storedProcedureName As String) As Integer
+            Return ExecuteNonQuery(GetStoredProcCommand(storedProcedureName))
+        End Function
+
         Public Sub LoadDataSet(ByVal command As DbCommand, ByVal dataSet As DataSet, ByVal tableName As String)
             Dim blnOwnConnection As Boolean = OpenConnection(command)
             Try
