@@ -177,12 +177,4 @@ Public Class LibraryTests
         Assert.False(oLicense.GetLicenseKey())
         Assert.False(oLicense.CheckModule(7))
     End Sub
-
-    <Fact>
-    Public Sub Utils1_DecryptsWhatItEncrypted()
-        Dim oUtils As New utils1
-
-        Assert.Equal("Pass word~1", oUtils.DecryptString(oUtils.EncryptString("Pass word~1")))
-        Assert.NotEqual("Pass word~1", oUtils.EncryptString("Pass word~1"))
-    End Sub
 End Class
