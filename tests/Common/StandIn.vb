@@ -1,5 +1,6 @@
 ' Test support: starts the SQL Server stand-in (stubs/SqlServer) on a free loopback port with a fresh data
 ' folder, creates the suite's databases with Database/create-databases, and stops it when the tests end.
+Imports System.Data.SqlClient
 Imports System.Diagnostics
 Imports System.IO
 Imports System.Net
@@ -32,6 +33,19 @@ Public NotInheritable Class StandIn
     Public Shared Function ConnectionString(ByVal strDatabase As String) As String
         Start()
         Return "Server=127.0.0.1," & intPort & ";Database=" & strDatabase & ";User Id=sa;Password=sa"
+    End Function
+
+    ''' <summary>Runs one statement (parameters @p0, @p1, ...) and gives back its first value.</summary>
+    Public Shared Function RunSql(ByVal strConnection As String, ByVal strSQL As String, ByVal ParamArray objValues() As Object) As Object
+        Using objConnection As New SqlConnection(strConnection)
+            objConnection.Open()
+            Using objCommand As New SqlCommand(strSQL, objConnection)
+                For intValue As Integer = 0 To objValues.Length - 1
+                    objCommand.Parameters.AddWithValue("@p" & intValue, objValues(intValue))
+                Next
+                Return objCommand.ExecuteScalar()
+            End Using
+        End Using
     End Function
 
     Private Shared Sub Start()

@@ -14,15 +14,7 @@ Public Class LibraryTests
     Private Const strNoDatabase As String = "Server=127.0.0.1,1;Database=BelroLor;User Id=sa;Password=sa;Connect Timeout=2"
 
     Private Shared Function RunSql(ByVal strSQL As String, ByVal ParamArray objValues() As Object) As Object
-        Using objConnection As New SqlConnection(strConnect)
-            objConnection.Open()
-            Using objCommand As New SqlCommand(strSQL, objConnection)
-                For intValue As Integer = 0 To objValues.Length - 1
-                    objCommand.Parameters.AddWithValue("@p" & intValue, objValues(intValue))
-                Next
-                Return objCommand.ExecuteScalar()
-            End Using
-        End Using
+        Return StandIn.RunSql(strConnect, strSQL, objValues)
     End Function
 
     Private Shared Function NewCall(ByVal strProblem As String) As CallDetails

@@ -9,15 +9,7 @@ Public Class LibraryTests
     Private Shared ReadOnly strConnect As String = StandIn.ConnectionString("VelveRex")
 
     Private Shared Function RunSql(ByVal strSQL As String, ByVal ParamArray objValues() As Object) As Object
-        Using objConnection As New SqlConnection(strConnect)
-            objConnection.Open()
-            Using objCommand As New SqlCommand(strSQL, objConnection)
-                For intValue As Integer = 0 To objValues.Length - 1
-                    objCommand.Parameters.AddWithValue("@p" & intValue, objValues(intValue))
-                Next
-                Return objCommand.ExecuteScalar()
-            End Using
-        End Using
+        Return StandIn.RunSql(strConnect, strSQL, objValues)
     End Function
 
     Private Shared Function NewUser(ByVal strFirstName As String, ByVal strLastName As String) As Integer
