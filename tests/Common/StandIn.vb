@@ -29,6 +29,12 @@ Public NotInheritable Class StandIn
         Return intFree
     End Function
 
+    ''' <summary>The loopback port of the running stand-in.</summary>
+    Public Shared Function Port() As Integer
+        Start()
+        Return intPort
+    End Function
+
     ''' <summary>A connection string to one of the databases (VelveRex, BelroLor, VFCT) on the running stand-in.</summary>
     Public Shared Function ConnectionString(ByVal strDatabase As String) As String
         Start()
