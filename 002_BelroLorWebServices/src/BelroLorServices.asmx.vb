@@ -13,7 +13,7 @@ Imports System.Configuration.ConfigurationManager
 
 
 
-<WebService(Namespace:="http://servicedesk.example/webservices/")> _
+<WebService(Namespace:="http://alreren.com/webservices/")> _
 Public Class SystemService
     Inherits System.Web.Services.WebService
 
@@ -27,6 +27,10 @@ Public Class SystemService
         InitializeComponent()
 
         'Add your own initialization code after the InitializeComponent() call
+        If oGlobalSettings.ConnectionString = "" Then
+            oGlobalSettings.ConnectionString = strConnect
+            oGlobalSettings.LoadGlobalSettings()
+        End If
 
     End Sub
 
@@ -434,9 +438,8 @@ Public Class SystemService
                     strEventDetail = strEventDetail & oGlobalSettings.SysLabels("SysLabel17") & ": " & CStr(oCallDetails.ReqLocation) & Chr(13) & Chr(10)
                     strEventDetail = strEventDetail & oGlobalSettings.SysLabels("SysLabel18") & ": " & CStr(oCallDetails.ReqComputer) & Chr(13) & Chr(10)
                     strEventDetail = strEventDetail & oGlobalSettings.SysLabels("SysLabel19") & ": " & CStr(oCallDetails.ReqUsername) & Chr(13) & Chr(10)
-                    strEventDetail = Replace(strEventDetail, "'", "''")
 
-                    intAuditLogID = Get_NewCallAction()
+                    intAuditLogID = Get_NewActionCount()
                     Dim oRepSrv As New ReplicationService
 
                     If oRepSrv.Set_AuditLog(intAuditLogID, intCallID, intCallPID, intSiteID, _
