@@ -33,6 +33,7 @@ Public NotInheritable Class WebSite
         Dim intPort As Integer = StandIn.FreePort()
         Run(Path.Combine(strRoot, "scripts/site"), "start test """ & Folder & """ " & intPort)
         Url = "http://127.0.0.1:" & intPort & "/"
+        AddHandler AppDomain.CurrentDomain.DomainUnload, Sub() Dispose()
         AddHandler AppDomain.CurrentDomain.ProcessExit, Sub() Dispose()
     End Sub
 
