@@ -20,6 +20,7 @@ Public NotInheritable Class MailStandIn
         objServer = Process.Start(New ProcessStartInfo("dotnet", """" & Path.Combine(StandIn.RepoRoot(), "stubs/MailServer/bin/Debug/MailServer.dll") & """ --smtp " & SmtpPort & " --pop3 " & Pop3Port & " --data """ & DataFolder & """") With {.UseShellExecute = False, .RedirectStandardOutput = True})
         objServer.StandardOutput.ReadLine()  ' its first line says it listens
         AddHandler AppDomain.CurrentDomain.ProcessExit, Sub() Dispose()
+        AddHandler AppDomain.CurrentDomain.DomainUnload, Sub() Dispose()
     End Sub
 
     ''' <summary>The raw messages (.eml text) in one mailbox, oldest first.</summary>

@@ -64,6 +64,7 @@ Public NotInheritable Class ServiceRun
         objProcess.BeginOutputReadLine()
         objProcess.BeginErrorReadLine()
         AddHandler AppDomain.CurrentDomain.ProcessExit, Sub() Dispose()
+        AddHandler AppDomain.CurrentDomain.DomainUnload, Sub() Dispose()
     End Sub
 
     ''' <summary>What the service printed so far.</summary>
