@@ -511,7 +511,7 @@ Partial Public Class Service1
                     'else map to the default queue of the POP3 mailbox
                     If blnRedirectCall = True And Not intRedirQDSIndexValue = -1 Then
                         intQDSIndexValue = intRedirQDSIndexValue
-                        intStartDetailID = intCallID
+                        intStartDetailID = Check_Subject(strSubject)
                         strSubject = "Redirect Call"
                     End If
 

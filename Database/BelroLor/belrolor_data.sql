@@ -42,7 +42,7 @@ INSERT INTO tbl_ApplicationSettings (ID, Name, Description, TypeID, Value1, Valu
 INSERT INTO tbl_ApplicationSettings (ID, Name, Description, TypeID, Value1, Value2, Value3, Value4, Status) VALUES (33, 'applydefaultqueue', 'Put unmatched mail in the default queue', 3, 'True', NULL, NULL, NULL, 1)
 INSERT INTO tbl_ApplicationSettings (ID, Name, Description, TypeID, Value1, Value2, Value3, Value4, Status) VALUES (34, 'defaultqueue', 'Default queue', 1, '1', NULL, NULL, NULL, 1)
 INSERT INTO tbl_ApplicationSettings (ID, Name, Description, TypeID, Value1, Value2, Value3, Value4, Status) VALUES (35, 'defaultcalltypeforemail', 'Call type of calls logged by e-mail', 1, '1', NULL, NULL, NULL, 1)
-INSERT INTO tbl_ApplicationSettings (ID, Name, Description, TypeID, Value1, Value2, Value3, Value4, Status) VALUES (36, 'processmailbody', 'Process the mail body', 1, '1', NULL, NULL, NULL, 1)
+INSERT INTO tbl_ApplicationSettings (ID, Name, Description, TypeID, Value1, Value2, Value3, Value4, Status) VALUES (36, 'processmailbody', 'Mail body kept (0 HTML and text, 1 HTML, 2 text, 3 HTML when both)', 1, '0', NULL, NULL, NULL, 1)
 INSERT INTO tbl_ApplicationSettings (ID, Name, Description, TypeID, Value1, Value2, Value3, Value4, Status) VALUES (37, 'updateduedateonemailupdate', 'Move the due date on e-mail updates', 3, 'False', NULL, NULL, NULL, 1)
 INSERT INTO tbl_ApplicationSettings (ID, Name, Description, TypeID, Value1, Value2, Value3, Value4, Status) VALUES (38, 'reopenclosed', 'Re-open closed calls on e-mail updates', 3, 'True', NULL, NULL, NULL, 1)
 INSERT INTO tbl_ApplicationSettings (ID, Name, Description, TypeID, Value1, Value2, Value3, Value4, Status) VALUES (39, 'applycustomroutingrules', 'Apply the routing rules', 3, 'False', NULL, NULL, NULL, 1)

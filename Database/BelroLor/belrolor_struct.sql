@@ -121,7 +121,7 @@ CREATE TABLE tbl_Queues (
     DefaultGroupID int NULL,
     DefaultUserID int NULL,
     TimeShift int NULL,
-    QueueStatus int NOT NULL DEFAULT 1,
+    QueueStatus bit NOT NULL DEFAULT 1,
     OpenConfirmationOnAutoLog bit NULL DEFAULT 0,
     QWSubject nvarchar(255) NULL, QWMessage ntext NULL,
     GWSubject nvarchar(255) NULL, GWMessage ntext NULL,
