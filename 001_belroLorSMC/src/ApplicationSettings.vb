@@ -896,6 +896,60 @@ Public Class ApplicationSettings
 #End Region
 
     ''' <summary>
+    ''' Stores a setting's value in objResultTable, the row whose name matches in any case. Types 5
+    ''' and 6 take "server;database;username;password". A value from the database (blnFromDB) is
+    ''' also shown in the setting's editor and takes the red mark off its tree node.
+    ''' </summary>
+    Public Sub UpdateDataTable(ByVal strName As String, ByVal strValue As String, ByVal blnFromDB As Boolean)
+        Dim i, j As Integer
+        For i = 0 To objResultTable.Rows.Count - 1
+            Dim strProperty As String = CType(objResultTable.Rows(i).Item(1), String)
+            If UCase(strProperty) = UCase(strName) Then
+                Dim intDataType As Integer = CType(objResultTable.Rows(i).Item(6), Integer)
+                If intDataType = 5 Or intDataType = 6 Then
+                    Dim aryConnection() As String = Split(strValue & ";;;", ";")
+                    For j = 0 To 3
+                        objResultTable.Rows(i).Item(2 + j) = aryConnection(j)
+                    Next
+                    If blnFromDB Then
+                        Call SetConnectionValue(strProperty, aryConnection(0), aryConnection(1), aryConnection(2), aryConnection(3))
+                    End If
+                Else
+                    objResultTable.Rows(i).Item(2) = strValue
+                    If blnFromDB Then
+                        For j = 0 To Panel9.Controls.Count - 1
+                            If String.Compare(Panel9.Controls(j).Name, "GroupBox_" & strProperty) = 0 Then
+                                Dim objEditor As Control = Panel9.Controls(j).Controls(0).Controls(1)
+                                If TypeOf objEditor Is TextBox Then
+                                    Call SetTextBoxValue(strProperty, strValue)
+                                ElseIf TypeOf objEditor Is ComboBox Then
+                                    Dim k As Integer
+                                    For k = 0 To CType(objEditor, ComboBox).Items.Count - 1
+                                        If CType(CType(objEditor, ComboBox).Items(k), DataValueType).DataValue = strValue Then
+                                            Call SetComboValue(strProperty, CStr(k))
+                                        End If
+                                    Next
+                                End If
+                                Exit For
+                            End If
+                        Next
+                    End If
+                End If
+                If blnFromDB Then
+                    For j = 0 To TreeView1.Nodes(0).Nodes.Count - 1
+                        If String.Compare(TreeView1.Nodes(0).Nodes(j).Text, strProperty) = 0 Then
+                            TreeView1.Nodes(0).Nodes(j).ForeColor = TreeView1.ForeColor
+                            TreeView1.Nodes(0).Nodes(j).ImageIndex = 1
+                            TreeView1.Nodes(0).Nodes(j).SelectedImageIndex = 1
+                        End If
+                    Next
+                End If
+                Exit For
+            End If
+        Next
+    End Sub
+
+    ''' <summary>
     ''' Marks every setting node red with image 0 before the database values are applied.
     ''' </summary>
     Public Sub InitialiseTreeNode()

@@ -110,8 +110,8 @@ Public Class DatabaseSettings
             objParentKey.CreateSubKey("Software\\AlreRen\\BelroLor")
             objKey = objParentKey.OpenSubKey("Software\\AlreRen\\BelroLor", True)
         Else
-            If Not Directory.Exists(strBasePath & "\Backup") Then Directory.CreateDirectory(strBasePath & "\Backup")
-            fileSettings = New System.IO.StreamWriter(strBasePath & "\Backup\belroLor_" & strMachineName & "_" & strDate & ".reg")
+            If Not Directory.Exists(Console.strBasePath & "\Backup") Then Directory.CreateDirectory(Console.strBasePath & "\Backup")
+            fileSettings = New System.IO.StreamWriter(Console.strBasePath & "\Backup\belroLor_" & strMachineName & "_" & strDate & ".reg")
             ' This is the header the registry editor expects in an importable .reg file. The old
             ' DSN line is appended under it.
             fileSettings.WriteLine("Windows Registry Editor Version 5.00" & vbCrLf & vbCrLf & "[HKEY_LOCAL_MACHINE\SOFTWARE\AlreRen\BelroLor]")
@@ -217,9 +217,9 @@ Public Class DatabaseSettings
         strDate = Replace(strDate, " ", "")
         strDate = Replace(strDate, ":", "")
 
-        If Not Directory.Exists(strBasePath & "\Backup") Then Directory.CreateDirectory(strBasePath & "\Backup")
+        If Not Directory.Exists(Console.strBasePath & "\Backup") Then Directory.CreateDirectory(Console.strBasePath & "\Backup")
 
-        fileSettings = New System.IO.StreamWriter(strBasePath & "\Backup\Web_" & strDate & ".config")
+        fileSettings = New System.IO.StreamWriter(Console.strBasePath & "\Backup\Web_" & strDate & ".config")
 
         ' Peek returns -1 at end of file. WriteLine rewrites every line with CRLF, including the
         ' last.

@@ -65,6 +65,7 @@ INSERT INTO tbl_ApplicationSettings (ID, Name, Description, TypeID, Value1, Valu
 INSERT INTO tbl_ApplicationSettings (ID, Name, Description, TypeID, Value1, Value2, Value3, Value4, Status) VALUES (56, 'ixvadorsurveys', 'Add survey links', 3, 'False', NULL, NULL, NULL, 1)
 INSERT INTO tbl_ApplicationSettings (ID, Name, Description, TypeID, Value1, Value2, Value3, Value4, Status) VALUES (57, 'ixvadorsurveyurl', 'Survey site address', 2, '', NULL, NULL, NULL, 1)
 INSERT INTO tbl_ApplicationSettings (ID, Name, Description, TypeID, Value1, Value2, Value3, Value4, Status) VALUES (58, 'fctdsn', 'Forms database', 6, '127.0.0.1,14330', 'VFCT', 'sa', 'sa', 1)
+INSERT INTO tbl_ApplicationSettings (ID, Name, Description, TypeID, Value1, Value2, Value3, Value4, Status) VALUES (59, 'crmdsn', 'CRM database', 6, '127.0.0.1,14330', 'VelveRex', 'sa', 'sa', 1)
 GO
 INSERT INTO tbl_SystemLabels (SystemLabel, DefaultLabel, CustomLabel) VALUES ('SysLabel1', 'Call', 'Call')
 INSERT INTO tbl_SystemLabels (SystemLabel, DefaultLabel, CustomLabel) VALUES ('SysLabel2', 'Call ID', 'Call ID')
