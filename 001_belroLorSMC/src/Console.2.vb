@@ -49,6 +49,8 @@ Partial Public Class Console
         For Each oTab In aryOriginalTabs
             If Array.IndexOf(aryTabs, oTab) >= 0 Then TabControl1.TabPages.Add(oTab)
         Next
+        TabControl1.SelectedTab = aryTabs(0)
+        aryTabs(0).Visible = True
         blnPopulatingTabs = False
 
         Panel12.Visible = False
