@@ -191,6 +191,28 @@ Partial Public Class Contact
 
 #End Region
 
+    ''' <summary>
+    ''' The fourth tab (tabs1_4, sidetab4) holds 005's custom contact controls when EnableCustomControls is on,
+    ''' and is hidden otherwise. They are loaded in Init so that they take part in the postback; the page's Load
+    ''' gives them ContactID and OrganizationID before their own Load runs.
+    ''' </summary>
+    Sub Setup_Additional_Tabs()
+        If blnCustomControlsEnabled Then
+            ucCustomControl1 = LoadControl("~/modules/jalleVan/CustomContact1.ascx")
+            ucCustomControl2 = LoadControl("~/modules/jalleVan/CustomContact2.ascx")
+            ucCustomControl3 = LoadControl("~/modules/jalleVan/CustomContact3.ascx")
+            For Each ucCustomControl As Object In New Object() {ucCustomControl1, ucCustomControl2, ucCustomControl3}
+                ucCustomControl.ConnectionString = strConnect
+                ucCustomControl.Region = intRegion
+                sidetab4.Controls.Add(ucCustomControl)
+            Next
+        Else
+            tabs1_4.Visible = False
+            sidetab4.Visible = False
+            intMaxTopTabs = 3
+        End If
+    End Sub
+
     Sub BuildMenu()
 
         Dim oControlLoader As System.Web.UI.UserControl 'Declare a Control Loader

@@ -74,6 +74,52 @@ Partial Public Class NewAddress
     End Sub
 
 #End Region
+
+    ''' <summary>
+    ''' NewAddress.aspx?ParentTypeID=1|2|3&amp;ParentID=guid[&amp;AddressNumber=n&amp;AddressTypeID=n]: adds an address to
+    ''' the organisation, contact or venue, or with an AddressNumber edits that one. A numeric hdnSave saves it
+    ''' (unless read-only); 2 then closes the window.
+    ''' </summary>
+    Private Sub Page_Load(ByVal sender As System.Object, ByVal e As System.EventArgs)
+        Dim oSecurityCheck As New SecurityCheck
+        If Not oSecurityCheck.RunCheck(objUserDetails) Then
+            Response.Redirect("Denied.aspx?ErrorID=1001")
+        End If
+        objDateFormat.Region = intRegion
+
+        If Not Page.IsPostBack Then
+            If IsNumeric(Request.QueryString("ParentTypeID")) And Request.QueryString("ParentID") <> "" Then
+                hdnParentTypeID.Value = Request.QueryString("ParentTypeID")
+                hdnParentID.Value = Request.QueryString("ParentID")
+            Else
+                Response.Redirect("Denied.aspx")
+            End If
+            guidParentID = New Guid(hdnParentID.Value)
+            If CInt(hdnParentTypeID.Value) < 3 AndAlso Not CheckValidContactOrg() Then
+                Response.Redirect("Denied.aspx")
+            End If
+            hdnAddressNumber.Value = "0"
+            If IsNumeric(Request.QueryString("AddressNumber")) Then
+                hdnAddressNumber.Value = Request.QueryString("AddressNumber")
+                strPageTitle = "Edit Address"
+                Get_AddressDetails(CInt(Val(Request.QueryString("AddressTypeID"))))
+            End If
+            If Not UserCreated() Then SecurityChecking()
+        Else
+            guidParentID = New Guid(hdnParentID.Value)
+            If Not UserCreated() Then SecurityChecking()
+            If IsNumeric(hdnSave.Value) Then
+                If intReadonly <> 1 Then Save_AddressDetails()
+                If CInt(hdnSave.Value) = 2 Then Response.Redirect("close.htm")
+            End If
+        End If
+
+        Setup_AddressTypes()
+        Setup_Countries()
+        Setup_States()
+        BuildMenu()
+        Page.DataBind()
+    End Sub
     Public Sub BuildMenu()
 
         Dim objIxvadorMenu As System.Web.UI.UserControl

@@ -131,13 +131,13 @@ Partial Public Class NewNote
         vmControl = LoadControl("~/Controls/ixvadorMenu/IxvadorMenuControl.ascx")
         ' A fixed ID keeps the control's identity the same across postbacks.
         vmControl.ID = "VM1"
-        Dim vmXML As Xml.XmlDocument
-        Dim vmXNL As Xml.XmlNodeList
+        Dim vmXML As System.Xml.XmlDocument
+        Dim vmXNL As System.Xml.XmlNodeList
         ' load XML
         Dim strPath As String = Request.PhysicalPath
         Dim strVMpath As String = oVelveRexGlobalSettings.VelveRexURL
 
-        vmXML = New Xml.XmlDocument
+        vmXML = New System.Xml.XmlDocument
         ' The menu file is read from a menus folder beside this page. For example,
         ' C:\site\views\notes\NewNote.aspx gives C:\site\views\notes\menus\general_Menu.xml,
         ' since the cut keeps the trailing backslash.

@@ -51,6 +51,53 @@ Public Class NewOrganization
 
 #End Region
 
+    ''' <summary>
+    ''' NewOrganization.aspx?ContactID=guid[&amp;OrganizationNumber=n]: links the contact to an organisation, with the
+    ''' contact's address there, or with an OrganizationNumber edits that link. A numeric hdnSave saves it (unless
+    ''' read-only); 2 then closes the window.
+    ''' </summary>
+    Private Sub Page_Load(ByVal sender As System.Object, ByVal e As System.EventArgs)
+        Dim oSecurityCheck As New SecurityCheck
+        If Not oSecurityCheck.RunCheck(objUserDetails) Then
+            Response.Redirect("Denied.aspx?ErrorID=1001")
+        End If
+        objDateFormat.Region = intRegion
+
+        If Not Page.IsPostBack Then
+            If Request.QueryString("ContactID") = "" Then Response.Redirect("Denied.aspx")
+            hdnContactID.Value = Request.QueryString("ContactID")
+            guidContactID = New Guid(hdnContactID.Value)
+            hdnOrganizationNumber.Value = "0"
+            If IsNumeric(Request.QueryString("OrganizationNumber")) Then hdnOrganizationNumber.Value = Request.QueryString("OrganizationNumber")
+            If CInt(hdnOrganizationNumber.Value) > 0 AndAlso CheckValidContact() Then
+                strPageTitle = "Edit Organization"
+                Get_ContactOrganizationInfo()
+                guidAddressID = New Guid(hdnAddressID.Value)
+                Get_AddressDetails()
+            Else
+                hdnOrganizationNumber.Value = "0"
+            End If
+            If Not UserCreated() Then SecurityChecking()
+        Else
+            guidContactID = New Guid(hdnContactID.Value)
+            If hdnOrganizationID.Value <> "" Then guidOrganizationID = New Guid(hdnOrganizationID.Value)
+            If hdnAddressID.Value <> "" Then guidAddressID = New Guid(hdnAddressID.Value)
+            If Not UserCreated() Then SecurityChecking()
+            If IsNumeric(hdnSave.Value) Then
+                If intReadonly <> 1 Then
+                    Save_AddressDetails()
+                    Save_ContactOrganizationInfo()
+                End If
+                If CInt(hdnSave.Value) = 2 Then Response.Redirect("close.htm")
+            End If
+        End If
+
+        Setup_Countries()
+        Setup_States()
+        BuildMenu()
+        Page.DataBind()
+    End Sub
+
     Public Sub BuildMenu()
         Dim vMenu As UserControl
         Dim xmlDoc As XmlDocument

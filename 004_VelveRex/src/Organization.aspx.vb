@@ -134,6 +134,144 @@ Public Class Organization
 
 #End Region
 
+    ''' <summary>
+    ''' Organization.aspx[?OrganizationID=guid]: the first load shows the organisation (locking it for the user)
+    ''' or an empty one; a postback saves it with its primary contact, business address, account and
+    ''' classifications unless the page is read-only, and hdnClose=1 then releases the lock and closes.
+    ''' </summary>
+    Private Sub Page_Load(ByVal sender As Object, ByVal e As System.EventArgs)
+        Dim oSecurityCheck As New SecurityCheck
+        If Not oSecurityCheck.RunCheck(oUserDetails) Then
+            Response.Redirect("Denied.aspx?ErrorID=1001")
+        End If
+        objDateFormat.Region = intRegion
+        hshSystemLabels = oVelveRexGlobalSettings.SysLabels
+
+        If Not Page.IsPostBack Then
+            If Request.QueryString("OrganizationID") <> "" Then
+                hdnOrganizationID.Value = Request.QueryString("OrganizationID")
+                guidOrganizationID = New Guid(hdnOrganizationID.Value)
+                GetOrganization()
+                Get_BusinessAddress()
+                Get_AccountInfo()
+                CheckRecordLocked()
+            End If
+            If Not IsNumeric(hdnGroupOwnerID.Value) OrElse CInt(hdnGroupOwnerID.Value) = 0 Then
+                hdnGroupOwnerID.Value = intDefaultOwnerID
+            End If
+            CheckSecurityProfile()
+        Else
+            If hdnOrganizationID.Value <> "" Then guidOrganizationID = New Guid(hdnOrganizationID.Value)
+            CheckSecurityProfile()
+            If intReadonly <> 1 Then
+                SaveOrganization()
+                If hdnContactID.Value = "" Then Create_NewContact()
+                Save_BusinessAddress()
+                Save_AccountInfo()
+                Save_CategoryClassifications()
+            End If
+            If IsNumeric(hdnClose.Value) AndAlso CInt(hdnClose.Value) = 1 Then
+                UnlockRecord()
+                Response.Redirect("close.htm")
+            End If
+        End If
+
+        If blnCustomControlsEnabled Then
+            ucCustomControl1.OrganizationID = guidOrganizationID
+            ucCustomControl2.OrganizationID = guidOrganizationID
+            ucCustomControl3.OrganizationID = guidOrganizationID
+        End If
+        GetGroupOwner()
+        Get_CategoryClassifications()
+        RecordCount()
+        Setup_Rating()
+        Setup_PrimaryCategory()
+        Setup_SecondaryCategory()
+        Setup_ContactMethods()
+        Setup_Countries()
+        Setup_States()
+        Setup_LeadSource()
+        Setup_Industry()
+        Setup_OrganizationType()
+        Setup_TaxCodes()
+        Setup_CreditTerms()
+        Setup_Discount()
+        Setup_AccountStatus()
+        Setup_ClassificationLevels()
+        BuildMenu()
+        Page.DataBind()
+    End Sub
+
+    ''' <summary>
+    ''' The fourth tab (tabs4, sidetab4) holds 005's custom organisation controls when EnableCustomControls is
+    ''' on, and is hidden otherwise. They are loaded in Init so that they take part in the postback; Page_Load
+    ''' gives them the OrganizationID before their own Load runs.
+    ''' </summary>
+    Public Sub Setup_Additional_Tabs()
+        If blnCustomControlsEnabled Then
+            ucCustomControl1 = LoadControl("~/modules/jalleVan/CustomOrganization1.ascx")
+            ucCustomControl2 = LoadControl("~/modules/jalleVan/CustomOrganization2.ascx")
+            ucCustomControl3 = LoadControl("~/modules/jalleVan/CustomOrganization3.ascx")
+            For Each ucCustomControl As Object In New Object() {ucCustomControl1, ucCustomControl2, ucCustomControl3}
+                ucCustomControl.ConnectionString = strConnect
+                ucCustomControl.Region = intRegion
+                sidetab4.Controls.Add(ucCustomControl)
+            Next
+        Else
+            tabs4.Visible = False
+            sidetab4.Visible = False
+            intMaxTopTabs = 3
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' Inserts the organisation under a new OrganizationID, or updates it, from the form. The primary contact is
+    ''' the one Create_NewContact just made, else hdnContactID. hdnOrganizationID then holds the ID.
+    ''' </summary>
+    Public Sub SaveOrganization()
+        If hdnOrganizationID.Value = "" Then
+            guidOrganizationID = Guid.NewGuid()
+            strSQL = "Insert Into tbl_VCRMOrganization (OrganizationID, Name1, Name2, Description, OrganizationTypeID, IndustryID, LeadSourceID, RatingID, " _
+            & "ContactMethodID, OwningGroupID, AccountManagerID, PrimaryContactID, DoNotPhone, DoNotFax, DoNotMail, DoNotEmail, ScheduledMaintenance, " _
+            & "ScheduledMaintenanceNotes, CreatedBy, LastUpdatedBy, DateEntered, LastUpdated) Values (@OrganizationID, @Name1, @Name2, @Description, " _
+            & "@OrganizationTypeID, @IndustryID, @LeadSourceID, @RatingID, @ContactMethodID, @OwningGroupID, @AccountManagerID, @PrimaryContactID, " _
+            & "@DoNotPhone, @DoNotFax, @DoNotMail, @DoNotEmail, @ScheduledMaintenance, @ScheduledMaintenanceNotes, @UserID, @UserID, GetDate(), GetDate())"
+        Else
+            guidOrganizationID = New Guid(hdnOrganizationID.Value)
+            strSQL = "Update tbl_VCRMOrganization Set Name1 = @Name1, Name2 = @Name2, Description = @Description, OrganizationTypeID = @OrganizationTypeID, " _
+            & "IndustryID = @IndustryID, LeadSourceID = @LeadSourceID, RatingID = @RatingID, ContactMethodID = @ContactMethodID, OwningGroupID = @OwningGroupID, " _
+            & "AccountManagerID = @AccountManagerID, PrimaryContactID = @PrimaryContactID, DoNotPhone = @DoNotPhone, DoNotFax = @DoNotFax, " _
+            & "DoNotMail = @DoNotMail, DoNotEmail = @DoNotEmail, ScheduledMaintenance = @ScheduledMaintenance, " _
+            & "ScheduledMaintenanceNotes = @ScheduledMaintenanceNotes, LastUpdatedBy = @UserID, LastUpdated = GetDate() Where OrganizationID = @OrganizationID"
+        End If
+        If guidContactID.Equals(Guid.Empty) AndAlso hdnContactID.Value <> "" Then guidContactID = New Guid(hdnContactID.Value)
+
+        Dim dbOrganization As New SqlDatabase(strConnect)
+        Dim dbCommand As DbCommand = dbOrganization.GetSqlStringCommand(strSQL)
+        dbOrganization.AddInParameter(dbCommand, "OrganizationID", SqlDbType.UniqueIdentifier, guidOrganizationID)
+        dbOrganization.AddInParameter(dbCommand, "Name1", SqlDbType.NVarChar, txtOrganization.Value)
+        dbOrganization.AddInParameter(dbCommand, "Name2", SqlDbType.NVarChar, txtOrganization1.Value)
+        dbOrganization.AddInParameter(dbCommand, "Description", SqlDbType.NText, txtNotes.Text)
+        dbOrganization.AddInParameter(dbCommand, "OrganizationTypeID", SqlDbType.Int, CInt(selOrganizationType.Items(selOrganizationType.SelectedIndex).Value))
+        dbOrganization.AddInParameter(dbCommand, "IndustryID", SqlDbType.Int, CInt(selIndustry.Items(selIndustry.SelectedIndex).Value))
+        dbOrganization.AddInParameter(dbCommand, "LeadSourceID", SqlDbType.Int, CInt(selLeadSource.Items(selLeadSource.SelectedIndex).Value))
+        dbOrganization.AddInParameter(dbCommand, "RatingID", SqlDbType.Int, CInt(selRating.Items(selRating.SelectedIndex).Value))
+        dbOrganization.AddInParameter(dbCommand, "ContactMethodID", SqlDbType.Int, CInt(selPreferred.Items(selPreferred.SelectedIndex).Value))
+        dbOrganization.AddInParameter(dbCommand, "OwningGroupID", SqlDbType.Int, CInt(hdnGroupOwnerID.Value))
+        dbOrganization.AddInParameter(dbCommand, "AccountManagerID", SqlDbType.Int, CInt(Val(hdnAccountManagerID.Value)))
+        dbOrganization.AddInParameter(dbCommand, "PrimaryContactID", SqlDbType.UniqueIdentifier, If(guidContactID.Equals(Guid.Empty), DBNull.Value, CObj(guidContactID)))
+        dbOrganization.AddInParameter(dbCommand, "DoNotPhone", SqlDbType.Bit, radNPhone.Checked)
+        dbOrganization.AddInParameter(dbCommand, "DoNotFax", SqlDbType.Bit, radNFax.Checked)
+        dbOrganization.AddInParameter(dbCommand, "DoNotMail", SqlDbType.Bit, radNMail.Checked)
+        dbOrganization.AddInParameter(dbCommand, "DoNotEmail", SqlDbType.Bit, radNEmail.Checked)
+        dbOrganization.AddInParameter(dbCommand, "ScheduledMaintenance", SqlDbType.DateTime, If(txtDate.Value = "", DBNull.Value, CObj(objDateFormat.CorrectFormat(txtDate.Value))))
+        dbOrganization.AddInParameter(dbCommand, "ScheduledMaintenanceNotes", SqlDbType.NText, txtInstructions.Text)
+        dbOrganization.AddInParameter(dbCommand, "UserID", SqlDbType.Int, CInt(oUserDetails.UserID))
+        Dim intResult As Integer = dbOrganization.ExecuteNonQuery(dbCommand)
+        hdnOrganizationID.Value = guidOrganizationID.ToString
+        If Not guidContactID.Equals(Guid.Empty) Then hdnContactID.Value = guidContactID.ToString
+    End Sub
+
     Public Sub BuildMenu()
 
         Dim oMenuControl As UserControl
@@ -144,10 +282,10 @@ Public Class Organization
         ' A fixed ID keeps the control's client ID the same on every request.
         oMenuControl.ID = "VM1"
 
-        Dim xmlDoc As New Xml.XmlDocument
+        Dim xmlDoc As New XmlDocument
         ' Loads menus\general_Menu.xml from the folder holding this page's physical file.
         xmlDoc.Load(Left(strAppPath, InStrRev(strAppPath, "\", , CompareMethod.Text)) & "menus\general_Menu.xml")
-        Dim xmlMenuNodes As Xml.XmlNodeList = xmlDoc.GetElementsByTagName("MenuItem")
+        Dim xmlMenuNodes As XmlNodeList = xmlDoc.GetElementsByTagName("MenuItem")
 
         'Now Populate the Control and add it to the control collection of the place holder
         DirectCast(oMenuControl, AlreRen.ixvadorMenuDN2.ixvadorMenuControl).xmlDoc = Replace(xmlDoc.OuterXml, "[BASEURL]", strVelveRexURL, 1, -1, CompareMethod.Text)

@@ -133,13 +133,13 @@ Public Class Venue
 #Region "This method will get the menu from The XML file and load it into the menu control"
     Sub BuildMenu()
 
-        Dim nodelist As Xml.XmlNodeList
-        Dim xmlDoc As Xml.XmlDocument
+        Dim nodelist As System.Xml.XmlNodeList
+        Dim xmlDoc As System.Xml.XmlDocument
         Dim x As System.Web.UI.UserControl = Me.LoadControl("~/Controls/ixvadorMenu/IxvadorMenuControl.ascx")
         x.ID = "VM1"
         Dim sFullPath As String = Request.PhysicalPath
         Dim strVelveRexURL As String = oVelveRexGlobalSettings.VelveRexURL
-        xmlDoc = New Xml.XmlDocument
+        xmlDoc = New System.Xml.XmlDocument
 
         xmlDoc.Load(Left(sFullPath, InStrRev(sFullPath, "\")) & "menus\general_Menu.xml")
 

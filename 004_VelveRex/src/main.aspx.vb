@@ -72,6 +72,7 @@ Public Class main
 
             End If
 
+        Catch oEnd As System.Threading.ThreadAbortException
         Catch oException As Exception
             Response.Redirect("License.aspx?error=0")
         Finally

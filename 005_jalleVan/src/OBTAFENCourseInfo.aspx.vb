@@ -3,9 +3,9 @@ Imports Microsoft.ApplicationBlocks.Data
 Public Class CourseInfo
     Inherits System.Web.UI.Page
 
-    Dim strConnect As String = Configuration.ConfigurationSettings.AppSettings("CRMDSN")
+    Dim strConnect As String = ConfigurationSettings.AppSettings("CRMDSN")
     Dim strSQL As String = ""
-    Dim intRegion As Integer = CInt(Configuration.ConfigurationSettings.AppSettings("Region"))
+    Dim intRegion As Integer = CInt(ConfigurationSettings.AppSettings("Region"))
     Dim objDateFormat As New DateFormat
     Dim strOrganizationID As String = ""
 

@@ -1,0 +1,1 @@
+<%@ Control Language="C#" Inherits="AlreRen.ixvadorMenuDN2.ixvadorMenuControl" %>

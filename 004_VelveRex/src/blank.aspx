@@ -1,0 +1,5 @@
+<%@ Page Language="C#" Inherits="VelveRex.blank" %>
+<html>
+<head><title></title></head>
+<body><form id="Form1" runat="server"></form></body>
+</html>

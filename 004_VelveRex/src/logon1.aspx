@@ -1,0 +1,1 @@
+Logon1.aspx
