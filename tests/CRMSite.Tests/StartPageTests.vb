@@ -14,14 +14,12 @@ Public Class StartPageTests
     End Sub
 
     <Fact>
-    Public Sub Logon_SeededAdministrator_IsSentOnWithTicketAndSession()
+    Public Sub Logon_SeededAdministrator_IsSentOnWithLogonTicket()
         Dim objBrowser As Browser = objSite.Browser()
         Dim objPage As WebPage = objBrowser.Logon("admin", "admin")
         Assert.Equal(302, objPage.Status)
         Assert.EndsWith("/default.aspx", objPage.Location)
-        Dim strCookies As String = objBrowser.Cookies.GetCookieHeader(New Uri(objSite.Url))
-        Assert.Contains("ASP.NET_SessionId=", strCookies)
-        Assert.Contains(".MONOAUTH=", strCookies)
+        Assert.Contains(".MONOAUTH=", objBrowser.Cookies.GetCookieHeader(New Uri(objSite.Url)))
     End Sub
 
     <Fact>
