@@ -1516,7 +1516,7 @@ Public Class Service1
                         strBCC = ""
                     End If
 
-                    If IsDBNull(objDataSet.Tables("AuditLog").Rows(intCount).Item("MailTo")) Or objDataSet.Tables("AuditLog").Rows(intCount).Item("MailTo") = "" Then
+                    If IsDBNull(objDataSet.Tables("AuditLog").Rows(intCount).Item("MailTo")) OrElse objDataSet.Tables("AuditLog").Rows(intCount).Item("MailTo") = "" Then
                         ' An empty MailTo sends the mail to ErrorEmail with a marked subject, so
                         ' the message is not lost silently.
                         strEmailTo = strErrorEmail
@@ -1638,7 +1638,7 @@ Public Class Service1
                         EasyMail.From.Name = GetEmailFromName(objCallDetails.HDUserFullName, objQueueDetails.PrimaryDisplayName)
                     End If
 
-                    If IsDBNull(objDataSet.Tables("AuditLog").Rows(intCount).Item("MailTo")) Or objDataSet.Tables("AuditLog").Rows(intCount).Item("MailTo") = "" Then
+                    If IsDBNull(objDataSet.Tables("AuditLog").Rows(intCount).Item("MailTo")) OrElse objDataSet.Tables("AuditLog").Rows(intCount).Item("MailTo") = "" Then
                         strEmailTo = strErrorEmail
                         strSubject = "No To: Address Specified - " & strSubject
                     Else
@@ -1747,13 +1747,6 @@ Public Class Service1
                     strEmailFrom = ""
                 End If
 
-                If IsDBNull(objDataSet.Tables("AuditLog").Rows(intCount).Item("MailTo")) Or objDataSet.Tables("AuditLog").Rows(intCount).Item("MailTo") = "" Then
-                    strEmailTo = strErrorEmail
-                    strSubject = "No To: Address Specified - " & strSubject
-                Else
-                    strEmailTo = CStr(objDataSet.Tables("AuditLog").Rows(intCount).Item("MailTo"))
-                End If
-
                 If Not IsDBNull(objDataSet.Tables("AuditLog").Rows(intCount).Item("Subject")) Then
                     strSubject = CStr(objDataSet.Tables("AuditLog").Rows(intCount).Item("Subject"))
                 Else
@@ -1763,6 +1756,13 @@ Public Class Service1
                     strNotes = CStr(objDataSet.Tables("AuditLog").Rows(intCount).Item("Notes"))
                 Else
                     strNotes = ""
+                End If
+
+                If IsDBNull(objDataSet.Tables("AuditLog").Rows(intCount).Item("MailTo")) OrElse objDataSet.Tables("AuditLog").Rows(intCount).Item("MailTo") = "" Then
+                    strEmailTo = strErrorEmail
+                    strSubject = "No To: Address Specified - " & strSubject
+                Else
+                    strEmailTo = CStr(objDataSet.Tables("AuditLog").Rows(intCount).Item("MailTo"))
                 End If
 
                 If strEmailFrom <> "" And strEmailTo <> "" And strSubject <> "" And strNotes <> "" Then
