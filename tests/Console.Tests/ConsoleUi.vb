@@ -24,10 +24,12 @@ Public Class ConsoleUi
     Private strFileName As String
 
     Public Sub New()
-        Dim intDisplay As Integer = 200
-        Do While File.Exists("/tmp/.X11-unix/X" & intDisplay) OrElse File.Exists("/tmp/.X" & intDisplay & "-lock")
-            intDisplay += 1
-        Loop
+        ' A display number picked at random, so that test runs side by side don't pick the same one.
+        Dim objRandom As New Random()
+        Dim intDisplay As Integer
+        Do
+            intDisplay = 300 + objRandom.Next(3000)
+        Loop While File.Exists("/tmp/.X11-unix/X" & intDisplay) OrElse File.Exists("/tmp/.X" & intDisplay & "-lock")
         objXvfb = Process.Start(New ProcessStartInfo("Xvfb", ":" & intDisplay & " -screen 0 1280x1024x24") With {.UseShellExecute = False, .RedirectStandardError = True})
         Dim datGiveUp As Date = Now.AddSeconds(20)
         Do Until File.Exists("/tmp/.X11-unix/X" & intDisplay) OrElse Now > datGiveUp
@@ -40,6 +42,9 @@ Public Class ConsoleUi
         Process.Start(New ProcessStartInfo("ln", "-s """ & Path.Combine(StandIn.RepoRoot(), "stubs/osql/osql") & """ """ & Path.Combine(BasePath, "bin/osql.exe") & """") With {.UseShellExecute = False}).WaitForExit()
         Environment.SetEnvironmentVariable("PATH", Path.Combine(BasePath, "bin") & ":" & Environment.GetEnvironmentVariable("PATH"))
         Environment.SetEnvironmentVariable("MONO_REGISTRY_PATH", RegistryFolder)
+        ' Mono's file dialogs start in the folder they last showed, or else on the desktop; where that folder is
+        ' gone (or there is no ~/Desktop) they stop at a message box. The desktop is this run's folder.
+        Environment.SetEnvironmentVariable("XDG_DESKTOP_DIR", BasePath)
         File.Copy(Path.Combine(Path.GetDirectoryName(GetType(belroLor_SMC.Console).Assembly.Location), "ApplicationSettings.xml"), Path.Combine(BasePath, "ApplicationSettings.xml"))
 
         Dim objReady As New ManualResetEvent(False)
