@@ -195,6 +195,7 @@ Partial Class _Function
         dtrreader.Close()
         dtrreader = Nothing
         selCategory.Items.Insert(0, New ListItem("{Select Below}", "0"))
+        selCategory.Value = CStr(intCategoryID)
     End Sub
 
 

@@ -79,6 +79,7 @@ Public Class NewCorrespondence
                 ElseIf Request.QueryString("FunctionID") <> "" Then
                     hdnFunctionID.Value = Request.QueryString("FunctionID")
                     selType.SelectedIndex = 1
+                    intTypeID = 1
                     selType.Disabled = True
                 End If
             Else
@@ -369,6 +370,8 @@ Public Class NewCorrespondence
         txtHTMLDocument.Value = objCorrespondence.Message
 
         hdnTo.Value = objCorrespondence.MailTo
+        hdnCc.Value = objCorrespondence.MailCc
+        hdnBcc.Value = objCorrespondence.MailBcc
 
         If InStr(hdnTo.Value, "[") = 0 Then
             If hdnContactID.Value <> "" Then hdnTo.Value &= "[" & hdnContactID.Value
@@ -624,6 +627,7 @@ Public Class NewCorrespondence
 
             strContactID = Replace(strSplitPart(0), "]", "")
 
+            strOrganizationID = ""
             If UBound(strSplitPart) > 0 Then
                 strOrganizationID = Replace(strSplitPart(1), "]", "")
             End If
@@ -681,6 +685,8 @@ Public Class NewCorrespondence
 
         objCorrespondence.MailFrom = objUserDetails.Email
         objCorrespondence.MailTo = hdnTo.Value
+        objCorrespondence.MailCc = hdnCc.Value
+        objCorrespondence.MailBcc = hdnBcc.Value
         objCorrespondence.Message = txtHTMLDocument.Value
         objCorrespondence.PerformedOn = CDate(txtPerformedOn.Value)
         objCorrespondence.Subject = txtSubject.Value

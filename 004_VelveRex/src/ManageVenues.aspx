@@ -1,0 +1,1 @@
+manageVenues.aspx
