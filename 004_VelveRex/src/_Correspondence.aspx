@@ -20,7 +20,7 @@ function CmdEditCorrespondence(strCorrespondenceID, strContactID) {
 </head>
 <body>
 <form id="Form1" runat="server">
-<input type="hidden" id="hdnGroupOwnerID" runat="server" />
+<input type="hidden" id="hdnGroupOwnerID" value="0" runat="server" />
 <input type="hidden" id="hdnDelete" runat="server" />
 <input type="hidden" id="hdnSortBy" runat="server" />
 <input type="hidden" id="hdnMaxPages" runat="server" />
