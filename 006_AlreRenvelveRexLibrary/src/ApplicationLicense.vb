@@ -5,8 +5,8 @@ Imports System.Data.SqlClient
 
 Public Class ApplicationLicense
     Dim strLicenseKey As String
-    Dim strLicenseMode As String
-    Dim strLicenseType As String
+    Dim strLicenseMode As String = ""
+    Dim strLicenseType As String = ""
     Dim intMaxUsers As Integer
     Dim strSQL As String
     Dim strConnectionString As String

@@ -1,0 +1,1 @@
+<%@ Page Language="C#" Inherits="VelveRex.DrawGraph" ContentType="image/gif" %>
