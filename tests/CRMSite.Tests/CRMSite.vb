@@ -58,6 +58,7 @@ Public Class WebPage
     Public Status As Integer
     Public Location As String
     Public Html As String
+    Public ContentType As String
 
     ''' <summary>The form's fields as a browser would post them: hidden, text and password inputs, checked boxes
     ''' and radios, the selected option of each select, textareas. Buttons are left out (a postback adds the one it clicks).</summary>
@@ -153,7 +154,7 @@ Public Class Browser
         End Try
         Using objResponse
             Using objReader As New StreamReader(objResponse.GetResponseStream())
-                Return New WebPage With {.Url = strUrl, .Status = CInt(objResponse.StatusCode), .Location = objResponse.Headers("Location"), .Html = objReader.ReadToEnd()}
+                Return New WebPage With {.Url = strUrl, .Status = CInt(objResponse.StatusCode), .Location = objResponse.Headers("Location"), .ContentType = objResponse.ContentType, .Html = objReader.ReadToEnd()}
             End Using
         End Using
     End Function
