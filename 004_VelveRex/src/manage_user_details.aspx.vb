@@ -95,7 +95,7 @@ Public Class manage_user_details
             strConnect = oVelveRexGlobalSettings.BelroLorDSN
         End If
 
-        oUserDetails = objUserDetails
+        oUserDetails = New UserDetails
         oUserDetails.UserID = 0
 
         If Page.IsPostBack = False Then
@@ -152,7 +152,7 @@ Public Class manage_user_details
             End If
 
             Me.btnOK.Disabled = True
-            If oSecurityCheck.RunCheck(oUserDetails) Then
+            If oSecurityCheck.RunCheck(objUserDetails) Then
                 If oSecurityCheck.IsAdministrator Then
                     Me.btnOK.Disabled = False
                 End If
@@ -164,7 +164,7 @@ Public Class manage_user_details
 
             Page.DataBind()
         Else
-            If oSecurityCheck.RunCheck(oUserDetails) Then
+            If oSecurityCheck.RunCheck(objUserDetails) Then
                 If oSecurityCheck.IsAdministrator Then
                     Update_Click()
                 End If
