@@ -192,6 +192,82 @@ Partial Public Class Contact
 #End Region
 
     ''' <summary>
+    ''' Contact.aspx[?ContactID=guid]: the first load shows the contact (locking it for the user) or an empty one; a
+    ''' postback saves the contact, its business and home addresses, its organization and its classifications unless
+    ''' the page is read-only, and hdnClose=1 then releases the lock and closes the window.
+    ''' </summary>
+    Private Sub Page_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+        Dim objSecurityCheck As New SecurityCheck
+        If Not objSecurityCheck.RunCheck(objUserDetails) Then
+            Response.Redirect("Denied.aspx?ErrorID=1001")
+        End If
+        objDateFormat.Region = intRegion
+        hshSystemLabels = oVelveRexGlobalSettings.SysLabels
+
+        If Not Page.IsPostBack Then
+            If Request.QueryString("ContactID") <> "" Then
+                hdnContactID.Value = Request.QueryString("ContactID")
+                guidContactID = New Guid(hdnContactID.Value)
+                Get_ContactDetails()
+                Get_ContactOrganizationInfo()
+                Get_BusinessAddress()
+                Get_HomeAddress()
+                CheckRecordLocked()
+            End If
+            If Not IsNumeric(hdnGroupOwnerID.Value) OrElse CInt(hdnGroupOwnerID.Value) = 0 Then
+                hdnGroupOwnerID.Value = intDefaultOwnerID
+            End If
+            If Not UserCreated() Then CheckSecurityProfile()
+        Else
+            If hdnContactID.Value <> "" Then guidContactID = New Guid(hdnContactID.Value)
+            If Not UserCreated() Then CheckSecurityProfile()
+            If intReadonly <> 1 Then
+                If hdnOrganizationID.Value <> "" Then
+                    guidOrganizationID = New Guid(hdnOrganizationID.Value)
+                    GetOrganizationName()
+                End If
+                Save_ContactDetails()
+                Save_BusinessAddress()
+                Save_HomeAddress()
+                Save_ContactOrganizationInfo()
+                Save_CategoryClassifications()
+            End If
+            If IsNumeric(hdnClose.Value) AndAlso CInt(hdnClose.Value) = 1 Then
+                UnlockRecord()
+                Response.Redirect("close.htm")
+            End If
+        End If
+
+        If hdnOrganizationID.Value <> "" Then guidOrganizationID = New Guid(hdnOrganizationID.Value)
+        If blnCustomControlsEnabled Then
+            For Each ucCustomControl As Object In New Object() {ucCustomControl1, ucCustomControl2, ucCustomControl3}
+                ucCustomControl.ContactID = guidContactID
+                ucCustomControl.OrganizationID = guidOrganizationID
+            Next
+        End If
+        If hdnContactID.Value <> "" Then
+            GetContactPhoto()
+            RecordCount()
+        End If
+        GetGroupOwner()
+        Get_CategoryClassifications()
+        BuildMenu()
+        ' Binding empties the HtmlSelect lists (Mono's HtmlSelect clears its items when it has no data source),
+        ' so they are filled after it.
+        Page.DataBind()
+        Setup_Rating()
+        Setup_Gender()
+        Setup_MaritalStatus()
+        Setup_ContactMethods()
+        Setup_ContactType()
+        Setup_Countries()
+        Setup_States()
+        Setup_PrimaryCategory()
+        Setup_SecondaryCategory()
+        Setup_ClassificationLevels()
+    End Sub
+
+    ''' <summary>
     ''' The fourth tab (tabs1_4, sidetab4) holds 005's custom contact controls when EnableCustomControls is on,
     ''' and is hidden otherwise. They are loaded in Init so that they take part in the postback; the page's Load
     ''' gives them ContactID and OrganizationID before their own Load runs.
