@@ -37,6 +37,33 @@ Public Class AdministrationTests
     End Sub
 
     <Fact>
+    Public Sub SecurityProfile_EditRightsTurnedOff_ContactGoesReadOnlyForItsUser()
+        Dim objAdmin As Browser = objSite.Browser("admin", "admin")
+        objAdmin.PostBack(objAdmin.Get("manage_user_details.aspx"), "txtUsername", "r" & strTag, "txtPassword", "pw", "lstUserType", "3", "cbLog", "on")
+        Dim strUserID As String = CStr(StandIn.RunSql(objSite.ConnectionString, "SELECT UserID FROM tbl_Users WHERE Username = @p0", "r" & strTag))
+        objAdmin.PostBack(objAdmin.Get("secprofile.aspx"), "lstSecProfiles", "0", "txtProfileName", "R" & strTag, "txtProfileDesc", "", "btnUpdate", "Update")
+        Dim strProfileID As String = CStr(StandIn.RunSql(objSite.ConnectionString, "SELECT SecProfileID FROM tbl_VCRMSecurityProfiles WHERE ProfileName = @p0", "R" & strTag))
+        objAdmin.PostBack(objAdmin.Get("apply_security_profile.aspx?UserID=" & strUserID), "memlist", strProfileID)
+        Assert.Contains("<option value=""" & strProfileID & """>R" & strTag & "</option>", Regex.Match(objAdmin.Get("apply_security_profile.aspx?UserID=" & strUserID).Html, "<select name=""lstCurrent"".*?</select>", RegexOptions.Singleline).Value)
+        objAdmin.PostBack(objAdmin.Get("Contact.aspx"), "hdnGroupOwnerID", strProfileID, "txtFirstName", "Rita", "txtLastName", "C" & strTag)
+        Dim strContact As String = "Contact.aspx?ContactID=" & StandIn.RunSql(objSite.ConnectionString, "SELECT ContactID FROM tbl_VCRMContact WHERE LastName = @p0", "C" & strTag).ToString()
+        Dim objUser As Browser = objSite.Browser("r" & strTag, "pw")
+
+        SetEditRecords(objAdmin, strProfileID, "1")
+        Dim objPage As WebPage = objUser.Get(strContact)
+        Assert.Contains("var intReadonly = 0;", objPage.Html)
+        objUser.PostBack(objPage, "hdnClose", "1")  ' closing releases the lock that opening took
+
+        SetEditRecords(objAdmin, strProfileID, "0")
+        Assert.Contains("name=radio0 checked value=""0""", objAdmin.Get("secprofile_settings.aspx?spid=" & strProfileID).Html)
+        Assert.Contains("var intReadonly = 1;", objUser.Get(strContact).Html)
+    End Sub
+
+    Private Shared Sub SetEditRecords(ByVal objAdmin As Browser, ByVal strProfileID As String, ByVal strValue As String)
+        objAdmin.PostBack(objAdmin.Get("secprofile_settings.aspx?spid=" & strProfileID), "radio0", strValue, "radio1", "1", "radio2", "1", "radio3", "1", "radio4", "1")
+    End Sub
+
+    <Fact>
     Public Sub SecurityProfile_AddRenameAndDelete()
         Dim objBrowser As Browser = objSite.Browser("admin", "admin")
         objBrowser.PostBack(objBrowser.Get("secprofile.aspx"), "lstSecProfiles", "0", "txtProfileName", "P" & strTag, "txtProfileDesc", "first", "btnUpdate", "Update")
