@@ -69,7 +69,7 @@ Public Class unlock_record
 
         Dim intLock As Integer = Lock_Lookup(ParentID, ParentTypeID)
 
-        If intLock = objUserDetails.UserID Or (intLock = objUserDetails.UserType = 1) Then
+        If intLock = objUserDetails.UserID Or (objUserDetails.UserType = 1) Then
             'Unlock record
 
             If ParentTypeID = 1 Then
