@@ -323,7 +323,8 @@ Friend Class EngineSession
             oItem.Rows.Add(arrValues)
         End While
         For i As Integer = 0 To intCount - 1
-            Dim strName As String = oRdr.GetName(i)
+            ' SQLite names a column of a parenthesised join "Name:1" when both sides have it; SQL Server says "Name"
+            Dim strName As String = System.Text.RegularExpressions.Regex.Replace(oRdr.GetName(i), ":\d+$", "")
             If strName.IndexOfAny("(@'".ToCharArray()) >= 0 OrElse (strName.Length > 0 AndAlso (Char.IsDigit(strName(0)) OrElse strName(0) = "-"c)) Then strName = ""
             Dim strDecl As String = arrDecl(i)
             If strDecl Is Nothing OrElse Array.IndexOf(New String() {"", "TEXT", "INT", "NUM", "REAL"}, strDecl) >= 0 Then
