@@ -72,8 +72,9 @@ function CmdOpen(strPage) { window.open(strPage + document.forms[0].hdnContactID
 <td><%# hshSystemLabels["SysLabel16"] %></td><td><select id="selCategory2" runat="server" onchange="CmdSetCategory();"></select></td></tr>
 <tr><td><%# hshSystemLabels["SysLabel28"] %></td><td><input type="text" id="txtPostnominals" runat="server" /></td>
 <td>Owner</td><td id="groupOwner"><%# strGroupOwner %></td></tr>
-<tr><td><%# hshSystemLabels["SysLabel1"] %></td><td><span id="organizationName"><%# Server.HtmlEncode(hdnOrganization.Value) %></span>
-<a href="javascript:window.open('DisplayOrgsSelection.aspx?updateField=organizationName&hiddenField=hdnOrganizationID');">...</a></td>
+<tr><td><%# hshSystemLabels["SysLabel1"] %></td><td><input type="text" id="txtOrganizationName" value="<%# hdnOrganization.Value %>"
+ onchange="document.forms[0].hdnOrganization.value = this.value; document.forms[0].hdnOrganizationID.value = '';" />
+<a href="javascript:window.open('DisplayOrgsSelection.aspx?updateField=txtOrganizationName&hiddenField=hdnOrganizationID');">...</a></td>
 <td><%# hshSystemLabels["SysLabel17"] %></td><td><input type="text" id="txtJobTitle" runat="server" />
 <a href="javascript:CmdOpen('businfo.aspx?ContactID=');">...</a></td></tr>
 <tr><td colspan="4"><input type="checkbox" id="chkTrackName" runat="server" /> Track name

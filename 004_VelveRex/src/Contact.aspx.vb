@@ -251,10 +251,6 @@ Partial Public Class Contact
         End If
         GetGroupOwner()
         Get_CategoryClassifications()
-        BuildMenu()
-        ' Binding empties the HtmlSelect lists (Mono's HtmlSelect clears its items when it has no data source),
-        ' so they are filled after it.
-        Page.DataBind()
         Setup_Rating()
         Setup_Gender()
         Setup_MaritalStatus()
@@ -265,6 +261,8 @@ Partial Public Class Contact
         Setup_PrimaryCategory()
         Setup_SecondaryCategory()
         Setup_ClassificationLevels()
+        BuildMenu()
+        Page.DataBind()
     End Sub
 
     ''' <summary>
