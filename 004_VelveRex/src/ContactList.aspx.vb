@@ -246,6 +246,7 @@ Public Class ContactList : Inherits System.Web.UI.Page
 
         Dim strHolder As String
 
+        objCorrespondenceDetails.ConnectionString = strConnect
         If strContactID <> "" Then
             objCorrespondenceDetails.ContactID = (New System.Guid(strContactID))
 
@@ -276,6 +277,7 @@ Public Class ContactList : Inherits System.Web.UI.Page
     Public Sub SaveInvitation(ByVal strCorrespondenceID As String, ByVal strAddressID As String, ByVal strOrganizationID As String)
         Dim objInvitationDetails As New AlreRen.VelveRex.Library.InvitationDetails
 
+        objInvitationDetails.ConnectionString = strConnect
         objInvitationDetails.CorrespondenceID = (New System.Guid(strCorrespondenceID))
         objInvitationDetails.FunctionID = (New System.Guid(hdnFunctionID.Value))
         If strAddressID <> "" Then
