@@ -1,0 +1,1 @@
+getContactPhoto.aspx
