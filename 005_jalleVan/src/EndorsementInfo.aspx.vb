@@ -55,7 +55,7 @@ Public Class EndorsementInfo
                     Get_ContactEndorsement()
                 End If
             Else
-                Response.Redirect("../../denined.aspx")
+                Response.Redirect("../../denied.aspx")
             End If
         Else
             Dim objClose As New LiteralControl

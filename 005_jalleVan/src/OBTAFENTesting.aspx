@@ -1,0 +1,14 @@
+<%@ Page Language="C#" Inherits="jalleVan.OBTAFENTesting" %>
+<%@ Register TagPrefix="jv" TagName="CustomOrganization1" Src="CustomOrganization1.ascx" %>
+<html>
+<head><title>Testing</title></head>
+<body>
+<form id="Form1" runat="server">
+<input type="hidden" id="hdnOrganizationID" runat="server" />
+<input type="hidden" id="hdnContactID" runat="server" />
+<div id="divControls" runat="server">
+<jv:CustomOrganization1 ID="CustomLicense" runat="server" />
+</div>
+</form>
+</body>
+</html>
