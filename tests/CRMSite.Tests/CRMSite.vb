@@ -28,6 +28,8 @@ Public NotInheritable Class CRMSite
         objSite = New WebSite("004_VelveRex/src", "127.0.0.1:8089/", "127.0.0.1:" & intErrorLogPort & "/")
         Url = objSite.Url
         StandIn.RunSql(ConnectionString, "UPDATE tbl_ApplicationSettings SET Value1 = @p0 WHERE Name = 'velverexurl'", Url)
+        ' The contact and organization pages load 005's custom controls (read at Application_Start, before any request).
+        StandIn.RunSql(ConnectionString, "UPDATE tbl_ApplicationSettings SET Value1 = 'True' WHERE Name = 'enablecustomcontrols'")
     End Sub
 
     ''' <summary>A new browser (own cookies) on the site; with a user name, logged on through Logon1.aspx.</summary>
