@@ -4,7 +4,8 @@
 <head><title>Testing</title></head>
 <body>
 <form id="Form1" runat="server">
-<input type="hidden" id="hdnOrganizationID" runat="server" />
+<%-- The organization whose details the control shows and saves: an empty GUID until a tester posts another. --%>
+<input type="hidden" id="hdnOrganizationID" runat="server" value="00000000-0000-0000-0000-000000000000" />
 <input type="hidden" id="hdnContactID" runat="server" />
 <div id="divControls" runat="server">
 <jv:CustomOrganization1 ID="CustomLicense" runat="server" />
