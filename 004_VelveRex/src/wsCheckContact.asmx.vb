@@ -104,6 +104,7 @@ Public Class wsCheckContact
         strXML = "<NewDataSet>"
         For intCounter = 0 To intContact
             oContact = New ContactDetails()
+            oContact.ConnectionString = strConnect
             If oContact.GetContactDetailsByName(oContactList(intCounter)) Then
                 strXML = strXML & "<Table><ContactID><![CDATA[" & oContact.ContactID.ToString & "]]></ContactID><FirstName><![CDATA[" & oContact.FirstName & "]]></FirstName><MiddleName><![CDATA[" & oContact.MiddleName & "]]></MiddleName><LastName><![CDATA[" & oContact.LastName & "]]></LastName><AddressID><![CDATA[" & oContact.AddressID.ToString & "]]></AddressID><OrganizationID><![CDATA[" & oContact.OrganizationID.ToString & "]]></OrganizationID><OrganizationName><![CDATA[" & Replace(oContact.OrganizationName, "&", "&amp;") & "]]></OrganizationName><UnknownUser/></Table>"
 
