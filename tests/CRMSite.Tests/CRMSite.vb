@@ -106,7 +106,7 @@ Public Class Browser
     End Sub
 
     Public Function [Get](ByVal strPath As String) As WebPage
-        Return Send(New Uri(New Uri(BaseUrl), strPath).ToString(), Nothing)
+        Return Send(New Uri(New Uri(BaseUrl), strPath).ToString(), Nothing, Nothing)
     End Function
 
     ''' <summary>Posts these fields (url-encoded) to the page.</summary>
@@ -115,7 +115,7 @@ Public Class Browser
         For Each objField As KeyValuePair(Of String, String) In objFields
             strBody.Append(If(strBody.Length = 0, "", "&") & Uri.EscapeDataString(objField.Key) & "=" & Uri.EscapeDataString(objField.Value))
         Next
-        Return Send(New Uri(New Uri(BaseUrl), strPath).ToString(), strBody.ToString())
+        Return Send(New Uri(New Uri(BaseUrl), strPath).ToString(), Encoding.UTF8.GetBytes(strBody.ToString()), "application/x-www-form-urlencoded")
     End Function
 
     ''' <summary>Posts the page's form back to its action with all its fields (__VIEWSTATE, __EVENTVALIDATION, inputs ...),
@@ -128,8 +128,33 @@ Public Class Browser
         Next
         If Not objFields.ContainsKey("__EVENTTARGET") Then objFields("__EVENTTARGET") = ""
         If Not objFields.ContainsKey("__EVENTARGUMENT") Then objFields("__EVENTARGUMENT") = ""
+        Return Post(FormAction(objPage), objFields)
+    End Function
+
+    ''' <summary>Posts the page's form to its action as multipart/form-data, as a browser sends a chosen file: all its
+    ''' fields, with this file in the file field named.</summary>
+    Public Function PostFile(ByVal objPage As WebPage, ByVal strFileField As String, ByVal strFileName As String, ByVal strContentType As String, ByVal bytContent As Byte()) As WebPage
+        Dim strBoundary As String = "----" & Guid.NewGuid().ToString("N")
+        Dim objFields As Dictionary(Of String, String) = objPage.Fields()
+        objFields.Remove(strFileField)
+        Using objBody As New MemoryStream()
+            Dim Write = Sub(strText As String)
+                            Dim bytText As Byte() = Encoding.UTF8.GetBytes(strText)
+                            objBody.Write(bytText, 0, bytText.Length)
+                        End Sub
+            For Each objField As KeyValuePair(Of String, String) In objFields
+                Write("--" & strBoundary & vbCrLf & "Content-Disposition: form-data; name=""" & objField.Key & """" & vbCrLf & vbCrLf & objField.Value & vbCrLf)
+            Next
+            Write("--" & strBoundary & vbCrLf & "Content-Disposition: form-data; name=""" & strFileField & """; filename=""" & strFileName & """" & vbCrLf & "Content-Type: " & strContentType & vbCrLf & vbCrLf)
+            objBody.Write(bytContent, 0, bytContent.Length)
+            Write(vbCrLf & "--" & strBoundary & "--" & vbCrLf)
+            Return Send(FormAction(objPage), objBody.ToArray(), "multipart/form-data; boundary=" & strBoundary)
+        End Using
+    End Function
+
+    Private Shared Function FormAction(ByVal objPage As WebPage) As String
         Dim strAction As String = WebUtility.HtmlDecode(Regex.Match(objPage.Html, "<form\b[^>]*\baction=""([^""]*)""", RegexOptions.IgnoreCase).Groups(1).Value)
-        Return Post(New Uri(New Uri(objPage.Url), strAction).ToString(), objFields)
+        Return New Uri(New Uri(objPage.Url), strAction).ToString()
     End Function
 
     ''' <summary>Logs on through Logon1.aspx; a right user name and password answer with a redirect (302).</summary>
@@ -137,15 +162,14 @@ Public Class Browser
         Return PostBack([Get]("Logon1.aspx"), "txtUsername", strUsername, "txtPassword", strPassword, "btnLogon", "Log on")
     End Function
 
-    Private Function Send(ByVal strUrl As String, ByVal strBody As String) As WebPage
+    Private Function Send(ByVal strUrl As String, ByVal bytBody As Byte(), ByVal strContentType As String) As WebPage
         Dim objRequest As HttpWebRequest = CType(WebRequest.Create(strUrl), HttpWebRequest)
         objRequest.CookieContainer = Cookies
         objRequest.AllowAutoRedirect = False
         objRequest.Timeout = 120000
-        If strBody IsNot Nothing Then
+        If bytBody IsNot Nothing Then
             objRequest.Method = "POST"
-            objRequest.ContentType = "application/x-www-form-urlencoded"
-            Dim bytBody As Byte() = Encoding.UTF8.GetBytes(strBody)
+            objRequest.ContentType = strContentType
             objRequest.GetRequestStream().Write(bytBody, 0, bytBody.Length)
         End If
         Dim objResponse As HttpWebResponse

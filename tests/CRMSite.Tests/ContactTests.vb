@@ -147,22 +147,7 @@ Public Class ContactTests
         ' a 200 x 100 PNG
         Dim bytPhoto As Byte() = Convert.FromBase64String("iVBORw0KGgoAAAANSUhEUgAAAMgAAABkCAIAAABM5OhcAAAAzElEQVR42u3SMQ0AAAgEsZeCVKQhDRMMDE2q4HKpHjgXCTAWxsJYYCyMhbHAWBgLY4GxMBbGAmNhLIwFxsJYGAuMhbEwFhgLY2EsMBbGwlhgLIyFscBYGAtjgbEwFsYCY2EsjAXGwlgYC4yFsTAWGAtjYSwwFsbCWGAsjIWxwFgYC2OBsTAWxgJjYSyMBcbCWBgLjIWxMBYYC2NhLDAWxsJYYCyMhbHAWBgLY4GxMBbGAmNhLIyFsVTAWBgLY4GxMBbGAmNhLIwFxuK3BW12ckZl9hCqAAAAAElFTkSuQmCC")
 
-        Dim objPage As WebPage = objBrowser.Get("Contact.aspx?ContactID=" & strContactID)
-        Dim strBoundary As String = "----" & Guid.NewGuid().ToString("N")
-        Dim objBody As New MemoryStream()
-        Dim Write = Sub(strText As String) objBody.Write(Encoding.UTF8.GetBytes(strText), 0, Encoding.UTF8.GetByteCount(strText))
-        For Each objField As KeyValuePair(Of String, String) In objPage.Fields()
-            Write("--" & strBoundary & vbCrLf & "Content-Disposition: form-data; name=""" & objField.Key & """" & vbCrLf & vbCrLf & objField.Value & vbCrLf)
-        Next
-        Write("--" & strBoundary & vbCrLf & "Content-Disposition: form-data; name=""filPhoto""; filename=""C:\photos\hal.png""" & vbCrLf & "Content-Type: image/png" & vbCrLf & vbCrLf)
-        objBody.Write(bytPhoto, 0, bytPhoto.Length)
-        Write(vbCrLf & "--" & strBoundary & "--" & vbCrLf)
-        Dim objRequest As HttpWebRequest = CType(WebRequest.Create(objSite.Url & "Contact.aspx?ContactID=" & strContactID), HttpWebRequest)
-        objRequest.Method = "POST"
-        objRequest.CookieContainer = objBrowser.Cookies
-        objRequest.ContentType = "multipart/form-data; boundary=" & strBoundary
-        objRequest.GetRequestStream().Write(objBody.ToArray(), 0, CInt(objBody.Length))
-        objRequest.GetResponse().Close()
+        objBrowser.PostFile(objBrowser.Get("Contact.aspx?ContactID=" & strContactID), "filPhoto", "C:\photos\hal.png", "image/png", bytPhoto)
 
         Assert.Equal("hal.png", CStr(StandIn.RunSql(objSite.ConnectionString, "SELECT ImageFileName1 FROM tbl_VCRMContactPhoto WHERE ContactID = @p0", strContactID)))
         Assert.Contains("src=""GetContactPhoto.aspx?ContactID=" & strContactID & "&iWidth=170""", objBrowser.Get("contactsummary.aspx?ContactID=" & strContactID).Html)

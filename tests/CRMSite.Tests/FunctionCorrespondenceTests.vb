@@ -152,7 +152,7 @@ Public Class FunctionCorrespondenceTests
         Assert.StartsWith("Grace Hopper" & strTag & " (Navy " & strTag & ")[" & strContactID & ",", objPage.Fields()("hdnTo"))
         Dim bytFile(4099) As Byte
         Call New Random(13).NextBytes(bytFile)
-        Assert.Equal(200, Upload(objBrowser, objBrowser.Get("attachmentmgr.aspx?UpdateGuid=" & strUpdateGuid), "Quote " & strTag & ".pdf", bytFile))
+        Assert.Equal(200, objBrowser.PostFile(objBrowser.Get("attachmentmgr.aspx?UpdateGuid=" & strUpdateGuid), "txtFilename", "Quote " & strTag & ".pdf", "application/octet-stream", bytFile).Status)
 
         objBrowser.PostBack(objPage, "selType", "4", "selStatus", "9", "txtSubject", "Quote " & strTag, "txtHTMLDocument", "Quote attached",
                             "hdnCc", "Alan[" & Guid.Empty.ToString() & "];", "hdnBcc", "Boss;", "hdnSave", "1")
@@ -172,7 +172,7 @@ Public Class FunctionCorrespondenceTests
         Dim objBrowser As Browser = objSite.Browser("admin", "admin")
         Dim strUpdateGuid As String = Guid.NewGuid().ToString()
         Dim objPage As WebPage = objBrowser.PostBack(objBrowser.Get("attachmentmgr.aspx?UpdateGuid=" & strUpdateGuid), "chkTrimRef", "on", "txtTrimRef", "Plan " & strTag & ".doc")
-        Upload(objBrowser, objPage, "Note " & strTag & ".txt", Encoding.ASCII.GetBytes("note"))
+        objBrowser.PostFile(objPage, "txtFilename", "Note " & strTag & ".txt", "application/octet-stream", Encoding.ASCII.GetBytes("note"))
         objPage = objBrowser.Get("attachments.aspx?UpdateGuid=" & strUpdateGuid)
         Assert.Matches(">Plan " & strTag & ".doc</a>[\s\S]*>Note " & strTag & ".txt</a>", objPage.Html)
         objPage = objBrowser.PostBack(objPage, "hdnSeqNum", "-2")
@@ -278,35 +278,6 @@ Public Class FunctionCorrespondenceTests
     Private Shared Function FunctionNumbers(ByVal objPage As WebPage) As String()
         Return Regex.Matches(objPage.Html, "<td>Page\w+ (\d+)</td>").Cast(Of Match)().Select(Function(objMatch) objMatch.Groups(1).Value).ToArray()
     End Function
-
-    ''' <summary>Posts the page's form as multipart/form-data, as a browser sends a chosen file (field txtFilename); gives the status.</summary>
-    Private Shared Function Upload(ByVal objBrowser As Browser, ByVal objPage As WebPage, ByVal strFileName As String, ByVal bytContent As Byte()) As Integer
-        Dim strBoundary As String = "----" & Guid.NewGuid().ToString("N")
-        Dim objFields As Dictionary(Of String, String) = objPage.Fields()
-        objFields.Remove("txtFilename")
-        Using objBody As New MemoryStream()
-            For Each objField As KeyValuePair(Of String, String) In objFields
-                WriteText(objBody, "--" & strBoundary & vbCrLf & "Content-Disposition: form-data; name=""" & objField.Key & """" & vbCrLf & vbCrLf & objField.Value & vbCrLf)
-            Next
-            WriteText(objBody, "--" & strBoundary & vbCrLf & "Content-Disposition: form-data; name=""txtFilename""; filename=""" & strFileName & """" & vbCrLf & "Content-Type: application/octet-stream" & vbCrLf & vbCrLf)
-            objBody.Write(bytContent, 0, bytContent.Length)
-            WriteText(objBody, vbCrLf & "--" & strBoundary & "--" & vbCrLf)
-            Dim strAction As String = WebUtility.HtmlDecode(Regex.Match(objPage.Html, "<form\b[^>]*\baction=""([^""]*)""").Groups(1).Value)
-            Dim objRequest As HttpWebRequest = CType(WebRequest.Create(New Uri(New Uri(objPage.Url), strAction)), HttpWebRequest)
-            objRequest.CookieContainer = objBrowser.Cookies
-            objRequest.Method = "POST"
-            objRequest.ContentType = "multipart/form-data; boundary=" & strBoundary
-            objRequest.GetRequestStream().Write(objBody.ToArray(), 0, CInt(objBody.Length))
-            Using objResponse As HttpWebResponse = CType(objRequest.GetResponse(), HttpWebResponse)
-                Return CInt(objResponse.StatusCode)
-            End Using
-        End Using
-    End Function
-
-    Private Shared Sub WriteText(ByVal objStream As Stream, ByVal strText As String)
-        Dim bytText As Byte() = Encoding.UTF8.GetBytes(strText)
-        objStream.Write(bytText, 0, bytText.Length)
-    End Sub
 
     ''' <summary>The body of the answer to a GET, as bytes.</summary>
     Private Shared Function Download(ByVal objBrowser As Browser, ByVal strPath As String) As Byte()

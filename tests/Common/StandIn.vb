@@ -1,5 +1,6 @@
 ' Test support: starts the SQL Server stand-in (stubs/SqlServer) on a free loopback port with a fresh data
 ' folder, creates the suite's databases with Database/create-databases, and stops it when the tests end.
+Imports System.Data
 Imports System.Data.SqlClient
 Imports System.Diagnostics
 Imports System.IO
@@ -52,6 +53,18 @@ Public NotInheritable Class StandIn
                 Return objCommand.ExecuteScalar()
             End Using
         End Using
+    End Function
+
+    ''' <summary>The rows of one query (parameters @p0, @p1, ...).</summary>
+    Public Shared Function Rows(ByVal strConnection As String, ByVal strSQL As String, ByVal ParamArray objValues() As Object) As DataRowCollection
+        Dim objTable As New DataTable
+        Using objAdapter As New SqlDataAdapter(strSQL, strConnection)
+            For intValue As Integer = 0 To objValues.Length - 1
+                objAdapter.SelectCommand.Parameters.AddWithValue("@p" & intValue, objValues(intValue))
+            Next
+            objAdapter.Fill(objTable)
+        End Using
+        Return objTable.Rows
     End Function
 
     Private Shared Sub Start()

@@ -1,4 +1,3 @@
-Imports System.Data.SqlClient
 Imports System.IO
 Imports System.Net.Mail
 Imports Xunit
@@ -31,14 +30,8 @@ Public Class MailInTests
 
     ''' <summary>The first row of a query on the helpdesk database, or Nothing.</summary>
     Private Shared Function Row(ByVal strSQL As String, ByVal ParamArray objValues() As Object) As DataRow
-        Dim objTable As New DataTable
-        Using objAdapter As New SqlDataAdapter(strSQL, MailInService.strConnect)
-            For intValue As Integer = 0 To objValues.Length - 1
-                objAdapter.SelectCommand.Parameters.AddWithValue("@p" & intValue, objValues(intValue))
-            Next
-            objAdapter.Fill(objTable)
-        End Using
-        Return If(objTable.Rows.Count = 0, Nothing, objTable.Rows(0))
+        Dim objRows As DataRowCollection = StandIn.Rows(MailInService.strConnect, strSQL, objValues)
+        Return If(objRows.Count = 0, Nothing, objRows(0))
     End Function
 
     ''' <summary>Waits (a minute at most) until the query finds a row, and gives it back.</summary>

@@ -254,12 +254,7 @@ Public Class MailOutFailureTests
 
     <Fact>
     Public Sub FailedDelivery_LeavesAMailDeliveryErrorEntry()
-        Dim objError As DataTable = Nothing
-        Using objAdapter As New SqlClient.SqlDataAdapter("SELECT Description, MailTo, Subject, Notes, SendMail FROM tbl_CallAudit WHERE CallID = 401 AND ActionID = 19", ServicePass.strConnect)
-            objError = New DataTable
-            objAdapter.Fill(objError)
-        End Using
-        Dim objRow As DataRow = Assert.Single(objError.Rows.Cast(Of DataRow)())
+        Dim objRow As DataRow = Assert.Single(StandIn.Rows(ServicePass.strConnect, "SELECT Description, MailTo, Subject, Notes, SendMail FROM tbl_CallAudit WHERE CallID = 401 AND ActionID = 19").Cast(Of DataRow)())
         Assert.Equal("Mail Delivery Error", objRow("Description"))
         Assert.Equal("jim@example.com", objRow("MailTo"))
         Assert.Equal("Undeliverable", objRow("Subject"))

@@ -1,4 +1,3 @@
-Imports System.Data.SqlClient
 Imports System.Linq
 Imports Xunit
 
@@ -58,14 +57,7 @@ Public Class SchedulerRun
 
     ''' <summary>The rows of a query on one database (BelroLor or VFCT).</summary>
     Public Function Rows(ByVal strDatabase As String, ByVal strSQL As String, ByVal ParamArray objValues() As Object) As DataRowCollection
-        Dim objTable As New DataTable
-        Using objAdapter As New SqlDataAdapter(strSQL, StandIn.ConnectionString(strDatabase))
-            For intValue As Integer = 0 To objValues.Length - 1
-                objAdapter.SelectCommand.Parameters.AddWithValue("@p" & intValue, objValues(intValue))
-            Next
-            objAdapter.Fill(objTable)
-        End Using
-        Return objTable.Rows
+        Return StandIn.Rows(StandIn.ConnectionString(strDatabase), strSQL, objValues)
     End Function
 
     ''' <summary>
