@@ -53,7 +53,7 @@ Public Class Search
 
                 If intParentTypeID = 1 Then
                     SetupSearchForOrganizations()
-                    strActionForm = "DisplayOrgsSelection.aspx?updateField=txtKeywords"
+                    strActionForm = "OrganizationList.aspx"
                 ElseIf intParentTypeID = 2 Then
                     SetupSearchForContacts()
                     strActionForm = "ContactList.aspx"
@@ -63,7 +63,7 @@ Public Class Search
                 End If
             Else
                 SetupSearchForOrganizations()
-                strActionForm = "DisplayOrgsSelection.aspx?updateField=txtKeywords"
+                strActionForm = "OrganizationList.aspx"
             End If
 
             ' These calls branch on intParentTypeID, so they must run after it has been set above.

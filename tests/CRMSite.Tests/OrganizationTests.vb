@@ -121,6 +121,24 @@ Public Class OrganizationTests
     End Sub
 
     <Fact>
+    Public Sub OrganizationList_KeywordAndCategorySearch_ListJustTheMatch()
+        Dim objBrowser As Browser = objSite.Browser("admin", "admin")
+        Dim strTag As String = Guid.NewGuid().ToString("N")
+        Dim strCategoryID As String = StandIn.RunSql(objSite.ConnectionString, "INSERT INTO tbl_VCRMOrganizationPrimaryCategory (PrimaryCategory) VALUES (@p0); SELECT SCOPE_IDENTITY()", "Pri" & strTag).ToString()
+        Dim strFoundID As String = AddOrganization(objBrowser, "Kestrel" & strTag, "hdnCategoryList", strCategoryID & ",0")
+        AddOrganization(objBrowser, "Brolga" & strTag)
+        Assert.Contains("action=""OrganizationList.aspx""", objBrowser.Get("Search.aspx?ParentTypeID=1").Html)
+
+        For Each strPairs As String() In {New String() {"hdnKeywords", "kestrel" & strTag}, New String() {"hdnCategory1", strCategoryID}}
+            Dim objSearch As New Dictionary(Of String, String) From {{"hdnKeywords", ""}, {"hdnUsing", "0"}, {"hdnSearchWithin", "0"},
+                {"hdnDateField", "0"}, {"hdnSDate", ""}, {"hdnEDate", ""}, {"hdnCategory1", ""}, {"hdnCategory2", ""}}
+            objSearch(strPairs(0)) = strPairs(1)
+            Dim objFound As MatchCollection = Regex.Matches(objBrowser.Post("OrganizationList.aspx", objSearch).Html, "<a href=""Organization.aspx\?OrganizationID=([^""]+)"">")
+            Assert.Equal({strFoundID}, objFound.Cast(Of Match)().Select(Function(objMatch) objMatch.Groups(1).Value))
+        Next
+    End Sub
+
+    <Fact>
     Public Sub FileProperties_Organization_ShowsNameAndCreator()
         Dim objBrowser As Browser = objSite.Browser("admin", "admin")
         Dim strName As String = "Properties " & Guid.NewGuid().ToString("N")
