@@ -1457,7 +1457,7 @@ Partial Public Class Contact
             Or mContentType = "image/x-png" Then
                 DeleteContactPhoto()
                 intNumBytes = userPostedFile.ContentLength
-                ReDim mFileByte(intNumBytes)
+                ReDim mFileByte(intNumBytes - 1)
                 strFileName = userPostedFile.FileName
                 intFileNameLength = Len(strFileName)
                 mIndex = InStrRev(strFileName, "\")

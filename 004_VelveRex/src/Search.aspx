@@ -3,6 +3,20 @@
 <head><title>Search</title>
 <script type="text/javascript">
 // The list page reads the search from a plain form (no view state, so that it loads as a first visit).
+// A picked primary category fills selCategory2 with its secondary ones (the site's wsCheckCategories service);
+// functions have none (the list is disabled), and "{All Categories}" leaves only itself.
+function CmdFillCategory2() {
+    var f = document.forms[0], objRequest = new XMLHttpRequest();
+    f.selCategory2.length = 1;
+    if (f.selCategory2.disabled || f.selCategory1.value == '') return;
+    objRequest.open('GET', 'wsCheckCategories.asmx/GetSecondaryCategories?intPrimaryCategoryID=' + f.selCategory1.value + '&intParentTypeID=<%# intParentTypeID %>');
+    objRequest.onload = function () {
+        var aryTables = objRequest.responseXML.getElementsByTagName('Table');
+        for (var i = 0; i < aryTables.length; i++)
+            f.selCategory2.add(new Option(aryTables[i].getElementsByTagName('SecondaryCategory')[0].textContent, aryTables[i].getElementsByTagName('SecondaryCategoryID')[0].textContent));
+    };
+    objRequest.send();
+}
 function CmdSearch() {
     var f = document.forms[0], s = document.forms['frmSearch'];
     s.hdnKeywords.value = f.txtKeywords.value;
@@ -23,7 +37,7 @@ function CmdSearch() {
 <tr><td>Keywords</td><td><input type="text" id="txtKeywords" runat="server" />
 <input type="radio" name="radUsing" value="0" checked="checked" /> Any word <input type="radio" name="radUsing" value="1" /> Exact phrase</td></tr>
 <tr><td>Search within</td><td><select id="selSearchWithin" runat="server"></select></td></tr>
-<tr><td>Category</td><td><select id="selCategory1" runat="server"></select> <select id="selCategory2" runat="server"></select></td></tr>
+<tr><td>Category</td><td><select id="selCategory1" runat="server" onchange="CmdFillCategory2();"></select> <select id="selCategory2" runat="server"></select></td></tr>
 <tr><td>Date</td><td><select id="selDateField" runat="server"></select> from <input type="text" id="txtSDate" runat="server" /> to <input type="text" id="txtEDate" runat="server" /></td></tr>
 <tr><td></td><td><input type="button" value="Search" onclick="CmdSearch();" /></td></tr>
 </table>

@@ -706,8 +706,12 @@ Public Class AddressDetails
         If _blnIsMailingAddress Then Clear_IsMailingAddress_Status()
         If blnUpdate Then
             If _guidAddressID.Equals(Guid.Empty) Then
-                strSQL = "Select AddressID From tbl_VCRMAddresses Where ParentID = '" & _guidParentID.ToString & "'  And ParentTypeID = " & _intParentTypeID & " And AddressNumber = " & _intAddressNumber
-                Dim objReader As SqlDataReader = DirectCast(dbTempDatabase.ExecuteReader(CommandType.Text, strSQL), SqlDataReader)
+                strSQL = "Select AddressID From tbl_VCRMAddresses Where ParentID = @ParentID And ParentTypeID = @ParentTypeID And AddressNumber = @AddressNumber"
+                Dim cmdFind As Common.DbCommand = dbTempDatabase.GetSqlStringCommand(strSQL)
+                dbTempDatabase.AddInParameter(cmdFind, "ParentID", SqlDbType.UniqueIdentifier, _guidParentID)
+                dbTempDatabase.AddInParameter(cmdFind, "ParentTypeID", SqlDbType.Int, _intParentTypeID)
+                dbTempDatabase.AddInParameter(cmdFind, "AddressNumber", SqlDbType.Int, _intAddressNumber)
+                Dim objReader As SqlDataReader = DirectCast(dbTempDatabase.ExecuteReader(cmdFind), SqlDataReader)
                 If objReader.Read() Then _guidAddressID = CType(objReader("AddressID"), Guid)
                 objReader.Close()
             End If

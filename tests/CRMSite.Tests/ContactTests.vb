@@ -39,6 +39,19 @@ Public Class ContactTests
     End Sub
 
     <Fact>
+    Public Sub Contact_SecondaryCategoryFilledFromTheService_ShownOnClassifications()
+        Dim objBrowser As Browser = objSite.Browser("admin", "admin")
+        Dim objPage As WebPage = objBrowser.Get("Contact.aspx")
+        ' As the page's script does when primary category 1 (Customer) is picked: the service's answer fills selCategory2.
+        Dim objRequest As Match = Regex.Match(objPage.Html, "open\('GET', '([^']+)' \+ f\.selCategory1\.value \+ '([^']+)'\)")
+        Dim objAnswer As XDocument = XDocument.Parse(New WebClient().DownloadString(objSite.Url & objRequest.Groups(1).Value & "1" & objRequest.Groups(2).Value))
+        Dim strSecondaryID As String = objAnswer.Descendants("Table").Single(Function(t) t.Element("SecondaryCategory").Value = "Former").Element("SecondaryCategoryID").Value
+
+        objPage = objBrowser.PostBack(objPage, "txtFirstName", "Ivy", "txtLastName", strTag, "selCategory1", "1", "selCategory2", strSecondaryID, "hdnCategoryList", "1," & strSecondaryID)
+        Assert.EndsWith("Sub-Category 1 Customer Former", Regex.Replace(objBrowser.Get("Classifications.aspx?ContactID=" & objPage.Fields()("hdnContactID")).Text("dgClassifications"), "\s+", " "))
+    End Sub
+
+    <Fact>
     Public Sub Contact_EditAndClose_SavesAndReleasesLockThatMadeItReadOnlyForOthers()
         Dim objBrowser As Browser = objSite.Browser("admin", "admin")
         Dim strContactID As String = AddContact(objBrowser, "txtFirstName", "Bo", "txtLastName", strTag, "txtBCity", "Leichhardt")
@@ -150,6 +163,7 @@ Public Class ContactTests
         objBrowser.PostFile(objBrowser.Get("Contact.aspx?ContactID=" & strContactID), "filPhoto", "C:\photos\hal.png", "image/png", bytPhoto)
 
         Assert.Equal("hal.png", CStr(StandIn.RunSql(objSite.ConnectionString, "SELECT ImageFileName1 FROM tbl_VCRMContactPhoto WHERE ContactID = @p0", strContactID)))
+        Assert.Equal(bytPhoto, New WebClient().DownloadData(objSite.Url & "GetContactPhoto.aspx?ContactID=" & strContactID))
         Assert.Contains("src=""GetContactPhoto.aspx?ContactID=" & strContactID & "&iWidth=170""", objBrowser.Get("contactsummary.aspx?ContactID=" & strContactID).Html)
         Dim bytShrunk As Byte() = New WebClient().DownloadData(objSite.Url & "GetContactPhoto.aspx?ContactID=" & strContactID & "&iWidth=50")
         ' a PNG's header gives its width and height (big-endian) at bytes 16 and 20

@@ -229,12 +229,16 @@ Public Class FunctionCorrespondenceTests
     End Sub
 
     <Fact>
-    Public Sub DocumentList_ListsAContractDocumentAndDeletesIt()
+    Public Sub DocumentList_ListsAContractDocumentViewsAndDeletesIt()
         Dim strRecordID As String = New Random().Next(13000, 999999).ToString()
-        StandIn.RunSql(objSite.ConnectionString, "INSERT INTO tbl_VCRMAttachments (RecordID, SeqNum, FileName, FileSize, CreatedBy, DateEntered) VALUES (@p0, 1, @p1, 2048, 1, GETDATE())", strRecordID, "Signed " & strTag & ".pdf")
+        Dim bytFile As Byte() = Enumerable.Range(0, 2048).Select(Function(i) CByte(i Mod 251)).ToArray()
+        StandIn.RunSql(objSite.ConnectionString, "INSERT INTO tbl_VCRMAttachments (RecordID, SeqNum, FileName, FileSize, FileObject, CreatedBy, DateEntered) VALUES (@p0, 1, @p1, 2048, @p2, 1, GETDATE())", strRecordID, "Signed " & strTag & ".pdf", bytFile)
         Dim objBrowser As Browser = objSite.Browser("admin", "admin")
         Dim objPage As WebPage = objBrowser.Get("DocumentList.aspx?RecordID=" & strRecordID)
         Assert.Matches(">Signed " & strTag & ".pdf</a></td><td>2048</td><td>System Administrator</td>", objPage.Html)
+        Dim strLink As String = WebUtility.HtmlDecode(Regex.Match(objPage.Html, "href=""(DocumentView\.aspx[^""]+)""").Groups(1).Value)
+        Assert.Equal(bytFile, New WebClient().DownloadData(objSite.Url & strLink))
+        Assert.Contains("The document was not found.", objBrowser.Get(strLink.Replace("SeqNum=1", "SeqNum=2")).Html)
         Assert.DoesNotContain("Signed " & strTag, objBrowser.PostBack(objPage, "hdnSeqNum", "1").Html)
     End Sub
 
