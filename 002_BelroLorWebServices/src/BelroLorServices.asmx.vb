@@ -354,6 +354,7 @@ Public Class SystemService
                 oCallDetails.ContactID = intContactID
                 oCallDetails.CompanyIDGUID = strCompanyIDGUID
                 oCallDetails.ContactIDGUID = strContactIDGUID
+                oCallDetails.CompanyName = strCompanyName
                 oCallDetails.FirstName = strFirstName
                 oCallDetails.LastName = strLastName
                 oCallDetails.Email = strEmail
@@ -368,6 +369,7 @@ Public Class SystemService
                 oCallDetails.ReqContactID = intReqContactID
                 oCallDetails.ReqCompanyIDGUID = strReqCompanyIDGUID
                 oCallDetails.ReqContactIDGUID = strReqContactIDGUID
+                oCallDetails.ReqCompanyName = strReqCompanyName
                 oCallDetails.ReqFirstName = strReqFirstName
                 oCallDetails.ReqLastName = strReqLastName
                 oCallDetails.ReqEmail = strReqEmail

@@ -846,19 +846,28 @@ Public Class ReplicationService
 
                 'define values for UpdateCommand
                 Dim UpdateCommand As System.Data.Common.DbCommand
-                UpdateCommand = Nothing
+                UpdateCommand = objDatabase.GetSqlStringCommand(String.Empty)
 
                 'Define Update Parameter Field and Value Names
                 strSQLFields = "(CallID, ActionCount, SeqNum, Filename, FileSize, FileObject, UpdateGUID, SiteID, SysReplication)"
                 strSQLValues = "(@CallID, @ActionCount, @SeqNum, @Filename, @FileSize, @FileObject, @UpdateGUID, @SiteID, @SysReplication)"
 
                 UpdateCommand.CommandText = "Insert Into tbl_CallAuditAttach " & strSQLFields & " Values " & strSQLValues
+                objDatabase.AddInParameter(UpdateCommand, "@CallID", DbType.Int32, "CallID", DataRowVersion.Current)
+                objDatabase.AddInParameter(UpdateCommand, "@ActionCount", DbType.Int32, "ActionCount", DataRowVersion.Current)
+                objDatabase.AddInParameter(UpdateCommand, "@SeqNum", DbType.Int32, "SeqNum", DataRowVersion.Current)
+                objDatabase.AddInParameter(UpdateCommand, "@Filename", DbType.String, "Filename", DataRowVersion.Current)
+                objDatabase.AddInParameter(UpdateCommand, "@FileSize", DbType.Int32, "FileSize", DataRowVersion.Current)
+                objDatabase.AddInParameter(UpdateCommand, "@FileObject", DbType.Binary, "FileObject", DataRowVersion.Current)
+                objDatabase.AddInParameter(UpdateCommand, "@UpdateGUID", DbType.String, "UpdateGUID", DataRowVersion.Current)
+                objDatabase.AddInParameter(UpdateCommand, "@SiteID", DbType.Int32, "SiteID", DataRowVersion.Current)
+                objDatabase.AddInParameter(UpdateCommand, "@SysReplication", DbType.Int32, "SysReplication", DataRowVersion.Current)
 
                 'initialize intRowsAffected
                 intRowsAffected = 0
 
                 'execute UpdateDataSet Method
-                intRowsAffected = objDatabase.UpdateDataSet(dsDestinationDBTableDataSet, "tbl_CallAuditAttach", UpdateCommand, Nothing, Nothing, Microsoft.Practices.EnterpriseLibrary.Data.UpdateBehavior.Standard)
+                intRowsAffected = objDatabase.UpdateDataSet(dsDestinationDBTableDataSet, DestinationDTAL.TableName, UpdateCommand, Nothing, Nothing, Microsoft.Practices.EnterpriseLibrary.Data.UpdateBehavior.Standard)
 
                 'release objDatabase
                 objDatabase = Nothing
@@ -942,6 +951,18 @@ Public Class ReplicationService
                     DestinationDT.Rows.Add(DR)
 
                 Next
+
+                'write the copied rows to the table, each value a parameter bound to its column
+                Dim InsertCommand As System.Data.Common.DbCommand = objDatabase.GetSqlStringCommand(String.Empty)
+                Dim strSQLFields As String = ""
+                Dim strSQLValues As String = ""
+                For int2 = 0 To DestinationDT.Columns.Count - 1
+                    strSQLFields = strSQLFields & ", [" & DestinationDT.Columns(int2).ColumnName & "]"
+                    strSQLValues = strSQLValues & ", @p" & int2.ToString
+                    InsertCommand.Parameters.Add(New SqlClient.SqlParameter With {.ParameterName = "@p" & int2.ToString, .SourceColumn = DestinationDT.Columns(int2).ColumnName})
+                Next
+                InsertCommand.CommandText = "INSERT INTO " & strTableName & " (" & strSQLFields.Substring(2) & ") VALUES (" & strSQLValues.Substring(2) & ")"
+                intRowsAffected = objDatabase.UpdateDataSet(dsDestinationDBTableDataSet, DestinationDT.TableName, InsertCommand, Nothing, Nothing, Microsoft.Practices.EnterpriseLibrary.Data.UpdateBehavior.Standard)
 
             Catch ex As Exception
                 intRowsAffected = -99

@@ -159,9 +159,12 @@ Namespace Microsoft.Practices.EnterpriseLibrary.Data
         End Function
 
         Public Function UpdateDataSet(ByVal dataSet As DataSet, ByVal tableName As String, ByVal insertCommand As DbCommand, ByVal updateCommand As DbCommand, ByVal deleteCommand As DbCommand, ByVal updateBehavior As UpdateBehavior) As Integer
-            Using objConnection As New SqlConnection(strConnectionString)
-                objConnection.Open()
-                Dim objTransaction As SqlTransaction = If(updateBehavior = UpdateBehavior.Transactional, objConnection.BeginTransaction(), Nothing)
+            ' The ambient transaction's connection when there is one, as for the other calls.
+            Dim objOpen As New SqlCommand()
+            Dim blnOwnConnection As Boolean = OpenConnection(objOpen)
+            Dim objConnection As SqlConnection = objOpen.Connection
+            Try
+                Dim objTransaction As SqlTransaction = If(updateBehavior = UpdateBehavior.Transactional AndAlso blnOwnConnection, objConnection.BeginTransaction(), Nothing)
                 Using objAdapter As New SqlDataAdapter()
                     objAdapter.ContinueUpdateOnError = (updateBehavior = UpdateBehavior.Continue)
                     For Each objCommand As DbCommand In {insertCommand, updateCommand, deleteCommand}
@@ -182,7 +185,9 @@ Namespace Microsoft.Practices.EnterpriseLibrary.Data
                         Throw
                     End Try
                 End Using
-            End Using
+            Finally
+                If blnOwnConnection Then objConnection.Close()
+            End Try
         End Function
     End Class
 

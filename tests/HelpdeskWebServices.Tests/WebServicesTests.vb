@@ -27,11 +27,11 @@ Public Class WebServicesTests
         Return StandIn.RunSql(strConnect, strSQL, objValues)
     End Function
 
-    ''' <summary>Posts a SOAP 1.1 request (parameter name, value, ...) and gives back the operation's Result element.</summary>
+    ''' <summary>Posts a SOAP 1.1 request (parameter name, value, ...; an obj... parameter's value is XML) and gives back the operation's Result element.</summary>
     Private Shared Function Soap(ByVal strPage As String, ByVal strOperation As String, ByVal ParamArray strPairs() As String) As XmlElement
         Dim strBody As New StringBuilder
         For intPair As Integer = 0 To strPairs.Length - 2 Step 2
-            strBody.Append("<" & strPairs(intPair) & ">" & SecurityElement.Escape(strPairs(intPair + 1)) & "</" & strPairs(intPair) & ">")
+            strBody.Append("<" & strPairs(intPair) & ">" & If(strPairs(intPair).StartsWith("obj"), strPairs(intPair + 1), SecurityElement.Escape(strPairs(intPair + 1))) & "</" & strPairs(intPair) & ">")
         Next
         Using objClient As New WebClient
             objClient.Headers("Content-Type") = "text/xml; charset=utf-8"
@@ -42,6 +42,28 @@ Public Class WebServicesTests
                 strBody.ToString() & "</" & strOperation & "></soap:Body></soap:Envelope>"))
             Return CType(objReply.GetElementsByTagName(strOperation & "Result", strNamespace)(0), XmlElement)
         End Using
+    End Function
+
+    ''' <summary>A data set of one table (columns typed by the first row's values) as a SOAP client sends it: its schema and diffgram.</summary>
+    Private Shared Function DataSetXml(ByVal strColumns As String, ByVal ParamArray objRows As Object()()) As String
+        Dim objDataSet As New DataSet
+        Dim objTable As DataTable = objDataSet.Tables.Add("Table")
+        For intColumn As Integer = 0 To objRows(0).Length - 1
+            objTable.Columns.Add(strColumns.Split(","c)(intColumn), objRows(0)(intColumn).GetType)
+        Next
+        For Each objRow As Object() In objRows
+            objTable.Rows.Add(objRow)
+        Next
+        ' Written inside an element of the services' namespace, so that the data set's own elements say they are in none.
+        Dim strXml As New StringBuilder
+        Using objWriter As XmlWriter = XmlWriter.Create(strXml)
+            objWriter.WriteStartElement("DataSet", strNamespace)
+            objDataSet.WriteXmlSchema(objWriter)
+            objDataSet.WriteXml(objWriter, XmlWriteMode.DiffGram)
+        End Using
+        Dim objXml As New XmlDocument
+        objXml.LoadXml(strXml.ToString)
+        Return objXml.DocumentElement.InnerXml
     End Function
 
     Private Shared Function LogNewCall(ByVal intCallStatusID As Integer) As Integer
@@ -76,6 +98,15 @@ Public Class WebServicesTests
         Dim intCalls As Integer = CInt(RunSql("SELECT COUNT(*) FROM tbl_Calls"))
         Assert.Equal(-105, LogNewCall(9))
         Assert.Equal(intCalls, CInt(RunSql("SELECT COUNT(*) FROM tbl_Calls")))
+    End Sub
+
+    <Fact>
+    Public Sub LogNewCall_StoresTheCompanyNames()
+        Dim intCallID As Integer = CInt(Soap(strSystem, "LogNewCall", "intCallID", "-1", "intSiteID", "1", "intHDUserID", "1", "intResUserID", "1", "intCallType", "1", "intReceivedBy", "1",
+            "intCallStatusID", "1", "intSolutionTypeID", "1", "intPriorityID", "2", "strCompanyName", "Acme Widgets", "strReqCompanyName", "Globex Ltd").InnerText)
+
+        Assert.Equal("Globex Ltd", RunSql("SELECT ReqCompanyName FROM tbl_Calls WHERE CallID = @p0 AND CompanyName = 'Acme Widgets'", intCallID))
+        Assert.Contains("Company: Acme Widgets", CStr(RunSql("SELECT Description FROM tbl_CallAudit WHERE CallID = @p0 AND ActionID = 20", intCallID)))
     End Sub
 
     <Fact>
@@ -164,5 +195,32 @@ Public Class WebServicesTests
 
         Assert.Equal("hello.txt", objTable("FileName").InnerText)
         Assert.Equal(bytFile, Convert.FromBase64String(objTable("FileObject").InnerText))
+    End Sub
+
+    <Fact>
+    Public Sub ReplicationService_Set_AuditLogAttachmentAndBLOB_ReplacesTheRowWithTheFileThatGet_AttachmentGivesBack()
+        Dim bytFile As Byte() = Encoding.UTF8.GetBytes("Minutes of the meeting")
+        RunSql("INSERT INTO tbl_CallAuditAttach (CallID, ActionCount, SeqNum, Filename, SiteID) VALUES (82000, 82001, 1, 'old.txt', 1)")
+
+        Assert.Equal("-1", Soap(strReplication, "Set_AuditLogAttachmentAndBLOB", "objSourceDBTableDataSet", DataSetXml("CallID,ActionCount,SeqNum,FileName,FileSize,FileObject,UpdateGUID,SiteID,SysReplication",
+            {82000, 82001, 1, "minutes.txt", bytFile.Length, bytFile, Guid.NewGuid.ToString, 1, 0})).InnerText)
+
+        Dim objTable As XmlNode = Soap(strReplication, "Get_Attachment", "intActionCount", "82001", "intSeqNum", "1").SelectSingleNode("//Table")
+        Assert.Equal("minutes.txt", objTable("FileName").InnerText)
+        Assert.Equal(bytFile, Convert.FromBase64String(objTable("FileObject").InnerText))
+        Assert.Equal(1, CInt(RunSql("SELECT COUNT(*) FROM tbl_CallAuditAttach WHERE ActionCount = 82001")))
+    End Sub
+
+    <Fact>
+    Public Sub ReplicationService_Manage_DBRecords_ReplacesTheTablesRowsOrAppendsToThem()
+        RunSql("INSERT INTO tbl_QueueWatchers (QueueID, Email) VALUES (9, 'old@localhost')")
+
+        Assert.Equal("2", Soap(strReplication, "Manage_DBRecords", "strTableName", "tbl_QueueWatchers", "intAppend", "0",
+            "objSourceDBTableDataSet", DataSetXml("QueueID,Email", {1, "ops@localhost"}, {2, "desk@localhost"})).InnerText)
+        Assert.Equal("1", Soap(strReplication, "Manage_DBRecords", "strTableName", "tbl_QueueWatchers", "intAppend", "1",
+            "objSourceDBTableDataSet", DataSetXml("QueueID,Email", {3, "night@localhost"})).InnerText)
+
+        Assert.Equal(3, CInt(RunSql("SELECT COUNT(*) FROM tbl_QueueWatchers")))
+        Assert.Equal(3, CInt(RunSql("SELECT COUNT(*) FROM tbl_QueueWatchers WHERE Email IN ('ops@localhost', 'desk@localhost', 'night@localhost')")))
     End Sub
 End Class
