@@ -971,7 +971,7 @@ Partial Class Console
         Me.lblCRMEmailToSend.Font = New System.Drawing.Font("Microsoft Sans Serif", 8.25!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(136, Byte))
         Me.lblCRMEmailToSend.Location = New System.Drawing.Point(136, 319)
         Me.lblCRMEmailToSend.Name = "lblCRMEmailToSend"
-        Me.lblCRMEmailToSend.Size = New System.Drawing.Size(128, 13)
+        Me.lblCRMEmailToSend.Size = New System.Drawing.Size(128, 16)
         Me.lblCRMEmailToSend.TabIndex = 48
         '
         'Label9
@@ -1092,7 +1092,7 @@ Partial Class Console
         '
         Me.btnUpdateKey.Location = New System.Drawing.Point(496, 43)
         Me.btnUpdateKey.Name = "btnUpdateKey"
-        Me.btnUpdateKey.Size = New System.Drawing.Size(75, 21)
+        Me.btnUpdateKey.Size = New System.Drawing.Size(75, 23)
         Me.btnUpdateKey.TabIndex = 32
         Me.btnUpdateKey.Text = "Apply Key"
         '
@@ -1130,7 +1130,7 @@ Partial Class Console
         Me.lblEmailToSend.Font = New System.Drawing.Font("Microsoft Sans Serif", 8.25!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(136, Byte))
         Me.lblEmailToSend.Location = New System.Drawing.Point(136, 181)
         Me.lblEmailToSend.Name = "lblEmailToSend"
-        Me.lblEmailToSend.Size = New System.Drawing.Size(128, 13)
+        Me.lblEmailToSend.Size = New System.Drawing.Size(128, 16)
         Me.lblEmailToSend.TabIndex = 26
         '
         'Label22
