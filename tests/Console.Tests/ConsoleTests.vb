@@ -1,5 +1,7 @@
+Imports System.Diagnostics
 Imports System.IO
 Imports System.Reflection
+Imports System.Threading
 Imports belroLor_SMC
 Imports Xunit
 
@@ -107,6 +109,35 @@ Public Class ConsoleTests
                    Assert.Equal(datRun.ToString(), Find(Of Label)("lblScheduler").Text)
                    Assert.Equal("Never", Find(Of Label)("lblMailIn").Text)
                End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub StartAndStop_RunAServiceThroughScriptsService_AndFlipItsButtons()
+        ' The service manager's stand-in runs scripts/service, which starts the stand-ins it needs on ports of its own.
+        Dim strRun As String = Path.Combine(ui.BasePath, "run")
+        For Each strName As String In {"SQL_PORT", "SMTP_PORT", "POP3_PORT"}
+            Environment.SetEnvironmentVariable(strName, CStr(StandIn.FreePort()))
+        Next
+        Environment.SetEnvironmentVariable("ENTERPRISE_RUN", strRun)
+        Environment.SetEnvironmentVariable("ENTERPRISE_ROOT", StandIn.RepoRoot())
+        Connect("lblConfig", strServer, "BelroLor")
+        ShowTab("TabSystem")
+        Try
+            ui.Run(Sub() Find(Of Button)("btnSchedulerStart").PerformClick())
+            Dim strPid As String = File.ReadAllText(Path.Combine(strRun, "scheduler.pid")).Trim()
+            Assert.True(Directory.Exists("/proc/" & strPid))
+            ui.Run(Sub()
+                       Assert.False(Find(Of Button)("btnSchedulerStart").Enabled)
+                       Assert.True(Find(Of Button)("btnSchedulerStop").Enabled)
+                       Find(Of Button)("btnSchedulerStop").PerformClick()
+                       Assert.True(Find(Of Button)("btnSchedulerStart").Enabled)
+                       Assert.False(Find(Of Button)("btnSchedulerStop").Enabled)
+                   End Sub)
+            Assert.True(SpinWait.SpinUntil(Function() Not Directory.Exists("/proc/" & strPid), 10000))
+        Finally
+            Process.Start(New ProcessStartInfo(Path.Combine(StandIn.RepoRoot(), "scripts/service"), "stop scheduler") With {.UseShellExecute = False}).WaitForExit()
+            Process.Start(New ProcessStartInfo(Path.Combine(StandIn.RepoRoot(), "scripts/standins"), "stop") With {.UseShellExecute = False}).WaitForExit()
+        End Try
     End Sub
 
     <Fact>
