@@ -517,7 +517,7 @@ Partial Public Class Service1
 
                     If Not intApplyDefaultQueue = 1 And blnRedirectCall = False Then
                         If intPOP3QueueID <> 0 Then
-                            If intPOP3QDSIndexValue > 0 Then
+                            If intPOP3QDSIndexValue >= 0 Then
                                 intQDSIndexValue = intPOP3QDSIndexValue
                                 Logging.WriteToLogFile(strDebugLogFileName, Now() & ">> Multi POP3 Enabled. New Calls Will Be Mapped To The Default Queue Of The POP3 Mailbox.")
                             End If

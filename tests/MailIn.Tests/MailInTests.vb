@@ -176,8 +176,9 @@ Public Class MailInTests
     Public Sub SecondMailboxOfTblPOP3_LogsItsMailInTheMailboxQueue()
         Dim strSubject As String = Send("buyer@example.com", "orders@localhost", "Order 5521 arrived damaged", "Two items broken.")
 
+        ' Queue 1, the first of the queues, and not the default queue 3.
         Dim objCall As DataRow = AwaitRow("SELECT * FROM tbl_Calls WHERE Subject = @p0", strSubject)
-        Assert.Equal(New Object() {2, "buyer@example.com"}, Values(objCall, "QueueID", "Email"))
+        Assert.Equal(New Object() {1, "buyer@example.com"}, Values(objCall, "QueueID", "Email"))
         Assert.Empty(oService.Mail.Messages("orders@localhost"))
     End Sub
 
@@ -232,7 +233,7 @@ Public NotInheritable Class MailInService
 
     Public Sub New()
         For Each strSetting As String In {"servicerefresh=5", "maxlogfilesize=2", "multipop3=True", "applydefaultqueue=False", "updateduedateonemailupdate=True",
-                                          "applycustomroutingrules=True", "redirecttag=[Redirect]", "redirectqueue=4", "pop3port=" & Mail.Pop3Port, "tempfolder=" & Service.Folder & "/"}
+                                          "applycustomroutingrules=True", "defaultqueue=3", "redirecttag=[Redirect]", "redirectqueue=4", "pop3port=" & Mail.Pop3Port, "tempfolder=" & Service.Folder & "/"}
             Setting(strSetting.Split("="c)(0), strSetting.Substring(strSetting.IndexOf("="c) + 1))
         Next
         RunSql("INSERT INTO tbl_Queues (QueueName, PrimaryAddress, PriorityStart, DefaultGroupID, DefaultUserID, QueueStatus, OpenConfirmationOnAutoLog, StartHour, StartMin, EndHour, EndMin) " &
@@ -242,7 +243,7 @@ Public NotInheritable Class MailInService
         RunSql("INSERT INTO tbl_QueueDueDates (QueueID, PriorityID, NumMins, AbsoluteMins) VALUES (2, 2, 120, 1)")
         RunSql("INSERT INTO tbl_OpenConfirmation (QueueID, Subject, Message) VALUES (2, 'Received', 'We have your mail about [SUBJECT].')")
         RunSql("INSERT INTO tbl_POP3 (POP3Server, POP3Profile, POP3Password, POP3Port, POP3SSL, POP3QueueID, Status) VALUES ('127.0.0.1', 'helpdesk@localhost', 'x', @p0, 0, NULL, 1)", Mail.Pop3Port)
-        RunSql("INSERT INTO tbl_POP3 (POP3Server, POP3Profile, POP3Password, POP3Port, POP3SSL, POP3QueueID, Status) VALUES ('127.0.0.1', 'orders@localhost', 'x', @p0, 0, 2, 1)", Mail.Pop3Port)
+        RunSql("INSERT INTO tbl_POP3 (POP3Server, POP3Profile, POP3Password, POP3Port, POP3SSL, POP3QueueID, Status) VALUES ('127.0.0.1', 'orders@localhost', 'x', @p0, 0, 1, 1)", Mail.Pop3Port)
         RunSql("INSERT INTO tbl_RoutingRules (RuleName, QueueID, Key1, CallTypeID, PriorityID, OpenConfirmation, Status, RuleOrder) VALUES ('Outages', 3, 3, 2, 1, 0, 1, 1)")
         RunSql("INSERT INTO tbl_RoutingRuleTypeData (RuleID, RuleTypeID, RuleData) VALUES (1, 3, 'outage, down')")
 
