@@ -266,7 +266,7 @@ Friend Class EngineSession
                     If blnCount AndAlso Not m_blnNoCount Then r.Items.Add(New SqlResultItem With {.RowCount = CInt(m_lngRowCount)})
                     Return Nothing
                 End If
-                Dim oItem As SqlResultItem = ReadResult(oRdr)
+                Dim oItem As SqlResultItem = ReadResult(oRdr, x)
                 m_lngRowCount = oItem.Rows.Count
                 If r IsNot Nothing Then
                     If Not m_blnNoCount Then oItem.RowCount = oItem.Rows.Count
@@ -299,7 +299,7 @@ Friend Class EngineSession
         Next
     End Sub
 
-    Private Function ReadResult(oRdr As SqliteDataReader) As SqlResultItem
+    Private Function ReadResult(oRdr As SqliteDataReader, x As Xlat) As SqlResultItem
         Dim intCount As Integer = oRdr.FieldCount
         Dim arrDecl(intCount - 1) As String
         Dim oSchema As DataTable = Nothing
@@ -327,7 +327,10 @@ Friend Class EngineSession
             Dim strName As String = System.Text.RegularExpressions.Regex.Replace(oRdr.GetName(i), ":\d+$", "")
             If strName.IndexOfAny("(@'".ToCharArray()) >= 0 OrElse (strName.Length > 0 AndAlso (Char.IsDigit(strName(0)) OrElse strName(0) = "-"c)) Then strName = ""
             Dim strDecl As String = arrDecl(i)
-            If strDecl Is Nothing OrElse Array.IndexOf(New String() {"", "TEXT", "INT", "NUM", "REAL"}, strDecl) >= 0 Then
+            Dim strCast As String = Nothing
+            If x.CastTypes.TryGetValue(oRdr.GetName(i), strCast) Then
+                oItem.Columns.Add(ColumnFor(strName, strCast))   ' a CAST or CONVERT gives the type it names
+            ElseIf strDecl Is Nothing OrElse Array.IndexOf(New String() {"", "TEXT", "INT", "NUM", "REAL"}, strDecl) >= 0 Then
                 ' an expression, or a column SQLite no longer traces (outer-joined in a subquery): a column of that
                 ' name elsewhere in the database gives the type when its values fit
                 Dim oInferred As SqlColumn = InferColumn(strName, oItem.Rows, i)

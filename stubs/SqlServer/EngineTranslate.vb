@@ -5,6 +5,8 @@ Friend Class Xlat
     ''' <summary>Variables the SQL refers to ("@name", "@@identity"), lower case.</summary>
     Public Vars As New HashSet(Of String)
     Public NeedsCatalog As Boolean
+    ''' <summary>The type each CAST or CONVERT names, by the column it gives: its text, or the alias it is given.</summary>
+    Public CastTypes As New Dictionary(Of String, String)(StringComparer.OrdinalIgnoreCase)
 
     Private Shared ReadOnly s_setKeywords As New HashSet(Of String)(StringComparer.OrdinalIgnoreCase) From {
         "SELECT", "FROM", "WHERE", "AND", "OR", "NOT", "IN", "IS", "LIKE", "BETWEEN", "EXISTS", "AS", "ON", "JOIN",
@@ -216,6 +218,7 @@ Friend Class Xlat
                     ElseIf strU = "CURRENT_TIMESTAMP" Then
                         Add("tsql_getdate()", "a"c) : i += 1
                     ElseIf t.Kind = TK.Word AndAlso s_setKeywords.Contains(t.Text) Then
+                        If strU = "AS" AndAlso nNext IsNot Nothing AndAlso nNext.T IsNot Nothing AndAlso lstItems.Count > 0 AndAlso CastTypes.ContainsKey(lstItems.Last().Text) Then CastTypes(nNext.T.Text) = CastTypes(lstItems.Last().Text)
                         Add(strU, "k"c) : i += 1
                     Else
                         Dim lstQuoted As New List(Of Boolean)
@@ -279,6 +282,13 @@ Friend Class Xlat
         lstRun.Clear()
     End Sub
 
+    ''' <summary>tsql_convert of the arguments to strType, the type kept for the column it gives.</summary>
+    Private Function Typed(strType As String, strArgs As String) As String
+        Dim strSql As String = "tsql_convert('" & strType & "'," & strArgs & ")"
+        CastTypes(strSql) = strType
+        Return strSql
+    End Function
+
     Private Function Func(strName As String, oGroup As Node) As String
         Dim lstArgs As List(Of List(Of Node)) = SplitCommas(oGroup.Kids)
         If oGroup.Kids.Count = 0 Then lstArgs.Clear()
@@ -296,10 +306,10 @@ Friend Class Xlat
             Case "SUBSTRING" : Return "substr(" & Rest(0) & ")"
             Case "LEFT" : Return "substr(" & A(0) & ",1," & A(1) & ")"
             Case "RIGHT" : Return "tsql_right(" & A(0) & "," & A(1) & ")"
-            Case "CONVERT" : Return "tsql_convert('" & TypeText(lstArgs(0)) & "'," & A(1) & "," & A(2) & ")"
+            Case "CONVERT" : Return Typed(TypeText(lstArgs(0)), A(1) & "," & A(2))
             Case "CAST"
                 Dim intAs As Integer = oGroup.Kids.FindLastIndex(Function(x) x.IsW("AS"))
-                Return "tsql_convert('" & TypeText(oGroup.Kids.Skip(intAs + 1).ToList()) & "'," & Expr(oGroup.Kids.Take(intAs).ToList()) & ",NULL)"
+                Return Typed(TypeText(oGroup.Kids.Skip(intAs + 1).ToList()), Expr(oGroup.Kids.Take(intAs).ToList()) & ",NULL")
             Case "NEWID" : Return "tsql_newid()"
             Case "SCOPE_IDENTITY", "IDENT_CURRENT" : Return VarRef("@@IDENTITY")
             Case "OBJECT_ID"

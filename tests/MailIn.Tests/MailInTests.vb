@@ -61,6 +61,7 @@ Public Class MailInTests
         Assert.Equal(New Object() {2, 2, 1, 2, 1}, Values(objCall, "QueueID", "PriorityID", "CallStatusID", "ReceivedBy", "CallType"))
         Assert.Equal(New Object() {"John", "Doe", "john.doe@example.com", "Example Pty Ltd", "555-0100", "jdoe"},
                      Values(objCall, "FirstName", "LastName", "Email", "CompanyName", "Phone", "Username"))
+        Assert.Equal(New Object() {oService.objContactID.ToString().ToUpper(), oService.objCompanyID.ToString().ToUpper()}, Values(objCall, "ContactIDGUID", "CompanyIDGUID"))
         Assert.Contains("Please resend invoice 77.", CStr(objCall("Description")))
         ' The queue's due date for priority 2: 120 minutes from the time the call is logged.
         Assert.InRange(CDate(objCall("DueDate")).Subtract(CDate(objCall("DateEntered"))).TotalMinutes, 119, 121)
@@ -222,6 +223,8 @@ Public NotInheritable Class MailInService
     Public Shared ReadOnly strConnect As String = StandIn.ConnectionString("BelroLor")
     Public ReadOnly Mail As New MailStandIn
     Public ReadOnly Service As New ServiceRun("007_WindowsService1/src/bin/Debug", "BelroLorMailIn.exe", strConnect)
+    Public ReadOnly objContactID As Guid = Guid.NewGuid()
+    Public ReadOnly objCompanyID As Guid = Guid.NewGuid()
 
     Public Shared Function RunSql(ByVal strSQL As String, ByVal ParamArray objValues() As Object) As Object
         Return StandIn.RunSql(strConnect, strSQL, objValues)
@@ -248,12 +251,11 @@ Public NotInheritable Class MailInService
         RunSql("INSERT INTO tbl_RoutingRuleTypeData (RuleID, RuleTypeID, RuleData) VALUES (1, 3, 'outage, down')")
 
         Dim strCRM As String = StandIn.ConnectionString("VelveRex")
-        Dim objContactID As Guid = Guid.NewGuid()
         StandIn.RunSql(strCRM, "INSERT INTO tbl_VCRMContact (ContactID, FirstName, LastName, Username, DateEntered, LastUpdated) VALUES (@p0, 'John', 'Doe', 'jdoe', @p1, @p1)", objContactID, Now)
         StandIn.RunSql(strCRM, "INSERT INTO tbl_VCRMAddresses (AddressID, ParentID, ParentTypeID, AddressNumber, EmailAddress1, Telephone1, DateEntered, LastUpdated) " &
                        "VALUES (@p0, @p1, 1, 1, 'john.doe@example.com', '555-0100', @p2, @p2)", Guid.NewGuid(), objContactID, Now)
         StandIn.RunSql(strCRM, "INSERT INTO tbl_VCRMContactOrganization (ContactID, OrganizationNumber, OrganizationID, Name1, IsPrimaryOrganization, DateEntered, LastUpdated) " &
-                       "VALUES (@p0, 1, @p1, 'Example Pty Ltd', 1, @p2, @p2)", objContactID, Guid.NewGuid(), Now)
+                       "VALUES (@p0, 1, @p1, 'Example Pty Ltd', 1, @p2, @p2)", objContactID, objCompanyID, Now)
 
         Service.AppSetting("ContactLookupDSN", strCRM)
         Service.Start()
