@@ -61,6 +61,12 @@ Public MustInherit Class ServicePass
         End Try
     End Sub
 
+    ''' <summary>Waits for the end of a pass after the one stamped now.</summary>
+    Public Sub NextPass()
+        Dim objStamp As Object = Sql("SELECT BelroLorMailOut FROM tbl_ServiceState WHERE RecID = 1")
+        objService.WaitFor(Function() Not objStamp.Equals(Sql("SELECT BelroLorMailOut FROM tbl_ServiceState WHERE RecID = 1")), 60, "the next pass")
+    End Sub
+
     Public Function Mails(ByVal strAddress As String) As MimeMessage()
         Return objMail.Messages(strAddress).Select(Function(s) MimeMessage.Load(New MemoryStream(Encoding.UTF8.GetBytes(s)))).ToArray()
     End Function
@@ -112,8 +118,9 @@ Public Class MailingPass
         Sql("UPDATE tbl_Queues SET ESubject = 'Level [EscalationLevel]: [SUBJECT]', EMessage = 'Call [CALLID] is due soon.', " &
             "AENSubject = 'Task [ACTIONTITLE] level [ESCALATIONLEVEL]', AENMessage = 'Task [ACTIONID] of call [CALLID] is late.' WHERE QueueID = @p0", intEscalated)
         Sql("INSERT INTO tbl_QueueEscalations (QueueID, EscalationLevel, AlertTime, Recipients) VALUES (@p0, 1, 60, 'escalate@example.com')", intEscalated)
-        NewCall(301, intEscalated, "Printer on fire", Now.AddMinutes(30), DBNull.Value)
-        Sql("INSERT INTO tbl_CallEscalations (CallID, Trigger1) VALUES (301, 0)")
+        ' Logged through the helpdesk library, as the suite logs its calls.
+        Dim oCall As New AlreRen.belroLor.Library.CallDetails With {.ConnectionString = strConnect, .CallID = 301, .QueueID = intEscalated, .CallStatusID = 1, .Problem = "Printer on fire", .DueDate = Now.AddMinutes(30)}
+        oCall.SetCallDetails()
         Sql("INSERT INTO tbl_Actions (CallActionID, CallID, ActionStatusID, ActionTitle) VALUES (31, 301, 2, 'Replace toner')")
         Sql("INSERT INTO tbl_ActionEscalations (CallActionID, Trigger1, Recipients1, TriggerStatus1) VALUES (31, @p0, 'taskescalate@example.com', 0)", Now.AddMinutes(-10))
         Run(objMail.SmtpPort)
@@ -202,6 +209,8 @@ Public Class MailOutTests
 
     <Fact>
     Public Sub Escalations_CallAndTaskAlertsAreMailedAndMarked()
+        ' Once, though the service passes again.
+        objPass.NextPass()
         Dim objCall As MimeMessage = Assert.Single(objPass.Mails("escalate@example.com"))
         Assert.Equal("Level 1: Printer on fire", objCall.Subject)
         Assert.StartsWith("Call 301 is due soon.", objCall.HtmlBody)
