@@ -27,7 +27,8 @@ Public Class SchedulerRun
         RunSql("INSERT INTO tbl_QueueDueDates (QueueID, PriorityID, NumMins, AbsoluteMins) VALUES (2, 2, 90, 1)")
         RunSql("INSERT INTO tbl_OpenConfirmation (QueueID, Subject, Message) VALUES (2, 'Logged: [SUBJECT]', 'We have logged it.')")
         Dim intDaily As Integer = NewTemplate("Daily check", 2)
-        RunSql("UPDATE tbl_CallTemplates SET PriorityID = 2, UserID = 2, Key1 = 1, Key2 = 2, Key3 = 1 WHERE TemplateID = @p0", intDaily)
+        ' The template was written long before: its call is still entered when it is logged.
+        RunSql("UPDATE tbl_CallTemplates SET PriorityID = 2, UserID = 2, Key1 = 1, Key2 = 2, Key3 = 1, DateEntered = @p1 WHERE TemplateID = @p0", intDaily, datBase.AddYears(-1))
         RunSql("INSERT INTO tbl_ActionTemplates (TemplateName, ActionTitle, ActionStatusID) VALUES ('Read', 'Read the log', 2)")
         RunSql("INSERT INTO tbl_ActionTemplates (TemplateName, ActionTitle, ActionStatusID) VALUES ('Report', 'Report back', 2)")
         RunSql("INSERT INTO tbl_RecordTemplatesActions (TemplateID, ActionTemplateID, InstanceID, RelativeToID, RelativeToValue) VALUES (@p0, 1, 1, 1, 3600)", intDaily)
@@ -117,6 +118,7 @@ Public Class SchedulerTests
         Dim intCallID As Integer = CInt(objCalls(0)("CallID"))
         Dim datEntered As Date = CDate(objCalls(0)("DateEntered"))
         Dim datDue As Date = CDate(objCalls(0)("DueDate"))
+        Assert.InRange(datEntered, objRun.datBase, Now)
         Assert.Equal({1, 2, 2, 2}, {CInt(objCalls(0)("CallStatusID")), CInt(objCalls(0)("QueueID")), CInt(objCalls(0)("PriorityID")), CInt(objCalls(0)("UserID"))})
         Assert.InRange((datDue - datEntered).TotalSeconds, 90 * 60 - 10, 90 * 60)
 
