@@ -61,6 +61,7 @@ Public Class MailInTests
         Assert.Equal(New Object() {2, 2, 1, 2, 1}, Values(objCall, "QueueID", "PriorityID", "CallStatusID", "ReceivedBy", "CallType"))
         Assert.Equal(New Object() {"John", "Doe", "john.doe@example.com", "Example Pty Ltd", "555-0100", "jdoe"},
                      Values(objCall, "FirstName", "LastName", "Email", "CompanyName", "Phone", "Username"))
+        Assert.Equal(New Object() {oService.objContactID.ToString().ToUpper(), oService.objCompanyID.ToString().ToUpper()}, Values(objCall, "ContactIDGUID", "CompanyIDGUID"))
         Assert.Contains("Please resend invoice 77.", CStr(objCall("Description")))
         ' The queue's due date for priority 2: 120 minutes from the time the call is logged.
         Assert.InRange(CDate(objCall("DueDate")).Subtract(CDate(objCall("DateEntered"))).TotalMinutes, 119, 121)
@@ -176,8 +177,9 @@ Public Class MailInTests
     Public Sub SecondMailboxOfTblPOP3_LogsItsMailInTheMailboxQueue()
         Dim strSubject As String = Send("buyer@example.com", "orders@localhost", "Order 5521 arrived damaged", "Two items broken.")
 
+        ' Queue 1, the first of the queues, and not the default queue 3.
         Dim objCall As DataRow = AwaitRow("SELECT * FROM tbl_Calls WHERE Subject = @p0", strSubject)
-        Assert.Equal(New Object() {2, "buyer@example.com"}, Values(objCall, "QueueID", "Email"))
+        Assert.Equal(New Object() {1, "buyer@example.com"}, Values(objCall, "QueueID", "Email"))
         Assert.Empty(oService.Mail.Messages("orders@localhost"))
     End Sub
 
@@ -221,6 +223,8 @@ Public NotInheritable Class MailInService
     Public Shared ReadOnly strConnect As String = StandIn.ConnectionString("BelroLor")
     Public ReadOnly Mail As New MailStandIn
     Public ReadOnly Service As New ServiceRun("007_WindowsService1/src/bin/Debug", "BelroLorMailIn.exe", strConnect)
+    Public ReadOnly objContactID As Guid = Guid.NewGuid()
+    Public ReadOnly objCompanyID As Guid = Guid.NewGuid()
 
     Public Shared Function RunSql(ByVal strSQL As String, ByVal ParamArray objValues() As Object) As Object
         Return StandIn.RunSql(strConnect, strSQL, objValues)
@@ -232,7 +236,7 @@ Public NotInheritable Class MailInService
 
     Public Sub New()
         For Each strSetting As String In {"servicerefresh=5", "maxlogfilesize=2", "multipop3=True", "applydefaultqueue=False", "updateduedateonemailupdate=True",
-                                          "applycustomroutingrules=True", "redirecttag=[Redirect]", "redirectqueue=4", "pop3port=" & Mail.Pop3Port, "tempfolder=" & Service.Folder & "/"}
+                                          "applycustomroutingrules=True", "defaultqueue=3", "redirecttag=[Redirect]", "redirectqueue=4", "pop3port=" & Mail.Pop3Port, "tempfolder=" & Service.Folder & "/"}
             Setting(strSetting.Split("="c)(0), strSetting.Substring(strSetting.IndexOf("="c) + 1))
         Next
         RunSql("INSERT INTO tbl_Queues (QueueName, PrimaryAddress, PriorityStart, DefaultGroupID, DefaultUserID, QueueStatus, OpenConfirmationOnAutoLog, StartHour, StartMin, EndHour, EndMin) " &
@@ -242,17 +246,16 @@ Public NotInheritable Class MailInService
         RunSql("INSERT INTO tbl_QueueDueDates (QueueID, PriorityID, NumMins, AbsoluteMins) VALUES (2, 2, 120, 1)")
         RunSql("INSERT INTO tbl_OpenConfirmation (QueueID, Subject, Message) VALUES (2, 'Received', 'We have your mail about [SUBJECT].')")
         RunSql("INSERT INTO tbl_POP3 (POP3Server, POP3Profile, POP3Password, POP3Port, POP3SSL, POP3QueueID, Status) VALUES ('127.0.0.1', 'helpdesk@localhost', 'x', @p0, 0, NULL, 1)", Mail.Pop3Port)
-        RunSql("INSERT INTO tbl_POP3 (POP3Server, POP3Profile, POP3Password, POP3Port, POP3SSL, POP3QueueID, Status) VALUES ('127.0.0.1', 'orders@localhost', 'x', @p0, 0, 2, 1)", Mail.Pop3Port)
+        RunSql("INSERT INTO tbl_POP3 (POP3Server, POP3Profile, POP3Password, POP3Port, POP3SSL, POP3QueueID, Status) VALUES ('127.0.0.1', 'orders@localhost', 'x', @p0, 0, 1, 1)", Mail.Pop3Port)
         RunSql("INSERT INTO tbl_RoutingRules (RuleName, QueueID, Key1, CallTypeID, PriorityID, OpenConfirmation, Status, RuleOrder) VALUES ('Outages', 3, 3, 2, 1, 0, 1, 1)")
         RunSql("INSERT INTO tbl_RoutingRuleTypeData (RuleID, RuleTypeID, RuleData) VALUES (1, 3, 'outage, down')")
 
         Dim strCRM As String = StandIn.ConnectionString("VelveRex")
-        Dim objContactID As Guid = Guid.NewGuid()
         StandIn.RunSql(strCRM, "INSERT INTO tbl_VCRMContact (ContactID, FirstName, LastName, Username, DateEntered, LastUpdated) VALUES (@p0, 'John', 'Doe', 'jdoe', @p1, @p1)", objContactID, Now)
         StandIn.RunSql(strCRM, "INSERT INTO tbl_VCRMAddresses (AddressID, ParentID, ParentTypeID, AddressNumber, EmailAddress1, Telephone1, DateEntered, LastUpdated) " &
                        "VALUES (@p0, @p1, 1, 1, 'john.doe@example.com', '555-0100', @p2, @p2)", Guid.NewGuid(), objContactID, Now)
         StandIn.RunSql(strCRM, "INSERT INTO tbl_VCRMContactOrganization (ContactID, OrganizationNumber, OrganizationID, Name1, IsPrimaryOrganization, DateEntered, LastUpdated) " &
-                       "VALUES (@p0, 1, @p1, 'Example Pty Ltd', 1, @p2, @p2)", objContactID, Guid.NewGuid(), Now)
+                       "VALUES (@p0, 1, @p1, 'Example Pty Ltd', 1, @p2, @p2)", objContactID, objCompanyID, Now)
 
         Service.AppSetting("ContactLookupDSN", strCRM)
         Service.Start()
