@@ -2,7 +2,6 @@
 <html>
 <head><title>Search</title>
 <script type="text/javascript">
-// The list page reads the search from a plain form (no view state, so that it loads as a first visit).
 // A picked primary category fills selCategory2 with its secondary ones (the site's wsCheckCategories service);
 // functions have none (the list is disabled), and "{All Categories}" leaves only itself.
 function CmdFillCategory2() {
@@ -17,6 +16,7 @@ function CmdFillCategory2() {
     };
     objRequest.send();
 }
+// The list page reads the search from a plain form (no view state, so that it loads as a first visit).
 function CmdSearch() {
     var f = document.forms[0], s = document.forms['frmSearch'];
     s.hdnKeywords.value = f.txtKeywords.value;
