@@ -62,6 +62,8 @@ Public Class ContactTests
         Assert.Equal("Glebe", CStr(StandIn.RunSql(objSite.ConnectionString, "SELECT City FROM tbl_VCRMAddresses WHERE ParentID = @p0 AND AddressNumber = 1", strContactID)))
         objPage = objBrowser.PostBack(objPage, "hdnClose", "1")
         Assert.Equal("close.htm", objPage.Location.Substring(objPage.Location.LastIndexOf("/") + 1))
+        ' The page it lands on closes the window: served whole (its script cut short, it left the window open).
+        Assert.Contains("window.close();</script>", objBrowser.Get("close.htm").Html)
         Assert.Contains("var intReadonly = 0;", objSite.Browser("user", "user").Get("Contact.aspx?ContactID=" & strContactID).Html)
     End Sub
 

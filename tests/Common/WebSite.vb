@@ -1,6 +1,7 @@
 ' Test support: serves a copy of a site folder through scripts/site (nginx + fastcgi-mono-server4) on a free
-' loopback port. The copy links every entry of the folder except web.config, which is copied with the SQL Server
-' stand-in's address 127.0.0.1,14330 pointed at the tests' own stand-in (StandIn) and any other text pairs given.
+' loopback port. The copy links the folder's folders and copies its files (Mono serves a linked file as long as the
+' link itself), web.config with the SQL Server stand-in's address 127.0.0.1,14330 pointed at the tests' own stand-in
+' (StandIn) and any other text pairs given.
 Imports System.Diagnostics
 Imports System.IO
 
@@ -26,8 +27,10 @@ Public NotInheritable Class WebSite
                     strConfig = strConfig.Replace(strReplace(intPair), strReplace(intPair + 1))
                 Next
                 File.WriteAllText(strTarget, strConfig)
-            Else
+            ElseIf Directory.Exists(strEntry) Then
                 Run("ln", "-s """ & strEntry & """ """ & strTarget & """")
+            Else
+                File.Copy(strEntry, strTarget)
             End If
         Next
         Dim intPort As Integer = StandIn.FreePort()
