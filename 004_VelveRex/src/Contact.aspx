@@ -1,6 +1,7 @@
 <%@ Page Language="C#" Inherits="VelveRex.Contact" %>
 <html>
 <head><title><%# strPageTitle %></title>
+<script type="text/javascript" src="categories.js"></script>
 <script type="text/javascript">
 var intReadonly = <%# intReadonly %>;
 var intMaxTopTabs = <%# intMaxTopTabs %>;
@@ -10,19 +11,6 @@ function CmdSetCategory() {
     var f = document.forms[0];
     aryClassificationLevels[f.selClassification.value - 1] = f.selCategory1.value + ',' + f.selCategory2.value;
     f.hdnCategoryList.value = aryClassificationLevels.filter(function (s) { return s; }).join(';');
-}
-// A picked primary category fills selCategory2 with its secondary ones (the site's wsCheckCategories service).
-function CmdFillCategory2() {
-    var f = document.forms[0], objRequest = new XMLHttpRequest();
-    objRequest.open('GET', 'wsCheckCategories.asmx/GetSecondaryCategories?intPrimaryCategoryID=' + f.selCategory1.value + '&intParentTypeID=2');
-    objRequest.onload = function () {
-        var aryTables = objRequest.responseXML.getElementsByTagName('Table');
-        f.selCategory2.length = 1;
-        for (var i = 0; i < aryTables.length; i++)
-            f.selCategory2.add(new Option(aryTables[i].getElementsByTagName('SecondaryCategory')[0].textContent, aryTables[i].getElementsByTagName('SecondaryCategoryID')[0].textContent));
-        CmdSetCategory();
-    };
-    objRequest.send();
 }
 function CmdSave(intClose) {
     if (intReadonly == 1) return;
@@ -80,7 +68,7 @@ function CmdOpen(strPage) { window.open(strPage + document.forms[0].hdnContactID
 <tr><td><%# hshSystemLabels["SysLabel25"] %></td><td><input type="text" id="txtMiddleName" runat="server" /></td>
 <td><%# hshSystemLabels["SysLabel14"] %></td><td><select id="selClassification" runat="server"></select></td></tr>
 <tr><td><%# hshSystemLabels["SysLabel26"] %></td><td><input type="text" id="txtLastName" runat="server" /></td>
-<td><%# hshSystemLabels["SysLabel15"] %></td><td><select id="selCategory1" runat="server" onchange="CmdFillCategory2();"></select></td></tr>
+<td><%# hshSystemLabels["SysLabel15"] %></td><td><select id="selCategory1" runat="server" onchange="FillSecondaryCategories(this, document.forms[0].selCategory2, 2, CmdSetCategory);"></select></td></tr>
 <tr><td><%# hshSystemLabels["SysLabel27"] %></td><td><input type="text" id="txtKnownAs" runat="server" /></td>
 <td><%# hshSystemLabels["SysLabel16"] %></td><td><select id="selCategory2" runat="server" onchange="CmdSetCategory();"></select></td></tr>
 <tr><td><%# hshSystemLabels["SysLabel28"] %></td><td><input type="text" id="txtPostnominals" runat="server" /></td>

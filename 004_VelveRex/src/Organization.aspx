@@ -1,6 +1,7 @@
 <%@ Page Language="C#" Inherits="VelveRex.Organization" EnableEventValidation="false" %>
 <html>
 <head><title><%# strPageTitle %></title>
+<script type="text/javascript" src="categories.js"></script>
 <script type="text/javascript">
 var intReadonly = <%# intReadonly %>;
 var intMaxTopTabs = <%# intMaxTopTabs %>;
@@ -29,18 +30,6 @@ function CmdSetClassification() {
     var intLevel = document.getElementById('selClassification').value;
     aryClassificationLevels[intLevel - 1] = document.getElementById('selCategory1').value + ',' + document.getElementById('selCategory2').value;
     CmdClassification();
-}
-// A picked primary category fills selCategory2 with its secondary ones (the site's wsCheckCategories service).
-function CmdFillCategory2() {
-    var selCategory2 = document.getElementById('selCategory2'), objRequest = new XMLHttpRequest();
-    objRequest.open('GET', 'wsCheckCategories.asmx/GetSecondaryCategories?intPrimaryCategoryID=' + document.getElementById('selCategory1').value + '&intParentTypeID=1');
-    objRequest.onload = function () {
-        var aryTables = objRequest.responseXML.getElementsByTagName('Table');
-        selCategory2.length = 1;
-        for (var i = 0; i < aryTables.length; i++)
-            selCategory2.add(new Option(aryTables[i].getElementsByTagName('SecondaryCategory')[0].textContent, aryTables[i].getElementsByTagName('SecondaryCategoryID')[0].textContent));
-    };
-    objRequest.send();
 }
 function CmdOpen(strUrl) { window.open(strUrl); }
 </script>
@@ -85,7 +74,7 @@ function CmdOpen(strUrl) { window.open(strUrl); }
 <tr><td>Primary <%# hshSystemLabels["SysLabel3"] %></td><td><input type="text" id="txtPrimaryContact" value="<%# hdnContactName.Value %>" onchange="CmdContact();" /></td><td>Industry</td><td><select id="selIndustry" runat="server"></select></td></tr>
 <tr><td>Account manager</td><td><input type="text" id="txtAccountManager" runat="server" /></td><td>Type</td><td><select id="selOrganizationType" runat="server"></select></td></tr>
 <tr><td><%# hshSystemLabels["SysLabel14"] %></td><td><select id="selClassification" runat="server"></select></td>
-<td><%# hshSystemLabels["SysLabel15"] %> <select id="selCategory1" runat="server" onchange="CmdFillCategory2();"></select></td>
+<td><%# hshSystemLabels["SysLabel15"] %> <select id="selCategory1" runat="server" onchange="FillSecondaryCategories(this, document.getElementById('selCategory2'), 1);"></select></td>
 <td><%# hshSystemLabels["SysLabel16"] %> <select id="selCategory2" runat="server"></select> <input type="button" value="Set" onclick="CmdSetClassification();" /></td></tr>
 <tr><td>Notes</td><td colspan="3"><asp:TextBox ID="txtNotes" runat="server" TextMode="MultiLine" /></td></tr>
 <tr><td>Preferred contact</td><td><select id="selPreferred" runat="server"></select></td><td colspan="2">

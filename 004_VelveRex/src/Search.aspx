@@ -1,20 +1,14 @@
 <%@ Page Language="C#" Inherits="VelveRex.Search" %>
 <html>
 <head><title>Search</title>
+<script type="text/javascript" src="categories.js"></script>
 <script type="text/javascript">
-// A picked primary category fills selCategory2 with its secondary ones (the site's wsCheckCategories service);
-// functions have none (the list is disabled), and "{All Categories}" leaves only itself.
+// A picked primary category fills selCategory2 (categories.js); functions have none (the list is disabled), and
+// "{All Categories}" leaves only itself.
 function CmdFillCategory2() {
-    var f = document.forms[0], objRequest = new XMLHttpRequest();
+    var f = document.forms[0];
     f.selCategory2.length = 1;
-    if (f.selCategory2.disabled || f.selCategory1.value == '') return;
-    objRequest.open('GET', 'wsCheckCategories.asmx/GetSecondaryCategories?intPrimaryCategoryID=' + f.selCategory1.value + '&intParentTypeID=<%# intParentTypeID %>');
-    objRequest.onload = function () {
-        var aryTables = objRequest.responseXML.getElementsByTagName('Table');
-        for (var i = 0; i < aryTables.length; i++)
-            f.selCategory2.add(new Option(aryTables[i].getElementsByTagName('SecondaryCategory')[0].textContent, aryTables[i].getElementsByTagName('SecondaryCategoryID')[0].textContent));
-    };
-    objRequest.send();
+    if (!f.selCategory2.disabled && f.selCategory1.value != '') FillSecondaryCategories(f.selCategory1, f.selCategory2, <%# intParentTypeID %>);
 }
 // The list page reads the search from a plain form (no view state, so that it loads as a first visit).
 function CmdSearch() {

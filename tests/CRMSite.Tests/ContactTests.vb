@@ -42,9 +42,11 @@ Public Class ContactTests
     Public Sub Contact_SecondaryCategoryFilledFromTheService_ShownOnClassifications()
         Dim objBrowser As Browser = objSite.Browser("admin", "admin")
         Dim objPage As WebPage = objBrowser.Get("Contact.aspx")
-        ' As the page's script does when primary category 1 (Customer) is picked: the service's answer fills selCategory2.
-        Dim objRequest As Match = Regex.Match(objPage.Html, "open\('GET', '([^']+)' \+ f\.selCategory1\.value \+ '([^']+)'\)")
-        Dim objAnswer As XDocument = XDocument.Parse(New WebClient().DownloadString(objSite.Url & objRequest.Groups(1).Value & "1" & objRequest.Groups(2).Value))
+        ' As the page's script does when primary category 1 (Customer) is picked: categories.js asks the service for the
+        ' parent type that selCategory1's change names, and the answer fills selCategory2.
+        Dim strParentTypeID As String = Regex.Match(objPage.Html, "onchange=""FillSecondaryCategories\(this, [^,]+, (\d+),").Groups(1).Value
+        Dim objRequest As Match = Regex.Match(objBrowser.Get("categories.js").Html, "open\('GET', '([^']+)' \+ selCategory1\.value \+ '([^']+)' \+ intParentTypeID\)")
+        Dim objAnswer As XDocument = XDocument.Parse(New WebClient().DownloadString(objSite.Url & objRequest.Groups(1).Value & "1" & objRequest.Groups(2).Value & strParentTypeID))
         Dim strSecondaryID As String = objAnswer.Descendants("Table").Single(Function(t) t.Element("SecondaryCategory").Value = "Former").Element("SecondaryCategoryID").Value
 
         objPage = objBrowser.PostBack(objPage, "txtFirstName", "Ivy", "txtLastName", strTag, "selCategory1", "1", "selCategory2", strSecondaryID, "hdnCategoryList", "1," & strSecondaryID)
