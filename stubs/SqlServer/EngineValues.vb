@@ -25,13 +25,11 @@ Friend Module EngineValues
         Return v Is Nothing OrElse TypeOf v Is DBNull
     End Function
 
-    ''' <summary>GUID-shaped text to upper case without braces, date-shaped text to the stored date form.</summary>
+    ''' <summary>GUID-shaped text to upper case without braces; other text, date-shaped too, is kept as sent.</summary>
     Public Function NormText(s As String) As String
         If s Is Nothing OrElse s.Length < 8 OrElse s.Length > 40 OrElse Not Char.IsLetterOrDigit(s(0)) AndAlso s(0) <> "{"c Then Return s
         Dim m As Match = s_reGuid.Match(s)
         If m.Success Then Return m.Groups(1).Value.ToUpperInvariant()
-        Dim dt As DateTime
-        If s_reDate.IsMatch(s) AndAlso TryDate(s, dt) Then Return dt.ToString(DateFmt, Inv)
         Return s
     End Function
 
@@ -388,8 +386,12 @@ Friend Module EngineValues
     End Function
 
     Public Sub Register(oConn As SqliteConnection)
-        ' the default collation: case-insensitive, trailing spaces ignored
-        oConn.CreateCollation("TSQL", Function(a As String, b As String) String.Compare(a.TrimEnd(" "c), b.TrimEnd(" "c), StringComparison.OrdinalIgnoreCase))
+        ' the default collation: case-insensitive, trailing spaces ignored; a stored date against text that reads as a date compares as dates
+        oConn.CreateCollation("TSQL", Function(a As String, b As String) As Integer
+                                          Dim dtA, dtB As DateTime
+                                          If (s_reNormDate.IsMatch(a) OrElse s_reNormDate.IsMatch(b)) AndAlso TryDate(a, dtA) AndAlso TryDate(b, dtB) Then Return dtA.CompareTo(dtB)
+                                          Return String.Compare(a.TrimEnd(" "c), b.TrimEnd(" "c), StringComparison.OrdinalIgnoreCase)
+                                      End Function)
         oConn.CreateFunction("tsql_add", Function(a As Object, b As Object) Add(a, b))
         oConn.CreateFunction("tsql_sub", Function(a As Object, b As Object) Subtract(a, b))
         oConn.CreateFunction("tsql_getdate", Function() DateTime.Now.ToString(DateFmt, Inv), False)

@@ -1,3 +1,4 @@
+Imports System.Globalization
 Imports System.Text.RegularExpressions
 Imports Xunit
 
@@ -121,7 +122,7 @@ Public Class OrganizationTests
     End Sub
 
     <Fact>
-    Public Sub OrganizationList_KeywordAndCategorySearch_ListJustTheMatch()
+    Public Sub OrganizationList_KeywordCategoryAndDateSearch_ListJustTheMatch()
         Dim objBrowser As Browser = objSite.Browser("admin", "admin")
         Dim strTag As String = Guid.NewGuid().ToString("N")
         Dim strCategoryID As String = StandIn.RunSql(objSite.ConnectionString, "INSERT INTO tbl_VCRMOrganizationPrimaryCategory (PrimaryCategory) VALUES (@p0); SELECT SCOPE_IDENTITY()", "Pri" & strTag).ToString()
@@ -129,12 +130,19 @@ Public Class OrganizationTests
         AddOrganization(objBrowser, "Brolga" & strTag)
         Assert.Contains("action=""OrganizationList.aspx""", objBrowser.Get("Search.aspx?ParentTypeID=1").Html)
 
-        For Each strPairs As String() In {New String() {"hdnKeywords", "kestrel" & strTag}, New String() {"hdnCategory1", strCategoryID}}
+        ' Date Entered (hdnDateField 1) from today to today lists today's organization, from tomorrow on it does not.
+        Dim strToday As String = Date.Today.ToString("MM/dd/yyyy", CultureInfo.InvariantCulture)
+        Dim strTomorrow As String = Date.Today.AddDays(1).ToString("MM/dd/yyyy", CultureInfo.InvariantCulture)
+        For Each strPairs As String() In {New String() {"hdnKeywords", "kestrel" & strTag}, New String() {"hdnCategory1", strCategoryID},
+                                          New String() {"hdnKeywords", "kestrel" & strTag, "hdnDateField", "1", "hdnSDate", strToday, "hdnEDate", strToday},
+                                          New String() {"hdnKeywords", "kestrel" & strTag, "hdnDateField", "1", "hdnSDate", strTomorrow}}
             Dim objSearch As New Dictionary(Of String, String) From {{"hdnKeywords", ""}, {"hdnUsing", "0"}, {"hdnSearchWithin", "0"},
                 {"hdnDateField", "0"}, {"hdnSDate", ""}, {"hdnEDate", ""}, {"hdnCategory1", ""}, {"hdnCategory2", ""}}
-            objSearch(strPairs(0)) = strPairs(1)
+            For intPair As Integer = 0 To strPairs.Length - 1 Step 2
+                objSearch(strPairs(intPair)) = strPairs(intPair + 1)
+            Next
             Dim objFound As MatchCollection = Regex.Matches(objBrowser.Post("OrganizationList.aspx", objSearch).Html, "<a href=""Organization.aspx\?OrganizationID=([^""]+)"">")
-            Assert.Equal({strFoundID}, objFound.Cast(Of Match)().Select(Function(objMatch) objMatch.Groups(1).Value))
+            Assert.Equal(If(strPairs.Contains(strTomorrow), New String() {}, {strFoundID}), objFound.Cast(Of Match)().Select(Function(objMatch) objMatch.Groups(1).Value))
         Next
     End Sub
 
