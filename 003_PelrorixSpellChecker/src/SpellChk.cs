@@ -51,11 +51,10 @@ namespace Pelrorix.SpellChecker
 					chkWord = sr.ReadLine();
 					soundEx = getSoundexCode(chkWord);
 					
-					// The word is keyed as it appears in the file, apart from trimming, while
-					// doSpellChk looks words up in lowercase, so only lowercase entries ever count
-					// as known.
-					if(!ht.ContainsKey(chkWord.Trim()))
-						ht.Add(chkWord.Trim(),soundEx);
+					// The word is keyed trimmed and in lowercase, matching the lowercase lookup
+					// in doSpellChk.
+					if(!ht.ContainsKey(chkWord.Trim().ToLower()))
+						ht.Add(chkWord.Trim().ToLower(),soundEx);
 
 					// A word listed twice is kept once in ht but appended again here, so it can
 					// appear twice in the suggestions for its code.

@@ -38,9 +38,11 @@ namespace Pelrorix.SpellChecker.Tests
 		[Fact]
 		public void MisspeltWordGetsSuggestionsAndKnownWordNone()
 		{
+			File.AppendAllLines(sLexicon, new[] { "Sydney" });
 			SpellChk chk = Loaded();
 			Assert.Equal(new object[] { "robbert~robert,rupert" }, chk.doSpellChk("robbert").ToArray());
-			Assert.Empty(chk.doSpellChk("House table."));
+			// A capitalised lexicon entry is known too, as words are looked up in lowercase.
+			Assert.Empty(chk.doSpellChk("House table. Sydney"));
 		}
 
 		[Fact]
