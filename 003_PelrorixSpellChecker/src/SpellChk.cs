@@ -182,9 +182,9 @@ namespace Pelrorix.SpellChecker
 				string[] tempStr = pStr.Split(',');
 				for(int i=0;i<tempStr.Length;i++)
 				{
-					m = r.Match(tempStr[i].ToString());
+					m = r.Match(tempStr[i]);
 					if(m.Success == true)
-						sugList = sugList + tempStr[i].ToString() + ",";
+						sugList = sugList + tempStr[i] + ",";
 				}
       
 				// Candidates that contain the fragment are joined back with commas, or "Not in
@@ -244,7 +244,7 @@ namespace Pelrorix.SpellChecker
 						if(htKeyMap.ContainsKey(soundEx))
 						{
 							// Each result has the form "word~suggestion,suggestion".
-							string word = words[usrCnt].ToString() + "~" + getFilteredSuggestions(words[usrCnt].ToString(),htKeyMap[soundEx].ToString());
+							string word = words[usrCnt] + "~" + getFilteredSuggestions(words[usrCnt],htKeyMap[soundEx].ToString());
 							mispelling.Add(word);
 						}
 					}
