@@ -130,7 +130,7 @@ Partial Public Class AttachmentMgr : Inherits System.Web.UI.Page
         reqContent = Request.Files
         _postedFile = reqContent(0)
         intStreamLength = _postedFile.ContentLength
-        ReDim reqArray(CInt(intStreamLength) - 1)
+        ReDim reqArray(intStreamLength - 1)
         'find the file name of the uploaded file
         strFileName = _postedFile.FileName
         LenPath = Len(strFileName)
