@@ -737,7 +737,7 @@ Partial Public Class Contact
         Dim objAddress As New AlreRen.velveRex.Library.AddressDetails
         objAddress.ConnectionString = strConnect
         objAddress.ParentID = guidContactID
-        objAddress.ParentTypeID = 2
+        objAddress.ParentTypeID = ParentType.Contact
         objAddress.AddressNumber = 1
         objAddress.AddressTypeID = 1
         objAddress.Get_AddressDetails()
@@ -769,7 +769,7 @@ Partial Public Class Contact
         Dim objAddress As New AlreRen.velveRex.Library.AddressDetails
         objAddress.ConnectionString = strConnect
         objAddress.ParentID = guidContactID
-        objAddress.ParentTypeID = 2
+        objAddress.ParentTypeID = ParentType.Contact
         objAddress.AddressNumber = 2
         objAddress.AddressTypeID = 2
         objAddress.Get_AddressDetails()
@@ -800,7 +800,7 @@ Partial Public Class Contact
 
         objAddress.ConnectionString = strConnect
         objAddress.ParentID = guidContactID
-        objAddress.ParentTypeID = 2
+        objAddress.ParentTypeID = ParentType.Contact
         objAddress.AddressNumber = 1
         objAddress.AddressTypeID = 1
         objAddress.CreatedBy = objUserDetails.UserID
@@ -843,7 +843,7 @@ Partial Public Class Contact
 
         objAddress.ConnectionString = strConnect
         objAddress.ParentID = guidContactID
-        objAddress.ParentTypeID = 2
+        objAddress.ParentTypeID = ParentType.Contact
         objAddress.AddressNumber = 2
         objAddress.AddressTypeID = 2
         objAddress.CreatedBy = objUserDetails.UserID

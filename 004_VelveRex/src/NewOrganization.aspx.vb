@@ -270,7 +270,7 @@ Public Class NewOrganization
     Public Sub Get_AddressDetails()
         objAddressDetails.ConnectionString = strConnect
         objAddressDetails.ParentID = guidContactID
-        objAddressDetails.ParentTypeID = 2
+        objAddressDetails.ParentTypeID = AlreRen.velveRex.Library.ParentType.Contact
         objAddressDetails.AddressID = guidAddressID
         objAddressDetails.Get_AddressDetails()
         Me.txtStreet1.Value = objAddressDetails.Address1
@@ -295,7 +295,7 @@ Public Class NewOrganization
     Public Sub Save_AddressDetails()
         objAddressDetails.ConnectionString = strConnect
         objAddressDetails.ParentID = guidContactID
-        objAddressDetails.ParentTypeID = 2
+        objAddressDetails.ParentTypeID = AlreRen.velveRex.Library.ParentType.Contact
         objAddressDetails.AddressTypeID = 1
         objAddressDetails.AddressNumber = 0
         objAddressDetails.AddressID = guidAddressID

@@ -592,7 +592,7 @@ Public Class Organization
             objAddressDetails.ConnectionString = strConnect
             objAddressDetails.ParentID = guidContactID
             ' ParentTypeID 2 marks a contact as the address owner.
-            objAddressDetails.ParentTypeID = 2
+            objAddressDetails.ParentTypeID = ParentType.Contact
             objAddressDetails.AddressNumber = 1
             objAddressDetails.AddressTypeID = 1
             objAddressDetails.Address1 = txtStreet1.Value
@@ -630,7 +630,7 @@ Public Class Organization
         'Business Address is at level 1
         objAddressDetails.ConnectionString = strConnect
         objAddressDetails.ParentID = guidOrganizationID
-        objAddressDetails.ParentTypeID = 1
+        objAddressDetails.ParentTypeID = ParentType.Organization
         objAddressDetails.AddressNumber = 1
         objAddressDetails.Get_AddressDetails()
         txtStreet1.Value = objAddressDetails.Address1
@@ -657,7 +657,7 @@ Public Class Organization
         'Create or save the Business address.
         objAddressDetails.ConnectionString = strConnect
         objAddressDetails.ParentID = guidOrganizationID
-        objAddressDetails.ParentTypeID = 1
+        objAddressDetails.ParentTypeID = ParentType.Organization
         objAddressDetails.AddressNumber = 1
         objAddressDetails.AddressTypeID = 1
         objAddressDetails.CreatedBy = oUserDetails.UserID

@@ -63,7 +63,7 @@ Public Class OrganizationSummary
 
                     oContactAddress.ParentID = oOrganizationDetails.PrimaryContactID
                     oContactAddress.ConnectionString = strConnect
-                    oContactAddress.ParentTypeID = 2
+                    oContactAddress.ParentTypeID = ParentType.Contact
                     oContactAddress.AddressNumber = 1
                     oContactAddress.AddressTypeID = 1
                     oContactAddress.Get_AddressDetails()
@@ -71,7 +71,7 @@ Public Class OrganizationSummary
 
                 oOrganizationAddress.ParentID = New Guid(strOrganizationID)
                 oOrganizationAddress.ConnectionString = strConnect
-                oOrganizationAddress.ParentTypeID = 1
+                oOrganizationAddress.ParentTypeID = ParentType.Organization
                 oOrganizationAddress.AddressNumber = 1
                 oOrganizationAddress.AddressTypeID = 1
                 oOrganizationAddress.Get_AddressDetails()

@@ -55,9 +55,9 @@ Public Class PrimaryCategoryList
 
     Public Sub Display_PrimaryCategories(ByVal ParentTypeID As Integer)
 
-        If ParentTypeID = 1 Then
+        If ParentTypeID = AlreRen.velveRex.Library.ParentType.Organization Then
             strSQL = "Select * From tbl_VCRMOrganizationPrimaryCategory Order By PrimaryCategory"
-        ElseIf ParentTypeID = 2 Then
+        ElseIf ParentTypeID = AlreRen.velveRex.Library.ParentType.Contact Then
             strSQL = "Select * From tbl_VCRMContactPrimaryCategory Order By PrimaryCategory"
         End If
 

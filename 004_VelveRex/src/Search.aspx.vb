@@ -51,10 +51,10 @@ Public Class Search
             If IsNumeric(Request.QueryString("ParentTypeID")) Then
                 intParentTypeID = Request.QueryString("ParentTypeID")
 
-                If intParentTypeID = 1 Then
+                If intParentTypeID = ParentType.Organization Then
                     SetupSearchForOrganizations()
                     strActionForm = "OrganizationList.aspx"
-                ElseIf intParentTypeID = 2 Then
+                ElseIf intParentTypeID = ParentType.Contact Then
                     SetupSearchForContacts()
                     strActionForm = "ContactList.aspx"
                 Else
@@ -146,10 +146,10 @@ Public Class Search
         Dim intCounter As Integer
         Dim drSearchOn As DataSet
 
-        If intParentTypeID = 1 Then
+        If intParentTypeID = ParentType.Organization Then
             strSQL = "Select DISTINCT SearchWithinID, DisplayName From tbl_VCRMSearchableFields WHERE ParentTypeID = 1 AND FieldTypeID = 2 " & _
                      " ORDER BY SearchWithinID"
-        ElseIf intParentTypeID = 2 Then
+        ElseIf intParentTypeID = ParentType.Contact Then
             strSQL = "Select DISTINCT SearchWithinID, DisplayName From tbl_VCRMSearchableFields WHERE ParentTypeID = 2 AND FieldTypeID = 2 " & _
                      " ORDER BY SearchWithinID"
         Else
@@ -175,11 +175,11 @@ Public Class Search
 
         strSQL = ""
 
-        If intParentTypeID = 1 Then
+        If intParentTypeID = ParentType.Organization Then
             strSQL = "Select * From tbl_VCRMOrganizationPrimaryCategory " & _
                      " Order By PrimaryCategory"
 
-        ElseIf intParentTypeID = 2 Then
+        ElseIf intParentTypeID = ParentType.Contact Then
             strSQL = "Select * From tbl_VCRMContactPrimaryCategory" & _
                      " Order By PrimaryCategory"
         Else
@@ -197,7 +197,7 @@ Public Class Search
             ' Column names differ by type: the organization and contact tables use
             ' PrimaryCategory, the function table uses FunctionCategory.
             While drCategory1.Read
-                If intParentTypeID = 1 Or intParentTypeID = 2 Then
+                If intParentTypeID = ParentType.Organization Or intParentTypeID = ParentType.Contact Then
                     selCategory1.Items.Add(New ListItem(drCategory1("PrimaryCategory"), drCategory1("PrimaryCategoryID")))
                 Else
                     selCategory1.Items.Add(New ListItem(drCategory1("FunctionCategory"), drCategory1("FunctionCategoryID")))

@@ -259,7 +259,7 @@ Public Class Venue
     Sub Get_VenueAddress()
         objAddressDetails.ConnectionString = strConnect
         objAddressDetails.ParentID = New Guid(hdnVenueID.Value)
-        objAddressDetails.ParentTypeID = 3
+        objAddressDetails.ParentTypeID = ParentType.OrgRegion
         objAddressDetails.AddressNumber = 1
 
         'Run these methods
@@ -287,7 +287,7 @@ Public Class Venue
     Sub Save_VenueAddress()
         objAddressDetails.ConnectionString = strConnect
         objAddressDetails.ParentID = New Guid(hdnVenueID.Value)
-        objAddressDetails.ParentTypeID = 3
+        objAddressDetails.ParentTypeID = ParentType.OrgRegion
         objAddressDetails.AddressNumber = 1
         objAddressDetails.AddressTypeID = 1
         objAddressDetails.CreatedBy = objUserDetails.UserID
