@@ -51,11 +51,10 @@ namespace Pelrorix.SpellChecker
 					chkWord = sr.ReadLine();
 					soundEx = getSoundexCode(chkWord);
 					
-					// The word is keyed as it appears in the file, apart from trimming, while
-					// doSpellChk looks words up in lowercase, so only lowercase entries ever count
-					// as known.
-					if(!ht.ContainsKey(chkWord.Trim()))
-						ht.Add(chkWord.Trim(),soundEx);
+					// The word is keyed trimmed and in lowercase, matching the lowercase lookup
+					// in doSpellChk.
+					if(!ht.ContainsKey(chkWord.Trim().ToLower()))
+						ht.Add(chkWord.Trim().ToLower(),soundEx);
 
 					// A word listed twice is kept once in ht but appended again here, so it can
 					// appear twice in the suggestions for its code.
@@ -183,9 +182,9 @@ namespace Pelrorix.SpellChecker
 				string[] tempStr = pStr.Split(',');
 				for(int i=0;i<tempStr.Length;i++)
 				{
-					m = r.Match(tempStr[i].ToString());
+					m = r.Match(tempStr[i]);
 					if(m.Success == true)
-						sugList = sugList + tempStr[i].ToString() + ",";
+						sugList = sugList + tempStr[i] + ",";
 				}
       
 				// Candidates that contain the fragment are joined back with commas, or "Not in
@@ -245,7 +244,7 @@ namespace Pelrorix.SpellChecker
 						if(htKeyMap.ContainsKey(soundEx))
 						{
 							// Each result has the form "word~suggestion,suggestion".
-							string word = words[usrCnt].ToString() + "~" + getFilteredSuggestions(words[usrCnt].ToString(),htKeyMap[soundEx].ToString());
+							string word = words[usrCnt] + "~" + getFilteredSuggestions(words[usrCnt],htKeyMap[soundEx].ToString());
 							mispelling.Add(word);
 						}
 					}
