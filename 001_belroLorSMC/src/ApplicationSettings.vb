@@ -519,13 +519,13 @@ Public Class ApplicationSettings
                         aryDataText = strFieldDisplay.Split(ControlChars.Lf)
 
                         Dim k As Integer
-                        'Changed from a -2 to -1 at Console 2.0.0.12 as there will be an extra row from the last line feed
+                        'The loop stops at Length - 2 as there will be an extra row from the last line feed
                         'If the number of array is > 2, then it can be assumed as a dropdown list, otherwise
                         'the underlying value has to be located and shown as a label in ixvadorSMD.
                         'A line feed is always included in the datavalue and datadisplay, hence there is always 2 in the
                         'array .
                         If aryDisplayText.Length > 2 Then
-                            For k = 0 To aryDisplayText.Length - 1
+                            For k = 0 To aryDisplayText.Length - 2
                                 'Add the value to the dropdown control. Make sure to use the attribute class so that
                                 'the underlying value gets stored in returnvalue.
                                 objComboBox.Items.Add(New DataValueType(aryDisplayText(k), aryDataText(k)))
@@ -808,6 +808,8 @@ Public Class ApplicationSettings
                                 strDSNList = strDSNList & strCurrentName & ","
                             End If
                         End If
+                    Else
+                        currentSettingValue = ";"
                     End If
                     If Not IsDBNull(dsApp.Tables(0).Rows(i).Item("Value2")) Then
                         currentSettingValue = currentSettingValue & CType(dsApp.Tables(0).Rows(i).Item("Value2"), String) & ";"
@@ -1064,7 +1066,11 @@ Public Class ApplicationSettings
             Dim objCommand As DbCommand
             intFieldID = CType(objResultTable.Rows(i).Item(0), Integer)
             strFieldName = CType(objResultTable.Rows(i).Item(1), String)
-            strData1 = CType(objResultTable.Rows(i).Item(2), String)
+            If Not IsDBNull(objResultTable.Rows(i).Item(2)) Then
+                strData1 = CType(objResultTable.Rows(i).Item(2), String)
+            Else
+                strData1 = ""
+            End If
             If Not IsDBNull(objResultTable.Rows(i).Item(3)) Then
                 strData2 = CType(objResultTable.Rows(i).Item(3), String)
             Else
@@ -1282,13 +1288,16 @@ Public Class ApplicationSettings
         tblData = CType(sqlDB.ExecuteReader(CommandType.Text, strSQLQuery), SqlClient.SqlDataReader)
         Dim strName As String
         Dim strValue As String
-        While tblData.Read
-            strValue = CType(tblData.Item("KeyValue"), String)
-            strName = CType(tblData.Item("KeyText"), String)
-            strSelectValue = strSelectValue & strValue & vbLf
-            strSelectText = strSelectText & strName & vbLf
-        End While
-        tblData.Close()
+        Try
+            While tblData.Read
+                strValue = CType(tblData.Item("KeyValue"), String)
+                strName = CType(tblData.Item("KeyText"), String)
+                strSelectValue = strSelectValue & strValue & vbLf
+                strSelectText = strSelectText & strName & vbLf
+            End While
+        Finally
+            tblData.Close()
+        End Try
         tblData = Nothing
         sqlDB = Nothing
     End Sub
