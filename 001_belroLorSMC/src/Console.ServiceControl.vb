@@ -32,6 +32,7 @@ Partial Public Class Console
                  blnFound = True                  
                  ' modStart Button                    
                  serv.Start()                
+                 serv.WaitForStatus(ServiceControllerStatus.Running, TimeSpan.FromSeconds(30))
                  DisableStartStopButton(ServiceName, True)                     
                  ' modEnd                   
                 ReadWinServices()   
@@ -71,9 +72,10 @@ Partial Public Class Console
             For Each serv In scServices                         
                 If String.Compare(serv.ServiceName, ServiceName, True) = 0 Then                              
                     blnFound = True                   
-                    ' Stop also returns without waiting for the Stopped state, and throws if the
+                    ' Stop is followed by a wait for the Stopped state, and throws if the
                     ' service cannot accept a stop request.
                     serv.Stop()                   
+                    serv.WaitForStatus(ServiceControllerStatus.Stopped, TimeSpan.FromSeconds(30))
                     'modStart Button                       
                    DisableStartStopButton(ServiceName, False)                      
                    ' modEnd                       

@@ -2,7 +2,7 @@
 ' System.ServiceProcess.ServiceController: it knows the three helpdesk services as scripts/service runs them under
 ' mono-service (BelroLorMailIn = mailin, BelroLorMailOut = mailout, BelroLorScheduler = scheduler). A service is
 ' Running while the process whose id its pid file ($ENTERPRISE_RUN/NAME.pid) holds lives, else Stopped; Start and
-' Stop run scripts/service start|stop NAME and wait for it. scripts/smc names the checkout (ENTERPRISE_ROOT) and
+' Stop run scripts/service start|stop NAME and wait for it; WaitForStatus polls Status. scripts/smc names the checkout (ENTERPRISE_ROOT) and
 ' $ENTERPRISE_RUN (default /tmp/enterprise).
 Imports System.Diagnostics
 Imports System.IO
@@ -53,6 +53,15 @@ Namespace System.ServiceProcess
 
         Public Sub [Stop]()
             RunScript("stop")
+        End Sub
+
+        ' Waits until Status is the one asked for; past the timeout it throws.
+        Public Sub WaitForStatus(ByVal desiredStatus As ServiceControllerStatus, ByVal timeout As TimeSpan)
+            Dim datEnd As Date = Date.Now.Add(timeout)
+            While Status <> desiredStatus
+                If Date.Now > datEnd Then Throw New TimeoutException("Time out has expired and the operation has not been completed.")
+                Threading.Thread.Sleep(250)
+            End While
         End Sub
 
         ''' <summary>
