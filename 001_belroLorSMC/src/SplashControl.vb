@@ -42,8 +42,8 @@ Public Class SplashControl
         aXmlDocument.Load(Console.strBasePath & "\ApplicationSettings.xml")
 
         aXmlNodeList = aXmlDocument.GetElementsByTagName("ConfigurationData")
-        aLabel = New Label
         For Each aXmlNodeListItem In aXmlNodeList
+            aLabel = New Label
             aXmlNodeReleaseInfo = aXmlNodeListItem.ChildNodes
 
             For Each aXmlNode In aXmlNodeReleaseInfo
