@@ -78,7 +78,7 @@ Partial Public Class Console
                 blnExitFlag = ReadSQLOutputFile("struct_output_log.txt")
 
                 'delete current script and rename bak out
-                strFullPath = Replace(strScriptFile, "sql", "bak")
+                strFullPath = strXMLDirectory & "\" & Replace(txtStructScript.Text, "sql", "bak")
 
                 ' Puts back the template copy made by ReplaceScriptDBName, so the file holds the
                 ' <BELROLOR_DBNAME> placeholder again for the next run. This runs whenever osql
@@ -175,7 +175,7 @@ Partial Public Class Console
                 blnExitFlag = ReadSQLOutputFile("data_output_log.txt")
 
                 'delete current script and rename bak out
-                strFullPath = Replace(strScriptFile, "sql", "bak")
+                strFullPath = strXMLDirectory & "\" & Replace(txtDataScript.Text, "sql", "bak")
 
                 System.IO.File.Delete(strScriptFile)
                 System.IO.File.Copy(strFullPath, strScriptFile)
@@ -249,6 +249,7 @@ Partial Public Class Console
         System.IO.File.Copy(strXMLDirectory & "\" & strStructScript, strXMLDirectory & "\" & Replace(strStructScript, "sql", "bak"))
 
         If System.IO.File.Exists(strXMLDirectory & "\" & Replace(strDataScript, "sql", "bak")) Then
+            System.IO.File.Copy(strXMLDirectory & "\" & Replace(strDataScript, "sql", "bak"), strXMLDirectory & "\" & strDataScript, True)
             System.IO.File.Delete(strXMLDirectory & "\" & Replace(strDataScript, "sql", "bak"))
         End If
         System.IO.File.Copy(strXMLDirectory & "\" & strDataScript, strXMLDirectory & "\" & Replace(strDataScript, "sql", "bak"))
@@ -333,6 +334,7 @@ Partial Public Class Console
 
                 ' eventScriptComplete is raised at the end of the worker chain: from
                 ' SetPermissions for action 1, or from ExecuteDataScript for action 4.
+                RemoveHandler eventScriptComplete, AddressOf OnScriptComplete
                 AddHandler eventScriptComplete, AddressOf OnScriptComplete
             End If
         ElseIf intActionID = 4 Then
@@ -350,6 +352,7 @@ Partial Public Class Console
             objThread.Name = "Non-UI SQL Thread"
             objThread.Start()
 
+            RemoveHandler eventScriptComplete, AddressOf OnScriptComplete
             AddHandler eventScriptComplete, AddressOf OnScriptComplete
         End If
 
@@ -551,12 +554,11 @@ Partial Public Class Console
 
             If System.IO.File.Exists(strXMLDirectory & "\" & strLocalScript) Then
 
-                ' The .bak must not exist yet, since this copy does not overwrite and nothing here
-                ' removes an earlier one.
+                ' Any .bak left by an earlier run is overwritten by this copy.
                 RecordConnectionLog("Setup database permissions for local account")
 
                 'Copy Structure Script to BAK
-                System.IO.File.Copy(strXMLDirectory & "\" & strLocalScript, strXMLDirectory & "\" & Replace(strLocalScript, "sql", "bak"))
+                System.IO.File.Copy(strXMLDirectory & "\" & strLocalScript, strXMLDirectory & "\" & Replace(strLocalScript, "sql", "bak"), True)
 
                 Dim objReader As System.IO.StreamReader
                 Dim objWriter As System.IO.StreamWriter
@@ -593,6 +595,8 @@ Partial Public Class Console
                 If InStr(strText, "<TRUSTEDACCOUNT>") Then
                     'Operating System is not supported
                     blnExitFlag = True
+                    objReader.Close()
+                    objReader = Nothing
 
                     ' The placeholder still being present means no version branch matched. The
                     ' script is left untouched and eventScriptComplete is not raised.
@@ -622,9 +626,14 @@ Partial Public Class Console
                         strParams = "-S" & strServer & " -E -i " & Chr(34) & strXMLDirectory & "\" & strLocalScript & Chr(34)
                     End If
 
-                    ExecuteSQLCommand(strParams, "permission_output.txt")
+                    blnExitFlag = ExecuteSQLCommand(strParams, "permission_output.txt")
+                    If blnExitFlag = False Then
+                        blnExitFlag = ReadSQLOutputFile("permission_output.txt")
+                    End If
 
-                    RecordConnectionLog("Database permission setup successfully!")
+                    If blnExitFlag = False Then
+                        RecordConnectionLog("Database permission setup successfully!")
+                    End If
 
                     'delete current script and rename bak out
                     strFullPath = strLocalScript
@@ -651,7 +660,7 @@ Partial Public Class Console
 
                 RecordConnectionLog("Setup database permissions for SQL account")
 
-                System.IO.File.Copy(strXMLDirectory & "\" & strRemoteScript, strXMLDirectory & "\" & Replace(strRemoteScript, "sql", "bak"))
+                System.IO.File.Copy(strXMLDirectory & "\" & strRemoteScript, strXMLDirectory & "\" & Replace(strRemoteScript, "sql", "bak"), True)
 
                 Dim objReader As System.IO.StreamReader
                 Dim objWriter As System.IO.StreamWriter
@@ -683,9 +692,14 @@ Partial Public Class Console
                     strParams = "-S" & strServer & " -U" & strLoginName & " -P" & strLoginPwd & " -i " & Chr(34) & strXMLDirectory & "\" & strRemoteScript & Chr(34)
                 End If
 
-                ExecuteSQLCommand(strParams, "permission_output.txt")
+                blnExitFlag = ExecuteSQLCommand(strParams, "permission_output.txt")
+                If blnExitFlag = False Then
+                    blnExitFlag = ReadSQLOutputFile("permission_output.txt")
+                End If
 
-                RecordConnectionLog("Database permission setup successfully!")
+                If blnExitFlag = False Then
+                    RecordConnectionLog("Database permission setup successfully!")
+                End If
 
                 'delete current script and rename bak out
                 strFullPath = strRemoteScript
@@ -830,8 +844,8 @@ Partial Public Class Console
     End Sub
 
     ''' <summary>
-    ''' True means error. A missing output file is not treated as an error, and any text lacking
-    ''' "successfully" (case-insensitive) is.
+    ''' True means error. A missing output file is treated as an error, as is any text lacking
+    ''' "successfully" (case-insensitive).
     ''' </summary>
     Public Function ReadWinServiceOutputFile() As Boolean
         Dim blnError As Boolean = False
@@ -864,6 +878,10 @@ Partial Public Class Console
 
                 End If
 
+            Else
+                blnError = True
+
+                RecordWinServicesLog("Cannot find output file '" & strPath & "'.")
             End If
         Catch ex As Exception
             blnError = True
