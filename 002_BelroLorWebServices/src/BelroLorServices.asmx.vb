@@ -567,6 +567,7 @@ Public Class SystemService
                 oCallDetails.Key1 = oCallTemplateDetails.Key1
                 oCallDetails.Key1Text = oCallTemplateDetails.Key1Text
                 oCallDetails.Key2 = oCallTemplateDetails.Key2
+                oCallDetails.Key2Text = oCallTemplateDetails.Key2Text
                 oCallDetails.Key3 = oCallTemplateDetails.Key3
                 oCallDetails.Key3Text = oCallTemplateDetails.Key3Text
                 oCallDetails.LastName = oCallTemplateDetails.LastName
@@ -852,6 +853,8 @@ Public Class SystemService
                     '-------------------
 
 
+                Else
+                    intCallID = -1
                 End If
 
             End If
@@ -892,13 +895,15 @@ Public Class SystemService
             End Select
 
             Dim oSQLDB As New SqlDatabase(strConnect)
+            Dim oDR As SqlClient.SqlDataReader = Nothing
             Try
-                Dim oDR As SqlClient.SqlDataReader = oSQLDB.ExecuteReader(CommandType.Text, strSQL)
+                oDR = oSQLDB.ExecuteReader(CommandType.Text, strSQL)
                 If oDR.Read = True Then strReturn = CStr(oDR.Item(strFieldName))
-                oDR.Close()
-                oDR = Nothing
             Catch ex As Exception
-
+                BelroLorWebServices.AlreRen.Logging.WriteToLogFile(strDebugLogFileName, Now & ">> GetKey Failed: " & ex.Source & " - " & ex.Message)
+            Finally
+                If oDR IsNot Nothing Then oDR.Close()
+                oDR = Nothing
             End Try
             oSQLDB = Nothing
 
@@ -926,7 +931,8 @@ Public Class SystemService
             objXmlDs = oSQLDB.ExecuteDataSet(CommandType.Text, strSQL)
             objXmlDoc.LoadXml(objXmlDs.Tables(0).DataSet.GetXml())
         Catch ex As Exception
-
+            BelroLorWebServices.AlreRen.Logging.WriteToLogFile(strDebugLogFileName, Now & ">> Get_CallLoad Failed: " & ex.Source & " - " & ex.Message)
+            Throw
         Finally
             objXmlDs.Dispose()
             objXmlDs = Nothing
@@ -966,7 +972,8 @@ Public Class SystemService
 
             objXmlDoc.LoadXml(objXmlDs.Tables(0).DataSet.GetXml())
         Catch ex As Exception
-
+            BelroLorWebServices.AlreRen.Logging.WriteToLogFile(strDebugLogFileName, Now & ">> Get_WindowsServiceStatus Failed: " & ex.Source & " - " & ex.Message)
+            Throw
         Finally
             objXmlDs.Dispose()
             objXmlDs = Nothing
@@ -1010,7 +1017,7 @@ Public Class SystemService
             objDs.DataSetName = "ActionTemplates"
             objDs = oSQLDB.ExecuteDataSet(CommandType.Text, strSQL)
         Catch ex As Exception
-
+            BelroLorWebServices.AlreRen.Logging.WriteToLogFile(strDebugLogFileName, Now & ">> Get_CallTemplateTasks Failed: " & ex.Source & " - " & ex.Message)
         Finally
 
         End Try
@@ -1035,7 +1042,7 @@ Public Class SystemService
             objDs.DataSetName = "CallForms"
             objDs = oSQLDB.ExecuteDataSet(CommandType.Text, strSQL)
         Catch ex As Exception
-
+            BelroLorWebServices.AlreRen.Logging.WriteToLogFile(strDebugLogFileName, Now & ">> Get_CallTemplateForms Failed: " & ex.Source & " - " & ex.Message)
         Finally
 
         End Try

@@ -111,8 +111,8 @@ Public Class WebServicesTests
 
     <Fact>
     Public Sub LogNewCallByTemplate_LogsTheTemplatesCallWithItsConfirmationTaskAndForm_AndAnswersMinusOneForAnUnknownTemplate()
-        RunSql("INSERT INTO tbl_CallTemplates (TemplateName, DateEntered, HDUserID, CallType, ReceivedBy, CallStatusID, Subject, SolutionTypeID, PriorityID, QueueID, UserID) " &
-               "VALUES ('Backup check', '2026/12/01 09:00:00', 1, 2, 3, 1, 'Check the backups', 1, 3, 1, 0)")
+        RunSql("INSERT INTO tbl_CallTemplates (TemplateName, DateEntered, HDUserID, CallType, ReceivedBy, CallStatusID, Subject, SolutionTypeID, PriorityID, QueueID, UserID, Key2) " &
+               "VALUES ('Backup check', '2026/12/01 09:00:00', 1, 2, 3, 1, 'Check the backups', 1, 3, 1, 0, 1)")
         Dim intTemplateID As Integer = CInt(RunSql("SELECT TemplateID FROM tbl_CallTemplates WHERE TemplateName = 'Backup check'"))
         RunSql("INSERT INTO tbl_ActionTemplates (TemplateName, ActionTitle, ActionStatusID) VALUES ('Restore test', 'Restore a file', 1)")
         RunSql("INSERT INTO tbl_RecordTemplatesActions (TemplateID, ActionTemplateID, InstanceID, RelativeToID, RelativeToValue) " &
@@ -123,6 +123,7 @@ Public Class WebServicesTests
 
         Assert.True(intCallID > 0)
         Assert.Equal("Check the backups", RunSql("SELECT Subject FROM tbl_Calls WHERE CallID = @p0 AND CallType = 2 AND PriorityID = 3", intCallID))
+        Assert.Contains("Sub-Category: Desktop" & vbCrLf, CStr(RunSql("SELECT Description FROM tbl_CallAudit WHERE CallID = @p0 AND ActionID = 20", intCallID)))
         ' The open confirmation is queued for the mail-out service with the call tag from the settings.
         Assert.Equal("Your call has been logged [Call #" & intCallID & "]", RunSql("SELECT Subject FROM tbl_CallAudit WHERE CallID = @p0 AND ActionID = 21 AND SendMail = 1", intCallID))
         Assert.Equal(#12/24/2026 11:00:00 AM#, RunSql("SELECT DueDate FROM tbl_Actions WHERE CallID = @p0 AND ActionTitle = 'Restore a file'", intCallID))
