@@ -78,7 +78,9 @@ Public Class ApplicationError
         Dim htError As New Hashtable
         htError = CType(Application("System_Errors"), Hashtable)
         Dim oErrorLog As New EventLog
+        If htError Is Nothing Then Exit Sub
         oErrorLog = CType(htError(strKeyID), EventLog)
+        If oErrorLog Is Nothing Then Exit Sub
 
         oErrorLog.URL = oWebServiceSettings.URL
         oErrorLog.Username = oWebServiceSettings.Username
@@ -134,8 +136,8 @@ Public Class ApplicationError
         oErrorLog.SendErrorReport(strMessage)
 
         'Delete error from memory
-        htError.Remove(strKeyID)
         Application.Lock()
+        htError.Remove(strKeyID)
         Application("System_Errors") = htError
         Application.UnLock()
 
