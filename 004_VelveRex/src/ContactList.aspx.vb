@@ -110,9 +110,9 @@ Public Class ContactList : Inherits System.Web.UI.Page
 
             intSortBy = CInt(hdnSortBy.Value)
             intMaxPages = CInt(hdnMaxPages.Value)
-            intPageNum = CInt(txtPageNum.Value)
+            If IsNumeric(txtPageNum.Value) Then intPageNum = CInt(txtPageNum.Value)
             If IsNumeric(hdnDir.Value) Then intDirection = CInt(hdnDir.Value)
-            intPageNum = CInt(txtPageNum.Value) + intDirection
+            intPageNum = intPageNum + intDirection
 
             'Stops Page going below first page
             If intPageNum < 1 Then intPageNum = 1
