@@ -85,7 +85,11 @@ Public Class ContactSelection
                 Case 2
                     If strContactID <> "" Then
                         strOrganizationID = GetAllOrganizationForContact(strContactID)
-                        Display_Contacts(strOrganizationID, strContactID)
+                        If strOrganizationID <> "" Then
+                            Display_Contacts(strOrganizationID, strContactID)
+                        Else
+                            selContacts.Items.Clear()
+                        End If
                     Else
                         Response.Redirect("Denied.aspx")
                     End If
@@ -122,17 +126,18 @@ Public Class ContactSelection
 
         SQLdb = New SqlDatabase(strConnect)
         drContacts = SQLdb.ExecuteReader(CommandType.Text, strSQL)
+        Try
 
         While drContacts.Read
 
-            Dim strFirstName As String = CStr(drContacts("FirstName"))
+            Dim strFirstName As String = drContacts("FirstName").ToString
             Dim strMiddleName As String
             If Not IsDBNull(drContacts("MiddleName")) Then
                 strMiddleName = " " & CStr(drContacts("MiddleName"))
             Else
                 strMiddleName = ""
             End If
-            Dim strLastName As String = CStr(drContacts("LastName"))
+            Dim strLastName As String = drContacts("LastName").ToString
 
             strDisplayName = strLastName & ", " & strFirstName
 
@@ -178,7 +183,9 @@ Public Class ContactSelection
 
             counter = counter + 1
         End While
-        drContacts.Close()
+        Finally
+            drContacts.Close()
+        End Try
         drContacts = Nothing
 
 
