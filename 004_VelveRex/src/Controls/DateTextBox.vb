@@ -33,6 +33,9 @@ Namespace Controls
 
         Public Property allowNull() As Boolean
             Get
+                If ViewState("allowNull") Is Nothing Then
+                    Return _allowNull
+                End If
                 allowNull = CBool(ViewState("allowNull"))
             End Get
             Set(ByVal Value As Boolean)
@@ -60,6 +63,10 @@ Namespace Controls
 
         Public Property Max() As Date
             Get
+                If ViewState("maxDate") Is Nothing Then
+                    Return ConvertDate("maxDate", _max)
+                End If
+
                 'Do not allow max date to be after SQL max date 12/31/9999
                 If CDate(ViewState("maxDate")) > ConvertDate("maxDate", "12/31/9999") Then
                     ViewState("maxDate") = "12/31/9999"
