@@ -19,6 +19,7 @@ Namespace Controls
         Public Property Min() As Decimal
 
             Get
+                If ViewState("MinNum") Is Nothing Then Return _min
                 Return CType(ViewState("MinNum"), Decimal)
             End Get
             Set(ByVal Value As Decimal)
@@ -29,6 +30,7 @@ Namespace Controls
 
         Public Property Max() As Decimal
             Get
+                If ViewState("MaxNum") Is Nothing Then Return _max
                 Return CType(ViewState("MaxNum"), Decimal)
             End Get
             Set(ByVal Value As Decimal)
@@ -94,6 +96,8 @@ Namespace Controls
 
             strMinErrMessage = strName & " must be >= " & Me.Min
             strMaxErrMessage = strName & " must be <= " & Me.Max
+
+            If strTextValue.Length = 0 AndAlso Me.allowNull Then Exit Sub
 
             ' already validated so don't need TryParse() here
             msngTemp = CDec(strTextValue)
