@@ -91,6 +91,7 @@ Public Class Custom_Button_Bar
             imgCB = CType(FindControl("imgCB" & intFileLoop.ToString), Image)
             ltCB = CType(FindControl("ltCB" & intFileLoop.ToString), Literal)
             ltCBCommand = CType(FindControl("ltCBCommand" & intFileLoop.ToString), Literal)
+            If imgCB Is Nothing OrElse ltCB Is Nothing OrElse ltCBCommand Is Nothing Then Exit For
 
             If objButton.ImageURL = "" Then
                 imgCB.Visible = False
