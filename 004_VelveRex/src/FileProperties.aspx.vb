@@ -194,6 +194,7 @@ Public Class FileProperties
 
         Dim dr As SqlDataReader
         dr = db.ExecuteReader(cmd)
+        Try
 
         ' Only the first row is used. When no row matches, the labels and icon keep whatever
         ' the page markup gives them.
@@ -218,8 +219,10 @@ Public Class FileProperties
 
         ' The reader holds its connection until it is closed, so Close must run after the last
         ' column read.
+        Finally
         dr.Close()
         dr = Nothing
+        End Try
 
     End Sub
 
