@@ -70,6 +70,7 @@ Partial Class _Function
             CheckSecurityProfile()
         Else
             'Save and Remain
+            CheckSecurityProfile()
             If IsNumeric(hdnSave.Value) Then
                 If intReadonly <> 1 Then
                     SaveFunctionInformation()
