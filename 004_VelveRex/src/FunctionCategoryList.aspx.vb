@@ -65,7 +65,7 @@ Partial Class FunctionCategoryList
         If objArgs.Item.ItemType = ListItemType.Item Or objArgs.Item.ItemType = ListItemType.AlternatingItem Then
             Dim objView As DataRowView = CType(objArgs.Item.DataItem, DataRowView)
             objArgs.Item.Attributes("style") = "cursor:'default'"
-            objArgs.Item.Attributes("onclick") = "CmdRecordClick(this, '" + objView("FunctionCategoryID").ToString + "', '" & CStr(objView("FunctionCategory")) & "');"
+            objArgs.Item.Attributes("onclick") = "CmdRecordClick(this, '" + objView("FunctionCategoryID").ToString + "', '" & HttpUtility.JavaScriptStringEncode(CStr(objView("FunctionCategory"))) & "');"
         End If
     End Sub
 End Class
