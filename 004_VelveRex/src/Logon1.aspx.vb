@@ -134,11 +134,15 @@ Public Class Logon1
 
         Catch oException
 
-            lblLabel1.Text = "Error Accessing Database.<br />" & oException.Message & "<br />" & oException.Source
+            lblLabel1.Text = "Error Accessing Database.<br />"
 
-            lblLabel1.Text = "<BR />" & lblLabel1.Text & ControlChars.NewLine & strSQL
+            lblLabel1.Text = "<BR />" & lblLabel1.Text
 
             Exit Sub
+        Finally
+            If oDataReader IsNot Nothing AndAlso Not oDataReader.IsClosed Then
+                oDataReader.Close()
+            End If
         End Try
 
         If blnAuthenticated Then
