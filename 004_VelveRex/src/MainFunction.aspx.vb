@@ -107,12 +107,12 @@ Public Class MainFunction
             intSortBy = CInt(hdnSortBy.Value)
 
             intMaxPages = CInt(hdnMaxPages.Value)
-            intPageNum = CInt(txtPageNum.Value)
+            If IsNumeric(txtPageNum.Value) Then intPageNum = CInt(txtPageNum.Value)
             If IsNumeric(hdnDir.Value) Then
                 intDirection = CInt(hdnDir.Value)
             End If
 
-            intPageNum = CInt(txtPageNum.Value) + intDirection
+            intPageNum = intPageNum + intDirection
 
             If intPageNum < 1 Then
                 intPageNum = 1
@@ -317,11 +317,13 @@ Public Class MainFunction
 
                         If CInt(strSearchWithin) = intField Then
 
-                            If strTempLIKE = "" Then
-                                strTempLIKE = strFieldName & " Like '%" & strWords(intWord) & "%' "
-                            Else
-                                strTempLIKE = strTempLIKE & " Or " & strFieldName & " Like '%" & strWords(intWord) & "%' "
-                            End If
+                            For intWord = 0 To intIndex
+                                If strTempLIKE = "" Then
+                                    strTempLIKE = strFieldName & " Like '%" & strWords(intWord) & "%' "
+                                Else
+                                    strTempLIKE = strTempLIKE & " Or " & strFieldName & " Like '%" & strWords(intWord) & "%' "
+                                End If
+                            Next
 
                         End If
 
@@ -367,6 +369,7 @@ Public Class MainFunction
         End If
 
         drSearchFields = Nothing
+        If strFilter = "" Then strFilter = "1=0"
         strFilter = "(" & strFilter & ") "
         Return strFilter
     End Function

@@ -116,6 +116,10 @@ Public Class FunctionCorrespondenceTests
         objPage = objBrowser.Post("MainFunction.aspx", New Dictionary(Of String, String) From {{"hdnKeywords", "Ballroom " & strTag}, {"hdnUsing", "0"}, {"hdnSearchWithin", "2"},
                                                                                              {"hdnDateField", "1"}, {"hdnSDate", strFutureDate}, {"hdnEDate", strFutureDate}})
         Assert.Contains(">Gala " & strTag & "<", objPage.Html)
+        ' Any word: the second word finds it when the first finds nothing.
+        objPage = objBrowser.Post("MainFunction.aspx", New Dictionary(Of String, String) From {{"hdnKeywords", "Nomatch Ballroom"}, {"hdnUsing", "0"}, {"hdnSearchWithin", "2"},
+                                                                                             {"hdnDateField", "1"}, {"hdnSDate", strFutureDate}, {"hdnEDate", strFutureDate}})
+        Assert.Contains(">Gala " & strTag & "<", objPage.Html)
     End Sub
 
     <Fact>
