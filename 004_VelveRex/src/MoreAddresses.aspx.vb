@@ -155,8 +155,8 @@ Public Class MoreAddresses
         Dim objDBCommand As System.Data.Common.DbCommand
 
         ' Organizations list addresses numbered above 1; every other parent type lists those above
-        ' 2. hdnParentTypeID must be numeric here or CInt fails.
-        If CInt(hdnParentTypeID.Value) = ParentType.Organization Then
+        ' 2. A missing or non-numeric hdnParentTypeID is treated as not an organization.
+        If IsNumeric(hdnParentTypeID.Value) AndAlso CInt(hdnParentTypeID.Value) = ParentType.Organization Then
             strReqCriteria = " Where AddressNumber > 1 "
         Else
             strReqCriteria = " Where AddressNumber > 2 "
