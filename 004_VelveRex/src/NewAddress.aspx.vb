@@ -200,7 +200,7 @@ Partial Public Class NewAddress
                     Else
                         intReadonly = 1
                     End If
-                ElseIf oSecurity.CanViewPrivate = False Then
+                ElseIf chkPrivate.Checked = True AndAlso oSecurity.CanViewPrivate = False Then
                     Response.Redirect("Denied.aspx")
                 ElseIf oSecurity.CanEditPrivate = False Then
                     intReadonly = 1
