@@ -307,11 +307,12 @@ Public Class Organization
             If dr.Read Then
                 intReadonly = 1
             Else
-                Dim strUpdate As String = "Update tbl_VCRMOrganization Set RecordLockedBy = @UserID WHERE OrganizationID = @OrganizationID"
+                Dim strUpdate As String = "Update tbl_VCRMOrganization Set RecordLockedBy = @UserID WHERE OrganizationID = @OrganizationID AND (RecordLockedBy IS NULL OR RecordLockedBy = 0)"
                 dbCommand = dbSecProfile.GetSqlStringCommand(strUpdate)
                 dbSecProfile.AddInParameter(dbCommand, "UserID", SqlDbType.Int, oUserDetails.UserID)
                 dbSecProfile.AddInParameter(dbCommand, "OrganizationID", SqlDbType.VarChar, hdnOrganizationID.Value)
                 Dim intResult As Integer = dbSecProfile.ExecuteNonQuery(dbCommand)
+                If intResult = 0 Then intReadonly = 1
             End If
             dr.Close()
             dr = Nothing
@@ -810,7 +811,7 @@ Public Class Organization
         If hdnOrganizationID.Value <> "" Then
 
             'Order ascending(as default) and for each add a line to a javascript array.
-            strSQL = "Select * From tbl_VCRMOrganizationCategory  Where OrganizationID = @OrganizationID"
+            strSQL = "Select * From tbl_VCRMOrganizationCategory  Where OrganizationID = @OrganizationID Order By LevelID"
             Dim dbSecProfile As New SqlDatabase(strConnect)
             Dim dbCommand As DbCommand = dbSecProfile.GetSqlStringCommand(strSQL)
             dbSecProfile.AddInParameter(dbCommand, "OrganizationID", SqlDbType.VarChar, hdnOrganizationID.Value)
