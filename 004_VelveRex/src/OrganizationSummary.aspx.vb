@@ -50,6 +50,8 @@ Public Class OrganizationSummary
         hshSystemLabels = Me.oVelveRexGlobalSettings.SysLabels
         If Not Page.IsPostBack Then
             Dim strOrganizationID As String = Request.QueryString("OrganizationID")
+            Dim gCheckOrganizationID As Guid
+            If Not Guid.TryParse(strOrganizationID, gCheckOrganizationID) Then strOrganizationID = ""
 
             If strOrganizationID <> "" Then
                 oOrganizationDetails.OrganizationID = New Guid(strOrganizationID)
