@@ -87,7 +87,7 @@ Public Class PrimaryCategoryList
             objArgs.Item.Attributes("style") = "cursor:'default'"
 
             ' Add the javascript for highlighting the current row
-            objArgs.Item.Attributes("onclick") = "CmdRecordClick(this, '" & DataRowView1("PrimaryCategoryID").ToString() & "', '" & DataRowView1("PrimaryCategory") & "');"
+            objArgs.Item.Attributes("onclick") = "CmdRecordClick(this, '" & DataRowView1("PrimaryCategoryID").ToString() & "', '" & HttpUtility.JavaScriptStringEncode(DataRowView1("PrimaryCategory").ToString()) & "');"
 
         End If
     End Sub
