@@ -75,16 +75,16 @@ Public Class ScheduledMaintenance
                 intDefaultSortBy = CInt(hdnSortBy.Value)
             End If
         Else
-            ' Postbacks assume these hidden and text fields hold integers; CInt throws on anything
-            ' else.
+            ' Postbacks assume the hidden field holds an integer; CInt throws on anything else. A
+            ' page number box that does not hold a number leaves the page at 1.
             intMaxPages = CInt(hdnMaxPages.Value)
-            intPageNum = CInt(txtPageNum.Value)
+            If IsNumeric(txtPageNum.Value) Then intPageNum = CInt(txtPageNum.Value)
 
             If IsNumeric(hdnDir.Value) Then intDirection = CInt(hdnDir.Value)
 
             ' The new page is the page in the box plus the Prev/Next step. For example, page 3
             ' with direction -1 gives page 2.
-            intPageNum = CInt(txtPageNum.Value) + intDirection
+            intPageNum = intPageNum + intDirection
 
             If intPageNum < 1 Then intPageNum = 1
             ' With zero records the maximum is 0, so this second clamp leaves the page at 0 even
