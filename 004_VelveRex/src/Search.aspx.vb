@@ -62,6 +62,7 @@ Public Class Search
                     strActionForm = "MainFunction.aspx"
                 End If
             Else
+                intParentTypeID = ParentType.Organization
                 SetupSearchForOrganizations()
                 strActionForm = "OrganizationList.aspx"
             End If
