@@ -75,6 +75,7 @@ Public Class SecurityGroups
         strSQL = "SELECT * From tbl_VCRMSecurityProfiles  Order By ProfileName"
         objDatabase = New SqlDatabase(strConnect)
         dtrView = objDatabase.ExecuteReader(CommandType.Text, strSQL)
+        Try
         Do While dtrView.Read
 
             strSecurityBy = dtrView("ProfileName")
@@ -82,8 +83,10 @@ Public Class SecurityGroups
             selSecurityGroup.Items.Add(New ListItem(strSecurityBy, dtrView("SecProfileID")))
 
         Loop
+        Finally
         dtrView.Close()
         dtrView = Nothing
+        End Try
 
 
     End Sub
