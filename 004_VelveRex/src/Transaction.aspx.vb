@@ -96,18 +96,23 @@ Public Class Transaction
                 If hdnDelete.Value = "1" Then
                     Delete_Transaction()
                     Clear_Details()
+                Else
+                    objTransactionDetails.AccountCodeID = selAccountCode.Items.Item(selAccountCode.SelectedIndex).Value
+                    objTransactionDetails.TaxCodeID = selTaxCode.Items.Item(selTaxCode.SelectedIndex).Value
                 End If
             End If
             intSortBy = CInt(hdnSortBy.Value)
 
             intMaxPages = CInt(hdnMaxPages.Value)
-            intPageNum = CInt(txtPageNum.Value)
+            If IsNumeric(txtPageNum.Value) = True Then
+                intPageNum = CInt(txtPageNum.Value)
+            End If
 
             If IsNumeric(hdnDir.Value) = True Then
                 intDirection = CInt(hdnDir.Value)
             End If
 
-            intPageNum = CInt(txtPageNum.Value) + intDirection
+            intPageNum = intPageNum + intDirection
 
             If intPageNum < 1 Then intPageNum = 1
 
