@@ -108,6 +108,8 @@ Public Class Venue
             If objUserDetails.UserType <> 1 Then
                 CheckSecurityProfile()
             End If
+            strSelectedCountry = selCountries.Items(selCountries.SelectedIndex).Value
+            strSelectedState = selStates.Items(selStates.SelectedIndex).Value
             If intReadonly <> 1 Then
                 SaveVenueInformation()
                 'Refresh the group as it may have changed during the save process
@@ -176,11 +178,16 @@ Public Class Venue
             Else
                 If CBool(oSecProfile.CanEditRecords) = False Then
                     intReadonly = 1
+                ElseIf Page.IsPostBack AndAlso CBool(oSecProfile.UserInSecurityGroup(CInt(hdnGroupOwnerID.Value))) = False Then
+                    intReadonly = 1
                 End If
             End If
         Else
             If oSecProfile.UserHasSecurityGroup = "" Then
                 Response.Redirect("denied.aspx")
+            End If
+            If Page.IsPostBack AndAlso CInt(hdnGroupOwnerID.Value) <> intDefaultOwnerID AndAlso CBool(oSecProfile.UserInSecurityGroup(CInt(hdnGroupOwnerID.Value))) = False Then
+                intReadonly = 1
             End If
         End If
 

@@ -57,6 +57,8 @@ Public Class FunctionCorrespondenceTests
         Assert.Equal("1 Quay St", objFields("txtStreet1"))
         Assert.Equal("2", objFields("selStates"))
         Assert.Contains("value=""" & strVenueID & """>Quay Hall " & strTag & "<", objBrowser.Get("VenueSelection.aspx?updateField=txtVenue").Html)
+        ' Saved and left open, it keeps the state chosen, which the next save stores.
+        Assert.Equal("4", objBrowser.PostBack(objPage, "selStates", "4", "hdnSave", "1").Fields()("selStates"))
 
         objPage = objBrowser.PostBack(objBrowser.Get("manageVenues.aspx"), "hdnVenueID", strVenueID, "hdnDelete", "1")
         Assert.Equal("/ManageVenues.aspx", New Uri(objPage.Location).AbsolutePath)
