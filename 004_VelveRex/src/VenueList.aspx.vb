@@ -94,10 +94,10 @@ Public Class VenueList
         Else
             intSortBy = CInt(hdnSortBy.Value)
             intMaxPages = CInt(hdnMaxPages.Value)
-            intPageNum = CInt(txtPageNum.Value)
+            If IsNumeric(txtPageNum.Value) Then intPageNum = CInt(txtPageNum.Value)
 
             If IsNumeric(hdnDir.Value) Then intDirection = CInt(hdnDir.Value)
-            intPageNum = CInt(txtPageNum.Value) + intDirection
+            intPageNum = intPageNum + intDirection
 
             If intPageNum < 1 Then intPageNum = 1
             If intPageNum > intMaxPages Then intPageNum = intMaxPages
