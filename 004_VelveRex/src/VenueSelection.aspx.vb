@@ -74,13 +74,15 @@ Public Class VenueSelection
         oVenues = New SqlDatabase(strConnect)
         rdrVenues = oVenues.ExecuteReader(CommandType.Text, strSQL)
 
-        While rdrVenues.Read()
-            strVenueName = CStr(rdrVenues("VenueName1"))
-            strVenueID = rdrVenues("VenueID").ToString()
-            selVenues.Items.Add(New System.Web.UI.WebControls.ListItem(strVenueName, strVenueID))
-        End While
-
-        rdrVenues.Close()
+        Try
+            While rdrVenues.Read()
+                strVenueName = CStr(rdrVenues("VenueName1"))
+                strVenueID = rdrVenues("VenueID").ToString()
+                selVenues.Items.Add(New System.Web.UI.WebControls.ListItem(strVenueName, strVenueID))
+            End While
+        Finally
+            rdrVenues.Close()
+        End Try
         rdrVenues = Nothing
     End Sub
 
