@@ -38,7 +38,11 @@ Public Class ViewErrorReport
 
             objTable = CType(Application("System_Errors"), Hashtable)
             Dim objData As New EventLog
-            objData = CType(objTable(strTimeStamp), EventLog)
+            If Not objTable Is Nothing AndAlso Not strTimeStamp Is Nothing Then objData = CType(objTable(strTimeStamp), EventLog) Else objData = Nothing
+            If objData Is Nothing Then
+                Me.Page.DataBind()
+                Return
+            End If
 
             strDateCreated = objData.DateRecorded
             strCompanyName = objData.CompanyName

@@ -52,22 +52,25 @@ Public Class StartPageTests
     <Fact>
     Public Sub PageThatThrows_IsRecordedShownAndSentAsErrorReport()
         Dim objBrowser As Browser = objSite.Browser("admin", "admin")
-        Dim objPage As WebPage = objBrowser.Get("ViewErrorReport.aspx?ReportID=no-such-report")
+        Dim objPage As WebPage = objBrowser.Get("Transaction.aspx")
         Assert.Equal(302, objPage.Status)
         Assert.StartsWith(objSite.Url & "OpenError.aspx?ErrorID=", objPage.Location)
         Dim strErrorID As String = objPage.Location.Substring(objPage.Location.IndexOf("=") + 1)
 
         Dim strReport As String = objBrowser.Get("ViewErrorReport.aspx?ReportID=" & strErrorID).Text("lblReport")
-        Assert.Contains("Error Page:  /ViewErrorReport.aspx", strReport)
-        Assert.Contains("System.NullReferenceException", strReport)
+        Assert.Contains("Error Page:  /Transaction.aspx", strReport)
+        Assert.Contains("System.FormatException", strReport)
         Assert.Contains("User: admin", strReport)
 
         objPage = objBrowser.Get("ApplicationError.aspx?ErrorID=" & strErrorID)
         objPage = objBrowser.PostBack(objPage, "hdnSend", "1")
         Assert.Contains("onload=""CmdReportSent();""", objPage.Html)
         Dim strSent As String = File.ReadAllText(Directory.GetFiles(objSite.ErrorLogFolder, "report-*.html").Single())
-        Assert.Contains("/ViewErrorReport.aspx", strSent)
-        Assert.Contains("System.NullReferenceException", strSent)
-        Assert.Equal(302, objBrowser.Get("ViewErrorReport.aspx?ReportID=" & strErrorID).Status)
+        Assert.Contains("/Transaction.aspx", strSent)
+        Assert.Contains("System.FormatException", strSent)
+        Assert.Equal(200, objBrowser.PostBack(objPage, "hdnSend", "1").Status)
+        objPage = objBrowser.Get("ViewErrorReport.aspx?ReportID=" & strErrorID)
+        Assert.Equal(200, objPage.Status)
+        Assert.DoesNotContain("/Transaction.aspx", objPage.Text("lblReport"))
     End Sub
 End Class
