@@ -118,11 +118,11 @@ Public Class Correspondence
 
             intSortBy = CInt(hdnSortBy.Value)
             intMaxPages = CInt(hdnMaxPages.Value)
-            intPageNum = CInt(txtPageNum.Value)
+            If (IsNumeric(txtPageNum.Value) = True) Then intPageNum = CInt(txtPageNum.Value)
             If (IsNumeric(hdnDir.Value) = True) Then
                 intDirection = CInt(hdnDir.Value)
             End If
-            intPageNum = CInt(txtPageNum.Value) + intDirection
+            intPageNum = intPageNum + intDirection
 
             If (intPageNum < 1) Then intPageNum = 1
             If (intPageNum > intMaxPages) Then intPageNum = intMaxPages
@@ -151,14 +151,20 @@ Public Class Correspondence
         Dim objHTMLInputHidden As HTMLInputHidden
         Dim db As New SqlDatabase(strConnect)
 
+        If (CInt(hdnTypeID.Value) <> 3 OrElse CheckSecurityProfile() = False) Then
+            hdnDelete.Value = "0"
+            Exit Sub
+        End If
+
         For Each objSavedRowsItem In dgCorrespondences.Items
             objCheckBox = CType(dgCorrespondences.Items(intRowCounter).FindControl("chkDelete"), CheckBox)
             objHTMLInputHidden = CType(dgCorrespondences.Items(intRowCounter).FindControl("hdnCorrespondenceID"), HTMLInputHidden)
             If (objCheckBox.Checked = True) Then
                 strCorrespondenceID = objHTMLInputHidden.Value
-                strSQL = "Delete From tbl_VCRMCorrespondence Where CorrespondenceID = @CorrespondenceID"
+                strSQL = "Delete From tbl_VCRMCorrespondence Where CorrespondenceID = @CorrespondenceID And ParentID = @ParentID"
                 Dim dbDeleteCommand As Common.DbCommand = db.GetSqlStringCommand(strSQL)
                 db.AddInParameter(dbDeleteCommand, "CorrespondenceID", DbType.String, strCorrespondenceID)
+                db.AddInParameter(dbDeleteCommand, "ParentID", DbType.String, hdnFunctionID.Value)
                 intAnswers = db.ExecuteNonQuery(dbDeleteCommand)
             End If
             intRowCounter += 1
@@ -290,7 +296,7 @@ Public Class Correspondence
         objSecurityCheck.UserID = objUserDetails.UserID
         If (objSecurityCheck.IsAdministrator = False) Then
             If (hdnFunctionID.Value <> "") Then
-                If (SecurityProfile.UserInSecurityGroup(CInt(hdnGroupOwnerID.Value)) = False) Then
+                If (IsNumeric(hdnGroupOwnerID.Value) = False OrElse SecurityProfile.UserInSecurityGroup(CInt(hdnGroupOwnerID.Value)) = False) Then
                     blnHasPermission = False
                 Else
                     If (SecurityProfile.CanEditRecords = False) Then
