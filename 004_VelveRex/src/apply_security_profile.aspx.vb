@@ -71,15 +71,18 @@ Public Class apply_security_profile
             'Process list.
             Dim strMemList As String
             strMemList = memlist.Value
-            If IsNumeric(hdnUserID.Value) Then
-                If strMemList <> "" Then
-                    aryMemList = Split(strMemList, ",", -1, CompareMethod.Text)
-                    Delete_UserSecurityProfiles()
-                    Assign_UserSecurityProfiles()
-                Else
-                    'Nothing assigned so lets delete all.
-                    Delete_UserSecurityProfiles()
-                End If
+            If IsNumeric(hdnUserID.Value) AndAlso oSecurityCheck.RunCheck(objUserDetails) AndAlso oSecurityCheck.IsAdministrator Then
+                Using tsProfiles As New System.Transactions.TransactionScope
+                    If strMemList <> "" Then
+                        aryMemList = Split(strMemList, ",", -1, CompareMethod.Text)
+                        Delete_UserSecurityProfiles()
+                        Assign_UserSecurityProfiles()
+                    Else
+                        'Nothing assigned so lets delete all.
+                        Delete_UserSecurityProfiles()
+                    End If
+                    tsProfiles.Complete()
+                End Using
             End If
             'Close this window.
             Response.Redirect("close.htm")
