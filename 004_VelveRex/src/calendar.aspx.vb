@@ -61,9 +61,11 @@ Public Class calendar
                 Calendar1.VisibleDate = Now()
                 TimeBox1.SetFormTime(Now())
             End If
+            ViewState("ActualDate") = CDate(TimeBox1.Time)
         Else
 
             Try
+                dteActualDate = CDate(ViewState("ActualDate"))
                 If intRegion < 0 Then
                     If Format(TimeBox1.Time, "HH:mm:ss") = Format(dteActualDate, "HH:mm:ss") Then
                         'Do Nothing!
