@@ -23,7 +23,7 @@ Public Class ClientUtils
     Public Sub AlertMessage(ByVal tmpPage As Page, ByVal message As String)
 
         Try
-            tmpPage.Response.Write("<script>top.window.alert('" & message & "');</script>")
+            tmpPage.Response.Write("<script>top.window.alert('" & HttpUtility.JavaScriptStringEncode(message) & "');</script>")
         Catch
         End Try
 
