@@ -129,10 +129,13 @@ Public Class ContactSummary
         Dim drContacts As SqlDataReader
         SQLdb = New SqlDatabase(strConnect)
         drContacts = SQLdb.ExecuteReader(CommandType.Text, strSQL)
-        If drContacts.Read Then
-            oContactDetails.OrganizationName = CStr(drContacts("Name1"))
-        End If
-        drContacts.Close()
+        Try
+            If drContacts.Read Then
+                oContactDetails.OrganizationName = CStr(drContacts("Name1"))
+            End If
+        Finally
+            drContacts.Close()
+        End Try
         drContacts = Nothing
 
     End Sub
