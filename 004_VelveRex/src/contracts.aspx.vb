@@ -77,12 +77,12 @@ Public Class ContractList
             'setup to get the next page
             intSortBy = CInt(hdnSortBy.Value)
             intMaxPages = CInt(hdnMaxPages.Value)
-            intPageNum = CInt(txtPageNum.Value)
+            If Not Integer.TryParse(txtPageNum.Value, intPageNum) Then intPageNum = 1
             'see what direction the data grid is being scrolled...
             If IsNumeric(hdnDir.Value) Then
                 intDirection = CInt(hdnDir.Value)
             End If
-            intPageNum = CInt(txtPageNum.Value) + intDirection
+            intPageNum = intPageNum + intDirection
             If intPageNum < 1 Then intPageNum = 1
             If intPageNum > intMaxPages Then intPageNum = intMaxPages
             Show_Contracts_ByPage(intSortBy)
