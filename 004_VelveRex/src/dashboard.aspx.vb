@@ -298,7 +298,7 @@ Public Class reporting_dashboard : Inherits System.Web.UI.Page
                 End If
 
                 'Allocate Years
-                For intLoopIndex = 2000 To 2020
+                For intLoopIndex = 2000 To Math.Max(2020, intTheYear)
                     strListValue = intLoopIndex.ToString
 
                     field4.Items.Add(New ListItem(strListValue, strListValue))
@@ -349,7 +349,7 @@ Public Class reporting_dashboard : Inherits System.Web.UI.Page
                 End If
 
                 'Allocate Years
-                For intLoopIndex = 2000 To 2020
+                For intLoopIndex = 2000 To Math.Max(2020, intTheYear)
                     strListValue = intLoopIndex.ToString
 
                     field7.Items.Add(New ListItem(strListValue, strListValue))
@@ -410,7 +410,7 @@ Public Class reporting_dashboard : Inherits System.Web.UI.Page
         strAvailableParameters = Replace(strAvailableParameters, "&quot;", """")
 
         If strFreeText <> "" Then
-            strAvailableParameters = Replace(strAvailableParameters, "[FREETEXT]", strFreeText)
+            strAvailableParameters = Replace(strAvailableParameters, "[FREETEXT]", HttpUtility.HtmlEncode(strFreeText))
         End If
         If IsDate(strStartDate1) = True Then
             strAvailableParameters = Replace(strAvailableParameters, "[STARTDATE1]", strStartDate1)
@@ -454,6 +454,10 @@ Public Class reporting_dashboard : Inherits System.Web.UI.Page
         intNumParameters = 1
         blnAvailableParametersQuery = False
         If strParametersQuery <> "" Then
+            If QueryCheck(strParametersQuery) = True Then
+                Custom_Query = False
+                Exit Function
+            End If
             objQueryParameters = GetQueryParameters(strParametersQuery)
             intNumParameters = objQueryParameters.Tables(0).Rows.Count
             If intNumParameters = 0 Then
@@ -624,6 +628,7 @@ Public Class reporting_dashboard : Inherits System.Web.UI.Page
                         Next
                     End If
                 Catch exc As Exception
+                    Custom_Query = False
                     Exit Function
                 End Try
 
@@ -770,9 +775,10 @@ Public Class reporting_dashboard : Inherits System.Web.UI.Page
 
                 objHTMLTableCell.Align = "left"
                 objHTMLTableCell.VAlign = "top"
+                strCellValue = ""
                 If Not IsDBNull(objResultsDataSet.Tables(0).Rows(intLoopRow - 1).Item(intCounter - 1)) Then
                     strCellValue = CStr(objResultsDataSet.Tables(0).Rows(intLoopRow - 1).Item(intCounter - 1))
-                    objHTMLTableCell.InnerHtml = strCellValue
+                    objHTMLTableCell.InnerHtml = HttpUtility.HtmlEncode(strCellValue)
                 End If
 
                 objHTMLTableRow.Cells.Add(objHTMLTableCell)
@@ -1237,6 +1243,10 @@ Public Class reporting_dashboard : Inherits System.Web.UI.Page
         End If
 
         If System.Text.RegularExpressions.Regex.IsMatch(strQuery, "\bAPPEND\b", System.Text.RegularExpressions.RegexOptions.IgnoreCase) Then
+            blnNotPermittedKeyword = True
+        End If
+
+        If System.Text.RegularExpressions.Regex.IsMatch(strQuery, "\b(DROP|EXEC|EXECUTE|TRUNCATE|ALTER)\b", System.Text.RegularExpressions.RegexOptions.IgnoreCase) Then
             blnNotPermittedKeyword = True
         End If
 

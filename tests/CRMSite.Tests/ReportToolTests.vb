@@ -34,6 +34,8 @@ Public Class ReportToolTests
         ' Stored: the report runs at once for printing.
         objPage = objBrowser.Get("dashboard.aspx?reportid=" & intReportID)
         Assert.Matches("<td[^>]*>Ada</td><td[^>]*>" & strLastName & "</td>\s*</tr><tr[^>]*><td[^>]*>Bob</td>", objPage.Html)
+        ' The date lists run to this year, which the end date shows.
+        Assert.Equal(CStr(Now.Year), objBrowser.Get("dashboard.aspx").Fields()("field7"))
         ' Posted, with its free text, to Excel: the report table alone.
         objPage = objBrowser.PostBack(objBrowser.Get("dashboard.aspx"), "txtReport", strReport, "txtFreeText", "the test", "startDate", "2026-01-01", "endDate", "2026-02-01", "txtPrint", "1", "rbExport", "rbExport3")
         Assert.Equal("application/vnd.ms-excel", objPage.ContentType)
