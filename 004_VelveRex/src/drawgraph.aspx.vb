@@ -69,6 +69,7 @@ Public Class DrawGraph
         objGraphics.FillRectangle(Brushes.White, 0, 0, 440, 220)
 
         Dim myFont As New Font("Tahoma", 10, FontStyle.Bold)
+        Try
 
         For PieValue = 0 To UBound(strSplitQuery)
             Label = Left(strSplitQuery(PieValue), InStr(strSplitQuery(PieValue), "-") - 1)
@@ -86,8 +87,8 @@ Public Class DrawGraph
             Dim KeyX As Integer = 220
             Dim KeyY As Integer = 10 + (PieValue * 20)
 
-            objGraphics.FillPie(MyBrushes(PieValue), 10, 10, 200, 200, ColourPointer, NextPieAngle)
-            objGraphics.FillRectangle(MyBrushes(PieValue), KeyX, KeyY, 15, 15)
+            objGraphics.FillPie(MyBrushes(PieValue Mod (UBound(MyBrushes) + 1)), 10, 10, 200, 200, ColourPointer, NextPieAngle)
+            objGraphics.FillRectangle(MyBrushes(PieValue Mod (UBound(MyBrushes) + 1)), KeyX, KeyY, 15, 15)
             objGraphics.DrawString(Label & ": " & CInt(Math.Abs(NextPieAngle) / 360 * 100) & "%", myFont, System.Drawing.SystemBrushes.WindowText, New System.Drawing.PointF(KeyX + 20, KeyY))
 
         Next
@@ -96,8 +97,11 @@ Public Class DrawGraph
 
         objBmp.Save(Response.OutputStream, ImageFormat.Gif)
 
+        Finally
+        myFont.Dispose()
         objGraphics.Dispose()
         objBmp.Dispose()
+        End Try
 
     End Sub
 
