@@ -63,6 +63,7 @@ Public Class GetContactPhoto
 
         dr = db.ExecuteReader(cmd)
 
+        Try
         If dr.Read() Then
 
             If Not IsDBNull(dr("ImageFileName1")) Then
@@ -121,14 +122,18 @@ Public Class GetContactPhoto
                     Dim iBitmap As New Drawing.Bitmap(iImage, iOldWidth, iOldHeight)
 
                     If strMimeType = "image/gif" Then
+                        Response.ContentType = "image/png"
                         Dim oPngStream As New System.IO.MemoryStream
                         iBitmap.Save(oPngStream, Drawing.Imaging.ImageFormat.Png)
                         oPngStream.WriteTo(Response.OutputStream)
+                        oPngStream.Dispose()
                     Else
                         iBitmap.Save(Response.OutputStream, iImage.RawFormat)
                     End If
 
                     iBitmap.Dispose()
+                    iImage.Dispose()
+                    iMemStream.Dispose()
 
                 Else
                     Response.BinaryWrite(bytImageBinary)
@@ -138,8 +143,10 @@ Public Class GetContactPhoto
 
         End If
 
+        Finally
         dr.Close()
         dr = Nothing
+        End Try
 
         Response.End()
 
