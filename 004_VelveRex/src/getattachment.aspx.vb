@@ -101,6 +101,7 @@ Public Class getattachment
 
                     Response.AddHeader("Content-Disposition", "filename=" & strFileName)
                     Response.BinaryWrite(bytFileObject)
+                    dr.Close()
                     Response.End()
 
                 End If
@@ -124,7 +125,7 @@ Public Class getattachment
 
         If Len(strFileName) <> 0 Then
 
-            strFileExtension = Mid(strFileName, Len(strFileName) - 2, 3)
+            strFileExtension = Mid(strFileName, InStrRev(strFileName, ".") + 1)
 
             If hshFileTypes.ContainsKey(UCase(strFileExtension)) Then
                 strMimeType = CStr(hshFileTypes(UCase(strFileExtension)))
