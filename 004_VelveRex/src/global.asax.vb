@@ -62,7 +62,7 @@ Public Class [Global]
             Application.UnLock()
 
         Catch eApp As Exception
-
+            System.Diagnostics.Trace.TraceError("Application_Start failed to load global settings: " & eApp.ToString())
         End Try
 
         oVelveRexGlobalSettings = Nothing
@@ -142,15 +142,18 @@ Public Class [Global]
 
             hshAppErrors = New Hashtable
 
-            If Not IsNothing(Application.Item("System_Errors")) Then
-                hshAppErrors = CType(Application.Item("System_Errors"), Hashtable)
-            End If
-
-            hshAppErrors.Add(strErrorID, errorinfo)
-
             Application.Lock()
-            Application("System_Errors") = hshAppErrors
-            Application.UnLock()
+            Try
+                If Not IsNothing(Application.Item("System_Errors")) Then
+                    hshAppErrors = CType(Application.Item("System_Errors"), Hashtable)
+                End If
+
+                hshAppErrors.Add(strErrorID, errorinfo)
+
+                Application("System_Errors") = hshAppErrors
+            Finally
+                Application.UnLock()
+            End Try
 
             Server.ClearError()
 
