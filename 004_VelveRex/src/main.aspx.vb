@@ -235,7 +235,7 @@ Public Class main
 
         Dim oSQLDatabase As SqlDatabase
 
-        If CInt(hdnLogout.Value) = 2 Then
+        If CInt(hdnLogout.Value) = 2 AndAlso oSecurityCheck.RunCheck(oUserDetails) Then
 
             strSQL = "UPDATE tbl_Users SET LoggedIn = 0 WHERE UserID = @UserID"
             oSQLDatabase = New SqlDatabase(strConnect)
