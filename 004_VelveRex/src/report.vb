@@ -78,16 +78,16 @@ Public Class report
         oGetReportDetails.ID = intReportID
         oGetReportDetails.GetReportDetails()
 
-        oGetReportDetails.Name = Replace(oGetReportDetails.Name, "&", "&amp;")
+        oGetReportDetails.Name = Replace(Replace(Replace(oGetReportDetails.Name, "&", "&amp;"), "<", "&lt;"), ">", "&gt;")
 
-        oGetReportDetails.Description = Replace(oGetReportDetails.Description, "&", "&amp;")
+        oGetReportDetails.Description = Replace(Replace(Replace(oGetReportDetails.Description, "&", "&amp;"), "<", "&lt;"), ">", "&gt;")
 
         Dim strReturnXML As String
         strReturnXML = "<ReportDetails>" _
             & "<ReportID>" & oGetReportDetails.ID.ToString & "</ReportID>" _
             & "<ReportName>" & oGetReportDetails.Name & "</ReportName>" _
             & "<Description>" & oGetReportDetails.Description & "</Description>" _
-            & "<Report><![CDATA[" & oGetReportDetails.Report & "]]></Report>" _
+            & "<Report><![CDATA[" & Replace(oGetReportDetails.Report, "]]>", "]]]]><![CDATA[>") & "]]></Report>" _
             & "</ReportDetails>"
 
         strReturnXML = "<SystemReport>" & strReturnXML & "</SystemReport>"
