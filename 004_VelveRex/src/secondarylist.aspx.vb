@@ -78,8 +78,8 @@ Public Class SecondaryCategoryList
 
             Dim drv As DataRowView = objArgs.Item.DataItem
 
-            objArgs.Item.Attributes("style") = "cursor:'default'"
-            objArgs.Item.Attributes("onclick") = "CmdRecordClick(this, '" & drv("SecondaryCategoryID").ToString & "', '" & drv("SecondaryCategory") & "');"
+            objArgs.Item.Attributes("style") = "cursor:default"
+            objArgs.Item.Attributes("onclick") = "CmdRecordClick(this, '" & drv("SecondaryCategoryID").ToString & "', '" & HttpUtility.JavaScriptStringEncode(Convert.ToString(drv("SecondaryCategory"))) & "');"
 
         End If
 
