@@ -102,8 +102,12 @@ Public Class secprofile
             lstSecProfiles.Items.Add(New ListItem(dsOrg.Item("ProfileName"), dsOrg.Item("SecProfileID")))
 
             Dim strDesc As String = dsOrg.Item("ProfileDesc")
+            strDesc = Replace(strDesc, "\", "\\")
             strDesc = Replace(strDesc, "'", "\'")
             strDesc = Replace(strDesc, vbCrLf, "")
+            strDesc = Replace(strDesc, vbLf, "")
+            strDesc = Replace(strDesc, vbCr, "")
+            strDesc = Replace(strDesc, "<", "\u003C")
             strJS1 &= "spDesc[" & intCount & "] = '" & strDesc & "';" & vbCrLf
 
         End While
