@@ -66,7 +66,7 @@ Public Class secprofile_list
         While recProfiles.Read = True
             intCount += 1
 
-            strProfileName = recProfiles.Item("ProfileName")
+            strProfileName = Server.HtmlEncode(CStr(recProfiles.Item("ProfileName")))
 
             strHTML = "<TR class=""style1""><TD WIDTH=""20"" VALIGN=""MIDDLE"" ALIGN=""LEFT"">" & vbCrLf & _
                     "<IMG SRC=""images/people1.gif"" ALT=""Security Profile"" WIDTH=""16"" HEIGHT=""16""></TD>" & vbCrLf & _
