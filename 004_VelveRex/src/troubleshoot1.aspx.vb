@@ -71,7 +71,7 @@ Public Class troubleshoot1
                 If oVelveRexGlobalSettings.EnableBelroLor Then
                     strConnect = oVelveRexGlobalSettings.BelroLorDSN
                 End If
-                Response.Write("Connection: " & strConnect)
+                Response.Write("Connection: " & If(String.IsNullOrEmpty(strConnect), "not set", "set"))
 
                 Dim objectDB As New SqlDatabase(strConnect)
                 Dim objCommand As DbCommand = objectDB.GetSqlStringCommand(strSQL)
