@@ -64,6 +64,10 @@ Public Class user_list
         Dim intReturn As Integer
         Dim strSQL As String = "DELETE FROM tbl_Users WHERE UserID = " & intUserID
 
+        If oVelveRexGlobalSettings.EnableBelroLor Then
+            strConnect = oVelveRexGlobalSettings.BelroLorDSN
+        End If
+
         Dim objectDB As New SqlDatabase(strConnect)
         intReturn = objectDB.ExecuteNonQuery(CommandType.Text, strSQL)
 
@@ -109,7 +113,7 @@ Public Class user_list
 
             Dim strFullnamecleaned As String = Replace(strFullname, "'", "\'")
 
-            objHyper.Text = strFullname
+            objHyper.Text = HttpUtility.HtmlEncode(strFullname)
 
             objArgs.Item.Attributes("onclick") = "cmdSelect(this, '" & intUserID.ToString & "', '" & strFullnamecleaned & "');"
 
