@@ -75,7 +75,7 @@ Public Class wsCheckContact
                     End If
                 Else
                     ' This is the case for un-identified user (manually entered text in an input box).
-                    strXML = strXML & "<Table><ContactID/><FirstName/><MiddleName/><LastName/><AddressID/><OrganizationID/><OrganizationName/><UnknownUser>" & oContactIDAndAddressID(0) & "</UnknownUser></Table>"
+                    strXML = strXML & "<Table><ContactID/><FirstName/><MiddleName/><LastName/><AddressID/><OrganizationID/><OrganizationName/><UnknownUser>" & System.Security.SecurityElement.Escape(oContactIDAndAddressID(0)) & "</UnknownUser></Table>"
                 End If
             Next intCounter
             strXML = strXML & "</NewDataSet>"
@@ -299,6 +299,7 @@ Public Class wsCheckContact
         oAdd.AddInParameter(cmdExists, "ContactID", SqlDbType.NVarChar, ContactID)
         oAdd.AddInParameter(cmdExists, "OrganizationID", SqlDbType.NVarChar, OrganizationID)
         drExists = CType(oAdd.ExecuteReader(cmdExists), SqlClient.SqlDataReader)
+        Try
 
         If Not drExists.Read() Then
             'does not exist so now add
@@ -311,8 +312,10 @@ Public Class wsCheckContact
             If intRowsEffected <> 0 Then AddNewContactOrganization = True
         End If
 
-        drExists.Close()
-        drExists = Nothing
+        Finally
+            drExists.Close()
+            drExists = Nothing
+        End Try
 
 
     End Function
