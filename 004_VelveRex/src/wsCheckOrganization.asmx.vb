@@ -77,8 +77,6 @@ Public Class wsCheckOrganization
         Dim oVelveRexDataSet As DataSet
         Dim strXML As String = "<NewDataSet><NotFound /></NewDataSet>"
 
-        OrganizationName = Replace(OrganizationName, "&", "&amp;")
-
         If ParentTypeID = 2 Then
             strSQL = "SELECT  Distinct TOP " & intSearchSize & " tbl_VCRMOrganization.Name1, tbl_VCRMContactOrganization.OrganizationID " & _
                         "FROM tbl_VCRMContactOrganization " & _
@@ -110,8 +108,6 @@ Public Class wsCheckOrganization
         Dim oXmlDoc As New XmlDocument
         Dim oVelveRexDataSet As DataSet
         Dim strXML As String = "<NewDataSet><NotFound /></NewDataSet>"
-
-        OrganizationName = Replace(OrganizationName, "&", "&amp;")
 
         If ContactID <> "" Then
             strSQL = "SELECT  Distinct TOP " & intSearchSize & " tbl_VCRMOrganization.Name1, tbl_VCRMContactOrganization.OrganizationID, tbl_VCRMOrganization.ToBeDeleted " & _

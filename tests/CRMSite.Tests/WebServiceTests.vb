@@ -115,6 +115,10 @@ Public Class WebServiceTests
         Assert.Equal(strOrganizationID, objAnswer.SelectSingleNode("/NewDataSet/Table/OrganizationID").InnerText)
         Assert.Equal("Widgets" & strTag, objAnswer.SelectSingleNode("/NewDataSet/Table/Name1").InnerText)
         Assert.NotNull(CallGet("wsCheckOrganization.asmx/GetOrganizationByName?ContactID=&OrganizationName=Nobody" & strTag).SelectSingleNode("/NewDataSet/NotFound"))
+        ' A name with an ampersand is found as typed.
+        Dim strAmpersandID As String = Guid.NewGuid().ToString()
+        Sql("INSERT INTO tbl_VCRMOrganization (OrganizationID, Name1, Name2, ToBeDeleted, DateEntered, LastUpdated) VALUES (@p0, @p1, '', 0, GETDATE(), GETDATE())", New Guid(strAmpersandID), "Bolts & Nuts" & strTag)
+        Assert.Equal(strAmpersandID, CallGet("wsCheckOrganization.asmx/GetOrganizationByName?ContactID=&OrganizationName=" & Uri.EscapeDataString("Bolts & Nuts" & strTag)).SelectSingleNode("/NewDataSet/Table/OrganizationID").InnerText)
     End Sub
 
     <Fact>
