@@ -50,7 +50,7 @@ Public Class wsCheckVenue
         Dim oVelveRexDataSet As DataSet
         Dim strXML As String = "<NewDataSet><NotFound /></NewDataSet>"
 
-        strSQL = "Select AddressID, VenueID, VenueName1 From tbl_VCRMVenue INNER JOIN tbl_VCRMAddresses ON tbl_VCRMAddresses.ParentID = tbl_VCRMVenue.VenueID Where ParentTypeID = 3 And VenueName1 LIKE @VenueName OR  VenueName2 LIKE @VenueName"
+        strSQL = "Select AddressID, VenueID, VenueName1 From tbl_VCRMVenue INNER JOIN tbl_VCRMAddresses ON tbl_VCRMAddresses.ParentID = tbl_VCRMVenue.VenueID Where ParentTypeID = 3 And (VenueName1 LIKE @VenueName OR  VenueName2 LIKE @VenueName)"
         Dim db As New Microsoft.Practices.EnterpriseLibrary.Data.Sql.SqlDatabase(strConnect)
         Dim dbCommand As System.Data.Common.DbCommand = db.GetSqlStringCommand(strSQL)
         db.AddInParameter(dbCommand, "VenueName", Data.SqlDbType.NVarChar, VenueName & "%")
@@ -67,7 +67,7 @@ Public Class wsCheckVenue
         Dim oVelveRexDataSet As DataSet
         Dim strXML As String = "<NewDataSet><NotFound /></NewDataSet>"
 
-        strSQL = "Select AddressID, VenueID, VenueName1 From tbl_VCRMVenue INNER JOIN tbl_VCRMAddresses ON tbl_VCRMAddresses.ParentID = tbl_VCRMVenue.VenueID Where ParentTypeID = 3 And VenueName1 = @VenueName OR  VenueName2 = @VenueName"
+        strSQL = "Select AddressID, VenueID, VenueName1 From tbl_VCRMVenue INNER JOIN tbl_VCRMAddresses ON tbl_VCRMAddresses.ParentID = tbl_VCRMVenue.VenueID Where ParentTypeID = 3 And (VenueName1 = @VenueName OR  VenueName2 = @VenueName)"
         Dim db As New Microsoft.Practices.EnterpriseLibrary.Data.Sql.SqlDatabase(strConnect)
         Dim dbCommand As System.Data.Common.DbCommand = db.GetSqlStringCommand(strSQL)
         db.AddInParameter(dbCommand, "VenueName", Data.SqlDbType.NVarChar, If(VenueName, ""))
