@@ -168,8 +168,12 @@ Public Class CustomContact1
 
             If dsMyDS.Tables(0).Rows.Count > 0 Then
                 'DO UPDATE
-                strSQL = "Update tbl_OBTAFENContactExtend SET ContactID = @ContactID, OrganizationID = @OrganizationID, DateStarted = @DateStarted, DateResigned = @DateResigned, CITBNo = @CITBNo " & _
-                    " Where ContactID = '" & _guidContactID.ToString & "'"
+                strSQL = "Update tbl_OBTAFENContactExtend SET ContactID = @ContactID, DateStarted = @DateStarted, DateResigned = @DateResigned, CITBNo = @CITBNo"
+                ' With no organisation set, the stored organisation is left as it is.
+                If Not _guidOrganizationID.Equals(Guid.Empty) Then
+                    strSQL += ", OrganizationID = @OrganizationID"
+                End If
+                strSQL += " Where ContactID = '" & _guidContactID.ToString & "'"
                 ' With no organisation set, every row for this contact is updated.
                 If Not _guidOrganizationID.Equals(Guid.Empty) Then
                     strSQL += " AND OrganizationID = '" & _guidOrganizationID.ToString & "'"
