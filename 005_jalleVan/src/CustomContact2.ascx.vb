@@ -130,7 +130,7 @@ Public Class CustomContact2
             objReader = SqlHelper.ExecuteReader(_strConnect, CommandType.Text, strSQL)
             If objReader.Read() Then
                 If Not IsDBNull(objReader("CITBNo")) Then
-                    lblCITBNo.Text = CStr(objReader("CITBNo"))
+                    lblCITBNo.Text = System.Web.HttpUtility.HtmlEncode(CStr(objReader("CITBNo")))
                 End If
             End If
             objReader.Close()
