@@ -125,6 +125,7 @@ Public Class CustomOrganization1
         ' insert path. The update names the organisation in its WHERE text instead.
         Dim dbParams As SqlParameter() = New SqlParameter(9) {}
         Dim dfSystemDate As New DateFormat
+        Dim strMembershipValue As String = "@MembershipID"
 
         dfSystemDate.Region = _intRegion
         If Not _guidOrganizationID.Equals(System.Guid.Empty) Then
@@ -165,7 +166,8 @@ Public Class CustomOrganization1
             If IsNumeric(txtMemberID.Value) Then
                 dbParams(6).Value = CInt(txtMemberID.Value)
             ElseIf txtMemberID.Value = "Auto" Then
-                dbParams(6).Value = GetNextMembershipID()
+                dbParams(6).Value = DBNull.Value
+                strMembershipValue = "(SELECT ISNULL(MAX(MembershipID), 0) + 1 FROM tbl_OBTAFENOrganizationExtend WITH (UPDLOCK, HOLDLOCK))"
             Else
                 dbParams(6).Value = DBNull.Value
             End If
@@ -193,14 +195,14 @@ Public Class CustomOrganization1
 
             ' Updates the existing row for this organisation, or inserts one when none exists.
             If dsCheck.Tables(0).Rows.Count > 0 Then
-                strSQL = "UPDATE tbl_OBTAFENOrganizationExtend SET CITBNo = @CITBNo, OperationalZip = @OperationalZip, PeakStartTime = @PeakStartTime, PeakEndTime = @PeakEndTime, OffPeakStartTime = @OffPeakStartTime, OffPeakEndTime = @OffPeakEndTime, MembershipID = @MembershipID, DateJoined = @DateJoined, DateSuspended = @DateSuspended  WHERE OrganizationID = '" & _guidOrganizationID.ToString & "'"
+                strSQL = "UPDATE tbl_OBTAFENOrganizationExtend SET CITBNo = @CITBNo, OperationalZip = @OperationalZip, PeakStartTime = @PeakStartTime, PeakEndTime = @PeakEndTime, OffPeakStartTime = @OffPeakStartTime, OffPeakEndTime = @OffPeakEndTime, MembershipID = " & strMembershipValue & ", DateJoined = @DateJoined, DateSuspended = @DateSuspended  WHERE OrganizationID = '" & _guidOrganizationID.ToString & "'"
             Else
                 dbParams(9) = New SqlParameter("@OrganizationID", SqlDbType.UniqueIdentifier, 16, "OrganizationID")
                 dbParams(9).Value = _guidOrganizationID
 
                 strExtendFields = "(CITBNo, OperationalZip, PeakStartTime, PeakEndTime, OffPeakStartTime, OffPeakEndTime, MembershipID, DateJoined, DateSuspended, OrganizationID)"
-                strExtendParams = "(@CITBNo, @OperationalZip, @PeakStartTime, @PeakEndTime, @OffPeakStartTime, @OffPeakEndTime, @MembershipID, @DateJoined, @DateSuspended, @OrganizationID)"
-                strSQL = "INSERT INTO tbl_OBTAFENOrganizationExtend " & strExtendFields & " Values " & strExtendParams
+                strExtendParams = "@CITBNo, @OperationalZip, @PeakStartTime, @PeakEndTime, @OffPeakStartTime, @OffPeakEndTime, " & strMembershipValue & ", @DateJoined, @DateSuspended, @OrganizationID"
+                strSQL = "INSERT INTO tbl_OBTAFENOrganizationExtend " & strExtendFields & " SELECT " & strExtendParams
             End If
 
             intCount = SqlHelper.ExecuteNonQuery(_strConnect, CommandType.Text, strSQL, dbParams)
