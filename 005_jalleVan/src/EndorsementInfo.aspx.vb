@@ -155,6 +155,7 @@ Public Class EndorsementInfo
         intCount = 0
         Dim dtrEndorsements As SqlClient.SqlDataReader
         dtrEndorsements = Microsoft.ApplicationBlocks.Data.SqlHelper.ExecuteReader(strConnect, CommandType.Text, strSQL)
+        Try
         While dtrEndorsements.Read
             intCount = intCount + 1
             selEndorsements.Items.Add(New ListItem(dtrEndorsements("Endorsement"), dtrEndorsements("EndorsementID")))
@@ -163,7 +164,9 @@ Public Class EndorsementInfo
                 selEndorsements.Items(intCount).Selected = True
             End If
         End While
-        dtrEndorsements.Close()
+        Finally
+            dtrEndorsements.Close()
+        End Try
         dtrEndorsements = Nothing
     End Sub
 
