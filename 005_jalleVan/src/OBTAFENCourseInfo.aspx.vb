@@ -144,7 +144,12 @@ Public Class CourseInfo
         objParams(2) = New SqlParameter("@Cost", SqlDbType.Money, 8, "Cost")
         ' Strips the currency text shown by Get_CourseInfo, e.g. "$1,250.00" becomes "1250.00" for
         ' the Money parameter.
-        objParams(2).Value = Replace(Replace(txtCost.Value, "$", ""), ",", "")
+        Dim strCost As String = Replace(Replace(txtCost.Value, "$", ""), ",", "")
+        If Trim(strCost) = "" Then
+            objParams(2).Value = DBNull.Value
+        Else
+            objParams(2).Value = strCost
+        End If
         objParams(3) = New SqlParameter("@StartDate", SqlDbType.DateTime, 8, "StartDate")
         objParams(3).Value = objDateFormat.CorrectFormat(txtStartDate.Value)
         objParams(4) = New SqlParameter("@EndDate", SqlDbType.DateTime, 8, "EndDate")
