@@ -202,6 +202,7 @@ Public Class TrainingInfo
         Try
             rowsAffected = SqlHelper.ExecuteNonQuery(strConnect, CommandType.Text, strSQL, arParams)
         Catch ex As Exception
+            Throw
         End Try
 
     End Sub
