@@ -408,6 +408,7 @@ Public Class AddressDetails
 
         Dim dbTempDatabase As New SqlDatabase(_strConnectionString)
         Dim objReader As SqlDataReader = DirectCast(dbTempDatabase.ExecuteReader(CommandType.Text, strSQL), SqlDataReader)
+        Try
 
         ' Only the first matching row is read. With none, the method returns False and every field
         ' keeps its earlier value.
@@ -526,6 +527,8 @@ Public Class AddressDetails
                     Else
                         _strWebSiteURL = "http://" & CType(objReader("WebSiteURL"), String)
                     End If
+                Else
+                    _strWebSiteURL = ""
                 End If
             Else
                 _strWebSiteURL = ""
@@ -575,8 +578,10 @@ Public Class AddressDetails
             End If
 
         End If
-        objReader.Close()
-        objReader = Nothing
+        Finally
+            objReader.Close()
+            objReader = Nothing
+        End Try
         Return blnResult
     End Function
     ''' <summary>
