@@ -257,6 +257,7 @@ Public Class BusinessDetails
         Dim CODr As SqlDataReader
         Dim db As Database = New Sql.SqlDatabase(_strConnectionString)
         CODr = db.ExecuteReader(CommandType.Text, strSQL)
+        Try
         If CODr.Read Then
             ' A linked organization takes its names from tbl_VCRMOrganization, so any Name1
             ' and Name2 stored on this row are ignored. The stored names are used only when
@@ -265,6 +266,7 @@ Public Class BusinessDetails
                 _guidOrganizationID = CODr("OrganizationID")
                 GetManagedOrgInfo()
             Else
+                _guidOrganizationID = Guid.Empty
                 If Not IsDBNull(CODr("Name1")) Then
                     _strName1 = CODr("Name1")
                 Else
@@ -368,7 +370,9 @@ Public Class BusinessDetails
                 _strMaintenanceNotes = ""
             End If
         End If
-        CODr.Close()
+        Finally
+            CODr.Close()
+        End Try
         CODr = Nothing
     End Sub
     ''' <summary>
@@ -504,11 +508,22 @@ Public Class BusinessDetails
         Dim MIDr As SqlDataReader
         Dim db As Database = New Sql.SqlDatabase(_strConnectionString)
         MIDr = db.ExecuteReader(CommandType.Text, strSQL)
-        If MIDr.Read Then
-            _strName1 = MIDr("Name1")
-            _strName2 = MIDr("Name2")
-        End If
-        MIDr.Close()
+        Try
+            If MIDr.Read Then
+                If Not IsDBNull(MIDr("Name1")) Then
+                    _strName1 = MIDr("Name1")
+                Else
+                    _strName1 = ""
+                End If
+                If Not IsDBNull(MIDr("Name2")) Then
+                    _strName2 = MIDr("Name2")
+                Else
+                    _strName2 = ""
+                End If
+            End If
+        Finally
+            MIDr.Close()
+        End Try
         MIDr = Nothing
     End Sub
     ''' <summary>

@@ -101,6 +101,12 @@ Public Class LibraryTests
         Assert.Equal("12 345", oLoadedAccount.ABN)
         Assert.Equal(1500.5, oLoadedAccount.CreditLimit)
         Assert.Equal(10, oLoadedAccount.Discount)
+        ' A contact linked to it takes its names, Name2 being NULL.
+        Dim oLinked As New BusinessDetails With {.ConnectionString = strConnect, .ContactID = oContact.ContactID, .OrganizationNumber = 1, .OrganizationID = guidOrganization, .CreatedBy = 1}
+        oLinked.SetContactOrganization()
+        Dim oLoadedLinked As New BusinessDetails With {.ConnectionString = strConnect, .ContactID = oContact.ContactID, .OrganizationNumber = 1}
+        oLoadedLinked.GetContactOrganization()
+        Assert.Equal("Acme Pty", oLoadedLinked.Name1)
     End Sub
 
     <Fact>
