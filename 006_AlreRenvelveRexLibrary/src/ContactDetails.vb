@@ -611,6 +611,7 @@ Public Class ContactDetails
         Dim dbVCRM As New Microsoft.Practices.EnterpriseLibrary.Data.Sql.SqlDatabase(_strConnectionString)
         sqlReader = dbVCRM.ExecuteReader(CommandType.Text, strSQL)
 
+        Try
         If sqlReader.Read = True Then
             blnFound = True
 
@@ -748,8 +749,10 @@ Public Class ContactDetails
             End If
         End If
 
+        Finally
         sqlReader.Close()
         sqlReader = Nothing
+        End Try
 
         Return blnFound
     End Function
