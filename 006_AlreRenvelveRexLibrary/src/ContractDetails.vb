@@ -758,7 +758,7 @@ Public Class ContractDetails
 
         ' The UPDATE runs before the SELECT, so the number returned has already been consumed in
         ' the table. A caller that never saves a contract leaves a gap in the sequence.
-        strSQL = "Update tbl_VCRMCounters SET ContractID = ContractID + 1 WHERE RecID = 1; SELECT ContractID FROM tbl_VCRMCounters WHERE RecID = 1"
+        strSQL = "BEGIN TRAN; Update tbl_VCRMCounters SET ContractID = ContractID + 1 WHERE RecID = 1; SELECT ContractID FROM tbl_VCRMCounters WHERE RecID = 1; COMMIT TRAN"
 
         objDb = New SqlDatabase(_strConnectionString)
         ' The UPDATE produces no result set, so the reader starts on the SELECT's rows.
