@@ -545,10 +545,11 @@ Public Class ContractFinancialDetails
         ' The increment and the read run in one batch on one connection, and the value returned is
         ' the one after the increment. For example, a counter at 41 becomes 42 and 42 is returned.
         ' Each call uses up a number even if no row is ever inserted with it.
-        strGetSQL = "Update tbl_VCRMCounters " & _
+        strGetSQL = "BEGIN TRAN; " & _
+                    "Update tbl_VCRMCounters " & _
                     "SET TransactionID = TransactionID + 1 " & _
                     "WHERE RecID = 1; " & _
-                    "SELECT TransactionID FROM tbl_VCRMCounters WHERE RecID = 1"
+                    "SELECT TransactionID FROM tbl_VCRMCounters WHERE RecID = 1; COMMIT TRAN"
 
         dbSQLServer = New SqlDatabase(_strConnectionString)
 
