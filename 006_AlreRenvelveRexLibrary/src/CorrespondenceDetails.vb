@@ -294,6 +294,7 @@ Public Class CorrespondenceDetails
             dbSQLServer.AddInParameter(cmdGetSQLCommand, "CorrespondenceID", SqlDbType.UniqueIdentifier, _guidCorrespondenceID)
             drGetDetails = CType(dbSQLServer.ExecuteReader(cmdGetSQLCommand), SqlClient.SqlDataReader)
 
+            Try
             If drGetDetails.Read Then
                 blnResult = True
                 If Not IsDBNull(drGetDetails.Item("CorrespondenceID")) Then
@@ -338,8 +339,10 @@ Public Class CorrespondenceDetails
 
             End If
 
+            Finally
             drGetDetails.Close()
             drGetDetails = Nothing
+            End Try
 
         End If
 
