@@ -361,6 +361,8 @@ Public Class GlobalSettings
             oDBase = Nothing
         Catch ex As Exception
             blnOK = False
+        Finally
+            If oDRCursor IsNot Nothing Then oDRCursor.Close()
         End Try
 
         Return blnOK
