@@ -40,7 +40,7 @@ Partial Public Class Service1
                         ' Unlike types 1 and 2, this match is case-sensitive. Each trimmed entry
                         ' must sit between word boundaries, so "bill" matches "the bill" but not
                         ' "billing".
-                        If System.Text.RegularExpressions.Regex.IsMatch(strSourceData, "\b" & aryChecks(rank).Trim & "\b") Then
+                        If System.Text.RegularExpressions.Regex.IsMatch(strSourceData, "\b" & System.Text.RegularExpressions.Regex.Escape(aryChecks(rank).Trim) & "\b") Then
                             CheckRoutingCondition = 1
                             Exit For
                         End If
