@@ -120,7 +120,7 @@ Partial Public Class Service1
             ctlServices = ServiceController.GetServices
             For intCount = 0 To ctlServices.Length - 1
                 ' Any service whose display name matches this service's name, ignoring case, is
-                ' stopped. Errors are swallowed, so a failed stop leaves the service running with
+                ' stopped. Errors are logged; a failed stop still leaves the service running with
                 ' its timer disabled.
                 If ctlServices(intCount).DisplayName.ToUpper = ServiceName.ToUpper Then
                     ctlServices(intCount).Stop()
@@ -128,7 +128,7 @@ Partial Public Class Service1
             Next
             ctlServices = Nothing
         Catch ex As Exception
-
+            WriteToLogFile(strDebugLogFileName, Now() & ">> Unable to stop the service: " & ex.Source & " - " & ex.Message)
         End Try
 
     End Sub
@@ -205,7 +205,8 @@ Partial Public Class Service1
         ' Each pass opens a fresh session, handles only message 1, deletes it and disconnects. In
         ' POP3 a deleted message is removed only when the session ends, so reconnecting lets the
         ' next message move up to number 1. The loop ends only when a pass sets furtherEmails to
-        ' False: on a logon failure, when no messages are left, or when a download fails.
+        ' False: on a logon failure, when no messages are left, when a download fails or when
+        ' message 1 is the one already seen.
         Do While furtherEmails
             ' Attempt to log on to the POP3 server that we've been instructed
             ' to download from.  Note that POP normally listens on port 110.
@@ -260,6 +261,7 @@ Partial Public Class Service1
                 strMessageID = objPOP.GetMessageID(1)
                 If strMessageID_Prev = strMessageID Then
                     blnProcessEmail = False
+                    furtherEmails = False
                     WriteToLogFile(strDebugLogFileName, Now() & ">> Detected previous message id: " & strMessageID_Prev)
                 Else
                     WriteToLogFile(strDebugLogFileName, Now() & ">> Detected new message id: " & strMessageID)
@@ -275,7 +277,7 @@ Partial Public Class Service1
                     ' the POP3 server to your local PC.  If any part of this process fails
                     ' there's no joy and no apparent way of fixing it.  So there's a Try..Catch
                     ' block here to capture such failures.
-                    Dim objStream As FileStream
+                    Dim objStream As FileStream = Nothing
 
                     Dim objMessage As EmailMessage
                     Try
@@ -294,6 +296,7 @@ Partial Public Class Service1
                     Catch ex As Exception
 
                         blnDownloadedSuccessfully = False
+                        If objStream IsNot Nothing Then objStream.Close()
                         ' The failed message stays on the server and this account is not read
                         ' again until the next tick.
                         furtherEmails = False
@@ -339,6 +342,7 @@ Partial Public Class Service1
                         ' "Undeliverable:" is exactly 14 characters, matching the prefix taken at
                         ' 323. A bounce is passed on only if its subject contains the call tag
                         ' prefix. Bounces without it are still deleted from the server at 350.
+                        Try
                         If strEmailSubjectPrefix = "Undeliverable:" Then
                             blnSameEmail = True
                             intFriendlyAddressPos = InStr(strEmailSubject, oGlobalSettings.CallTagPrefix)
@@ -367,10 +371,12 @@ Partial Public Class Service1
 
                         End Try
 
+                        Finally
                         ' The stream must be closed before the file delete below. The delete loop
                         ' runs until the file is gone; any exception from File.Delete ends it
                         ' silently.
                         objStream.Close()
+                        End Try
 
                         ' now delete the message on temporary file.
                         Try
