@@ -75,7 +75,7 @@ Partial Public Class Service1
 
         strSubject = Replace(strSubject, " ", "")
 
-        strPrefix = oGlobalSettings.CallTagPrefix() '"[Ticket #"
+        strPrefix = Replace(oGlobalSettings.CallTagPrefix(), " ", "") '"[Ticket #"
         strSuffix = oGlobalSettings.CallTagSuffix() '"]"
 
         'Initialize Variables
@@ -278,7 +278,7 @@ next_step_Ticket:
 
         strSubject = Replace(strSubject, " ", "")
 
-        strPrefix = oGlobalSettings.TaskTagPrefix() '"[Action #"
+        strPrefix = Replace(oGlobalSettings.TaskTagPrefix(), " ", "") '"[Action #"
         strSuffix = oGlobalSettings.TaskTagSuffix() '"]"
 
         'Initialize Variables
