@@ -177,10 +177,10 @@ Partial Public Class Service1
 
                             intTotalMins = intTotalMins + (intWorkHour * 60) + intWorkMin
 
-                            ' Both bounds are strict, so a call at the exact start or end time, or
-                            ' outside the window, leaves zero minutes today and the whole response
-                            ' time goes to the following weekdays.
-                            If intTotalMins > intStartTime And intTotalMins < intEndTime Then
+                            ' The start bound is inclusive and the end bound strict, so a call at
+                            ' the exact end time, or outside the window, leaves zero minutes today
+                            ' and the whole response time goes to the following weekdays.
+                            If intTotalMins >= intStartTime And intTotalMins < intEndTime Then
                                 intWorkDayMins = intEndTime - intTotalMins
                             End If
                         End If
