@@ -118,9 +118,9 @@ Partial Public Class Service1
             End If
             If strResolution <> "" Then
                 If blnAppendAction = True Then
-                    ' In append mode the timestamp comes first, then the old resolution, then the
-                    ' new text after it, with no separator between them.
-                    oCallActionDetails1.Resolution = objDateTools.DisplayFormat(Now()) & ": " & vbNewLine & vbNewLine & oCallActionDetails1.Resolution & strResolution
+                    ' In append mode the new resolution goes on top with a timestamp, above the
+                    ' existing resolution.
+                    oCallActionDetails1.Resolution = objDateTools.DisplayFormat(Now()) & ": " & strResolution & vbNewLine & vbNewLine & oCallActionDetails1.Resolution
                 Else
                     oCallActionDetails1.Resolution = strResolution
                 End If
