@@ -69,7 +69,9 @@ Partial Public Class Service1
         ' CreateSubKey opens the key under HKEY_LOCAL_MACHINE, or creates it if it is missing, so
         ' the service needs write access there. A missing DSN value gives Nothing, and VB compares
         ' Nothing as equal to "", so the later connection setup is skipped.
-        strConnect = Registry.LocalMachine.CreateSubKey(strRegistryKeyName).GetValue("DSN")
+        Using oRegKey As RegistryKey = Registry.LocalMachine.CreateSubKey(strRegistryKeyName)
+            strConnect = oRegKey.GetValue("DSN")
+        End Using
         ' The connection string is assigned before LoadGlobalSettings is called.
         oGlobalSettings.ConnectionString = strConnect
         oGlobalSettings.LoadGlobalSettings()
@@ -531,7 +533,7 @@ Partial Public Class Service1
             oActionDetails.ConnectionString = strConnect
 
             'If we dont have a temp folder or pop3 profile then log it
-            If strPOP3Profile = "" And strTempFolder = "" Then
+            If strPOP3Profile = "" OrElse strTempFolder = "" Then
                 Logging.WriteToLogFile(strDebugLogFileName, ">> POP3 Server not available")
             End If
         End If

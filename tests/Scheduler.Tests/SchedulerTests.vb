@@ -44,6 +44,10 @@ Public Class SchedulerRun
         NewSchedule("Monthly nth", NewTemplate("Monthly nth check", 1), 3, 1, 1, datBase)
         RunSql("UPDATE tbl_CallSchedules SET WeekOfMonth = 2, DayOfWeek = 3 WHERE ScheduleName = 'Monthly nth'")
         NewSchedule("No template", DBNull.Value, 1, 1, 1, datBase)
+        ' Without an interval there is no next date: the daily one has no weekday flag, the monthly one is due on its day.
+        NewSchedule("No interval", NewTemplate("No interval check", 1), 1, 0, 1, datBase)
+        NewSchedule("Monthly no interval", NewTemplate("Monthly no interval check", 1), 3, 0, 1, datBase)
+        RunSql("UPDATE tbl_CallSchedules SET WeekOfMonth = 1, DayOfWeek = @p0 WHERE ScheduleName = 'Monthly no interval'", Weekday(datBase))
         NewSchedule("Ended", NewTemplate("Ended check", 1), 1, 1, 3, datBase)
         RunSql("UPDATE tbl_CallSchedules SET EndDate = @p0 WHERE ScheduleName = 'Ended'", datBase.AddHours(1))
 
@@ -162,8 +166,10 @@ Public Class SchedulerTests
     End Sub
 
     <Fact>
-    Public Sub SchedulesWithoutTemplateOrPastTheirEnd_LogNoCall()
+    Public Sub SchedulesWithoutTemplateIntervalOrPastTheirEnd_LogNoCall()
         CheckSchedule("No template", objRun.datBase.AddDays(1), True, "", 0)
+        CheckSchedule("No interval", objRun.datBase, True, "No interval check", 0)
+        CheckSchedule("Monthly no interval", objRun.datBase, True, "Monthly no interval check", 0)
         CheckSchedule("Ended", objRun.datBase, False, "Ended check", 0)
         Assert.Equal(4, CInt(objRun.RunSql("SELECT COUNT(*) FROM tbl_Calls WHERE CallID < 900")))
     End Sub
