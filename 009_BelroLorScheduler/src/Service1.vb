@@ -46,6 +46,7 @@ Public Class Service1
         ' key without a DSN value gives Nothing, which Timer1_Elapsed treats as no connection.
         oSysKeys = Registry.LocalMachine.CreateSubKey(strRegistryKeyName)
         strConnect = oSysKeys.GetValue("DSN")
+        oSysKeys.Close()
         oGlobalSettings.ConnectionString = strConnect
         ' The connection string is assigned first so that LoadGlobalSettings runs with it;
         ' TempFolder, ServiceRefresh and the other values used later come from this load.
@@ -879,7 +880,7 @@ Public Class Service1
             ' rule, so under the other end rules 0 is written back. Weekly schedules carry the
             ' stored count, which is incremented only under that rule.
             dstData.Tables("ScheduledCalls").Rows(intCtr1).Item("RepeatCount") = intRepeatCount
-            If Not IsNothing(datNextDate) Then
+            If datNextDate <> Nothing Then
                 dstData.Tables("ScheduledCalls").Rows(intCtr1).Item("NextDate") = datNextDate
                 If blnStatus = True Then
                     ' A NULL TemplateID advances the schedule without logging a call. Log_Call's
@@ -1254,6 +1255,11 @@ Public Class Service1
                     If DateDiff(DateInterval.Day, datCurrentNextDate, datTmpNextDate) > 0 Then
                         Exit Do
                     Else
+                        ' Without an interval there is no next date, as for daily schedules.
+                        If intEvery = 0 Then
+                            datTmpNextDate = Nothing
+                            Exit Do
+                        End If
                         ' Only the year and month of this shifted date are used on the next pass,
                         ' so DateAdd clamping a 31st to the 30th has no effect. The time of day
                         ' carries over through the date string.
