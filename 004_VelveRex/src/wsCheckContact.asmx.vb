@@ -147,8 +147,6 @@ Public Class wsCheckContact
         Dim oXML As XmlDocument = New XmlDocument
         Dim strXML As String = "<NewDataSet><NotFound /></NewDataSet>"
 
-        strFullName = Replace(strFullName, "&", "&amp;")
-
         strSQL = "Select DISTINCT tbl_VCRMContact.ContactID, FirstName, MiddleName, LastName, tbl_VCRMAddresses.AddressID, tbl_VCRMOrganization.OrganizationID, tbl_VCRMOrganization.Name1 As OrganizationName, tbl_VCRMContact.ToBeDeleted" & _
            " FROM tbl_VCRMContact" & _
            " LEFT OUTER JOIN tbl_VCRMAddresses ON tbl_VCRMContact.ContactID = tbl_VCRMAddresses.ParentID" & _
@@ -222,9 +220,6 @@ Public Class wsCheckContact
         Dim oXML As XmlDocument = New XmlDocument
         Dim strXML As String = "<NewDataSet><NotFound /></NewDataSet>"
 
-        FirstName = Replace(FirstName, "&", "&amp;")
-        MiddleName = Replace(MiddleName, "&", "&amp;")
-        LastName = Replace(LastName, "&", "&amp;")
         strSQL = "Select ContactID From tbl_VCRMContact " & _
                  " Where FirstName = @FirstName And LastName = @LastName"
         If MiddleName <> "" Then
