@@ -1223,7 +1223,7 @@ Public Class SystemService
                             End If
                             intCallMins = intCallMins + (intCallHour * 60) + intCallMinute
 
-                            If intCallMins > intBusDayEndMins And intCallMins < intBusDayMins Then
+                            If intCallMins >= intBusDayEndMins And intCallMins < intBusDayMins Then
 
                                 intDayDueMins = intBusDayMins - intCallMins
 

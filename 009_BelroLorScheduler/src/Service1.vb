@@ -1753,7 +1753,7 @@ Public Class Service1
                             ' Only a call logged inside a weekday shift uses up the rest of
                             ' today's shift. A call outside the shift, or on a weekend, leaves
                             ' intEndTimeMins at 0 and is pushed to a later working day.
-                            If intMins > intStartDate And intMins < intEndDate Then
+                            If intMins >= intStartDate And intMins < intEndDate Then
                                 intEndTimeMins = intEndDate - intMins
                             End If
                         End If
