@@ -36,8 +36,8 @@ Public Class SystemTools
     ''' </summary>
     Private Function NextNumber(ByVal strCounter As String, ByVal blnUseMasterCounters As Boolean) As Integer
         Dim intID As Integer = 0
-        Dim strSQL As String = "UPDATE tbl_Counters SET " & strCounter & " = " & strCounter & " + 1 WHERE RecID = @RecID; " & _
-            "SELECT " & strCounter & " FROM tbl_Counters WHERE RecID = @RecID"
+        Dim strSQL As String = "BEGIN TRAN; UPDATE tbl_Counters SET " & strCounter & " = " & strCounter & " + 1 WHERE RecID = @RecID; " & _
+            "SELECT " & strCounter & " FROM tbl_Counters WHERE RecID = @RecID; COMMIT TRAN"
 
         Dim db As New SqlDatabase(_strConnectionString)
         Dim cmd As System.Data.Common.DbCommand = db.GetSqlStringCommand(strSQL)
