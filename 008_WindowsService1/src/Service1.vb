@@ -132,7 +132,9 @@ Public Class Service1
         ' CreateSubKey opens the key, or creates it if absent, so the service account needs write
         ' access under HKLM. A missing DSN value gives an empty string, which keeps every tick
         ' from processing.
-        strConnect = CStr(Registry.LocalMachine.CreateSubKey(strRegistryKeyName).GetValue("DSN"))
+        Using oRegKey As RegistryKey = Registry.LocalMachine.CreateSubKey(strRegistryKeyName)
+            strConnect = CStr(oRegKey.GetValue("DSN"))
+        End Using
 
         oGlobalSettings.ConnectionString = strConnect
         oGlobalSettings.LoadGlobalSettings()
