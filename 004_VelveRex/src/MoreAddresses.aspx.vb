@@ -108,17 +108,17 @@ Public Class MoreAddresses
 
             Show_Addresses_ByPage(intSortBy)
         Else
-            ' Postbacks expect these fields to hold the numbers written by the previous render.
-            ' CInt fails on an empty or non-numeric value.
+            ' Postbacks expect the hidden fields to hold the numbers written by the previous render;
+            ' CInt fails on an empty or non-numeric value. A page number box without a number leaves page 1.
             intSortBy = CInt(hdnSortBy.Value)
             intMaxPages = CInt(hdnMaxPages.Value)
-            intPageNum = CInt(txtPageNum.Value)
+            If IsNumeric(txtPageNum.Value) Then intPageNum = CInt(txtPageNum.Value)
             If IsNumeric(hdnDir.Value) Then
                 intDirection = CInt(hdnDir.Value)
             End If
             ' Steps from the shown page by hdnDir, then clamps to 1..max. For example, page 5 of 5
             ' with +1 gives 6, which is held at 5.
-            intPageNum = CInt(txtPageNum.Value) + intDirection
+            intPageNum = intPageNum + intDirection
             If intPageNum < 1 Then
                 intPageNum = 1
             End If
