@@ -609,6 +609,7 @@ Public Class ContactList : Inherits System.Web.UI.Page
 
         dsSearchables = Nothing
 
+        If strCriteria = "" Then strCriteria = "1=0"
         strCriteria = "(" & strCriteria & ") "
 
         Return strCriteria

@@ -127,6 +127,7 @@ Public Class OrganizationList : Inherits System.Web.UI.Page
             End If
         Next
 
+        If strCriteria = "" Then strCriteria = "1=0"
         Return "(" & strCriteria & ")"
     End Function
 
