@@ -335,11 +335,12 @@ Partial Public Class Contact
 
             Else
 
-                SQLcommand = "Update tbl_VCRMContact Set RecordLockedBy = @UserID WHERE ContactID = @ContactID"
+                SQLcommand = "Update tbl_VCRMContact Set RecordLockedBy = @UserID WHERE ContactID = @ContactID AND (RecordLockedBy IS NULL OR RecordLockedBy = 0)"
                 Dim objUpdateCommand As DbCommand = db.GetSqlStringCommand(SQLcommand)
                 db.AddInParameter(objUpdateCommand, "UserID", SqlDbType.Int, objUserDetails.UserID)
                 db.AddInParameter(objUpdateCommand, "ContactID", SqlDbType.NVarChar, hdnContactID.Value)
                 Dim intReturnCode As Integer = db.ExecuteNonQuery(objUpdateCommand)
+                If intReturnCode = 0 Then intReadonly = 1
 
             End If
 
@@ -946,7 +947,7 @@ Partial Public Class Contact
 
         If hdnContactID.Value <> "" Then
             strSQL = "Select * From tbl_VCRMContactCategory " & _
-                     " Where ContactID = @ContactID"
+                     " Where ContactID = @ContactID Order By LevelID"
 
             Dim db As New SqlDatabase(strConnect)
             Dim objDbCommand As DbCommand = db.GetSqlStringCommand(strSQL)
