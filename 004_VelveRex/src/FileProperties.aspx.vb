@@ -622,6 +622,7 @@ Public Class FileProperties
 
         Dim dr As SqlDataReader
         dr = db.ExecuteReader(CommandType.Text, strSQL)
+        Try
 
         If dr.Read() Then
 
@@ -639,8 +640,10 @@ Public Class FileProperties
 
         End If
 
+        Finally
         dr.Close()
         dr = Nothing
+        End Try
 
     End Sub
 
