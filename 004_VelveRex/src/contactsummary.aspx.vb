@@ -57,6 +57,8 @@ Public Class ContactSummary
         If Not Page.IsPostBack Then
 
             Dim strContactID As String = Request.QueryString("ContactID")
+            Dim gCheckContactID As Guid
+            If Not Guid.TryParse(strContactID, gCheckContactID) Then strContactID = ""
             Dim strOrganizationID As String = Request.QueryString("OrganizationID")
 
             If strContactID <> "" Then
