@@ -1364,7 +1364,7 @@ Partial Public Class Contact
             objSecurityProfile.SecProfileID = hdnGroupOwnerID.Value
             objSecurityProfile.Get_Profile()
 
-            strGroupOwner = "<u><i>" & objSecurityProfile.ProfileName & "</i></u>"
+            strGroupOwner = "<u><i>" & Server.HtmlEncode(objSecurityProfile.ProfileName) & "</i></u>"
         End If
     End Sub
 

@@ -206,7 +206,7 @@ Partial Class _Function
             objSecurityProfile.ConnectionString = strConnect
             objSecurityProfile.SecProfileID = CInt(hdnGroupOwnerID.Value)
             objSecurityProfile.Get_Profile()
-            strGroupOwner = "<u><i>" & objSecurityProfile.ProfileName & "</i></u>"
+            strGroupOwner = "<u><i>" & Server.HtmlEncode(objSecurityProfile.ProfileName) & "</i></u>"
         End If
     End Sub
 End Class

@@ -1077,7 +1077,7 @@ Public Class Organization
             oSecProfile.ConnectionString = strConnect
             oSecProfile.SecProfileID = CInt(hdnGroupOwnerID.Value)
             oSecProfile.Get_Profile()
-            strGroupOwner = "<u><i>" & oSecProfile.ProfileName & "</i></u>"
+            strGroupOwner = "<u><i>" & Server.HtmlEncode(oSecProfile.ProfileName) & "</i></u>"
         End If
     End Sub
 

@@ -390,7 +390,7 @@ Public Class Venue
             oGroup.ConnectionString = strConnect
             oGroup.SecProfileID = hdnGroupOwnerID.Value
             oGroup.Get_Profile()
-            strGroupOwner = "<u><i>" & oGroup.ProfileName & "</i></u>"
+            strGroupOwner = "<u><i>" & Server.HtmlEncode(oGroup.ProfileName) & "</i></u>"
 
         End If
 
