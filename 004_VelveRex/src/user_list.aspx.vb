@@ -111,7 +111,7 @@ Public Class user_list
 
             strFullname = "" & objItem("LastName") & ", " & objItem("FirstName")
 
-            Dim strFullnamecleaned As String = Replace(strFullname, "'", "\'")
+            Dim strFullnamecleaned As String = HttpUtility.JavaScriptStringEncode(strFullname)
 
             objHyper.Text = HttpUtility.HtmlEncode(strFullname)
 
