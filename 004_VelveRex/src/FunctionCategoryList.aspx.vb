@@ -64,7 +64,7 @@ Partial Class FunctionCategoryList
     Public Sub Bound_FunctionCategories(ByVal objSender As Object, ByVal objArgs As DataGridItemEventArgs)
         If objArgs.Item.ItemType = ListItemType.Item Or objArgs.Item.ItemType = ListItemType.AlternatingItem Then
             Dim objView As DataRowView = CType(objArgs.Item.DataItem, DataRowView)
-            objArgs.Item.Attributes("style") = "cursor:'default'"
+            objArgs.Item.Attributes("style") = "cursor:default"
             objArgs.Item.Attributes("onclick") = "CmdRecordClick(this, '" + objView("FunctionCategoryID").ToString + "', '" & HttpUtility.JavaScriptStringEncode(CStr(objView("FunctionCategory"))) & "');"
         End If
     End Sub

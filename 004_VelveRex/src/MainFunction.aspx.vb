@@ -519,7 +519,7 @@ Public Class MainFunction
             lblDateEntered = objArgs.Item.FindControl("lblDateEntered")
             lblLastUpdated = objArgs.Item.FindControl("lblLastUpdated")
 
-            objArgs.Item.Attributes("style") = "cursor:'default'"
+            objArgs.Item.Attributes("style") = "cursor:default"
             objArgs.Item.Attributes("title") = "Double Click To Edit Function"
             objArgs.Item.Attributes("onclick") = "CmdRecordClick(this);"
             objArgs.Item.Attributes("ondblclick") = "CmdEditFunction('" & objRowView("FunctionID").ToString() & "');"

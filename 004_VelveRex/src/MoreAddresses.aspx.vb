@@ -294,7 +294,7 @@ Public Class MoreAddresses
                 AddressName.Text = strTempStr
             End If
 
-            objArgs.Item.Attributes("style") = "cursor:'default'"
+            objArgs.Item.Attributes("style") = "cursor:default"
             objArgs.Item.Attributes("title") = "Double Click To Edit Address"
             objArgs.Item.Attributes("onclick") = "CmdRecordClick(this);"
             ' AddressNumber and AddressTypeID must be non-null, since CInt fails on DBNull.

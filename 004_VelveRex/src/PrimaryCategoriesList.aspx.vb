@@ -84,7 +84,7 @@ Public Class PrimaryCategoryList
             DataRowView1 = CType(objArgs.Item.DataItem, DataRowView)
 
             ' Set the default cursor type for the rows
-            objArgs.Item.Attributes("style") = "cursor:'default'"
+            objArgs.Item.Attributes("style") = "cursor:default"
 
             ' Add the javascript for highlighting the current row
             objArgs.Item.Attributes("onclick") = "CmdRecordClick(this, '" & DataRowView1("PrimaryCategoryID").ToString() & "', '" & HttpUtility.JavaScriptStringEncode(DataRowView1("PrimaryCategory").ToString()) & "');"

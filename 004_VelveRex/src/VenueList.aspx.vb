@@ -230,7 +230,7 @@ Public Class VenueList
             Dim boolToDelete As Boolean = VenueMarkedToDelete(drvVenues("VenueID").ToString())
 
             ' Add mouse over and click event to each row
-            objArgs.Item.Attributes("style") = "cursor:'default'"
+            objArgs.Item.Attributes("style") = "cursor:default"
             objArgs.Item.Attributes("onclick") = "CmdRecordClick(this, '" & drvVenues("VenueID").ToString & "', " & LCase(boolToDelete) & ");"
             objArgs.Item.Attributes("ondblclick") = "CmdDoubleClick();"
 

@@ -346,7 +346,7 @@ Public Class Correspondence
             strCorrespondenceID = (CType(ListItem("CorrespondenceID"), Guid))
             objHTMLInputHidden.Value = CStr(strCorrespondenceID.ToString)
 
-            objArgs.Item.Attributes("style") = "cursor:'default'"
+            objArgs.Item.Attributes("style") = "cursor:default"
             objArgs.Item.Attributes("onclick") = "CmdRecordClick(this);"
             objArgs.Item.Attributes("ondblclick") = "CmdEditCorrespondence('" & CType(strCorrespondenceID.ToString, String) & "', '" & CStr(ListItem("ContactID").ToString) & "');"
             objArgs.Item.Attributes("title") = "Double Click To Edit Correspondence"
