@@ -71,10 +71,9 @@ Public Class ApplicationSettings
                 XmlNodeList = objNode.ChildNodes
             For Each xmlField As XmlNode In xmlFields
                 If String.Compare(xmlField.Name, "ReleaseDate") = 0 Then
-                    ' This assigns rather than appends, so ReleaseDate must come before
-                    ' ReleaseNotes in ConfigurationData or the notes are overwritten. CDate throws
-                    ' on a date it cannot parse, and in the Load handler that closes the form.
-                    lblReleaseNotes.Text = "Release Date: " & FormatDateTime(CDate(xmlField.InnerText), DateFormat.LongDate)
+                    ' This appends, so each ConfigurationData element keeps its date and notes. CDate
+                    ' throws on a date it cannot parse, and in the Load handler that closes the form.
+                    lblReleaseNotes.Text = lblReleaseNotes.Text & "Release Date: " & FormatDateTime(CDate(xmlField.InnerText), DateFormat.LongDate)
                 End If
 
                 If String.Compare(xmlField.Name, "ReleaseNotes") = 0 Then
