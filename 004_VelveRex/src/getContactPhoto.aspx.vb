@@ -158,11 +158,11 @@ Public Class GetContactPhoto
 
         If Len(strFileName) <> 0 Then
 
-            If UCase(Mid(strFileName, Len(strFileName) - 2, 3)) = "GIF" Then
+            If UCase(Mid(strFileName, InStrRev(strFileName, ".") + 1)) = "GIF" Then
                 strMimeType = "image/gif"
             End If
 
-            If UCase(Mid(strFileName, Len(strFileName) - 2, 3)) = "JPG" Then
+            If UCase(Mid(strFileName, InStrRev(strFileName, ".") + 1)) = "JPG" Then
                 strMimeType = "image/jpeg"
             End If
 
