@@ -70,6 +70,7 @@ Partial Class _Function
             CheckSecurityProfile()
         Else
             'Save and Remain
+            CheckSecurityProfile()
             If IsNumeric(hdnSave.Value) Then
                 If intReadonly <> 1 Then
                     SaveFunctionInformation()
@@ -205,7 +206,7 @@ Partial Class _Function
             objSecurityProfile.ConnectionString = strConnect
             objSecurityProfile.SecProfileID = CInt(hdnGroupOwnerID.Value)
             objSecurityProfile.Get_Profile()
-            strGroupOwner = "<u><i>" & objSecurityProfile.ProfileName & "</i></u>"
+            strGroupOwner = "<u><i>" & Server.HtmlEncode(objSecurityProfile.ProfileName) & "</i></u>"
         End If
     End Sub
 End Class

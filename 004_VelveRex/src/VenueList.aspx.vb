@@ -94,10 +94,10 @@ Public Class VenueList
         Else
             intSortBy = CInt(hdnSortBy.Value)
             intMaxPages = CInt(hdnMaxPages.Value)
-            intPageNum = CInt(txtPageNum.Value)
+            If IsNumeric(txtPageNum.Value) Then intPageNum = CInt(txtPageNum.Value)
 
             If IsNumeric(hdnDir.Value) Then intDirection = CInt(hdnDir.Value)
-            intPageNum = CInt(txtPageNum.Value) + intDirection
+            intPageNum = intPageNum + intDirection
 
             If intPageNum < 1 Then intPageNum = 1
             If intPageNum > intMaxPages Then intPageNum = intMaxPages
@@ -230,7 +230,7 @@ Public Class VenueList
             Dim boolToDelete As Boolean = VenueMarkedToDelete(drvVenues("VenueID").ToString())
 
             ' Add mouse over and click event to each row
-            objArgs.Item.Attributes("style") = "cursor:'default'"
+            objArgs.Item.Attributes("style") = "cursor:default"
             objArgs.Item.Attributes("onclick") = "CmdRecordClick(this, '" & drvVenues("VenueID").ToString & "', " & LCase(boolToDelete) & ");"
             objArgs.Item.Attributes("ondblclick") = "CmdDoubleClick();"
 

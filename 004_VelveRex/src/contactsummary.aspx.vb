@@ -57,6 +57,8 @@ Public Class ContactSummary
         If Not Page.IsPostBack Then
 
             Dim strContactID As String = Request.QueryString("ContactID")
+            Dim gCheckContactID As Guid
+            If Not Guid.TryParse(strContactID, gCheckContactID) Then strContactID = ""
             Dim strOrganizationID As String = Request.QueryString("OrganizationID")
 
             If strContactID <> "" Then
@@ -129,10 +131,13 @@ Public Class ContactSummary
         Dim drContacts As SqlDataReader
         SQLdb = New SqlDatabase(strConnect)
         drContacts = SQLdb.ExecuteReader(CommandType.Text, strSQL)
-        If drContacts.Read Then
-            oContactDetails.OrganizationName = CStr(drContacts("Name1"))
-        End If
-        drContacts.Close()
+        Try
+            If drContacts.Read Then
+                oContactDetails.OrganizationName = CStr(drContacts("Name1"))
+            End If
+        Finally
+            drContacts.Close()
+        End Try
         drContacts = Nothing
 
     End Sub

@@ -64,6 +64,10 @@ Public Class user_list
         Dim intReturn As Integer
         Dim strSQL As String = "DELETE FROM tbl_Users WHERE UserID = " & intUserID
 
+        If oVelveRexGlobalSettings.EnableBelroLor Then
+            strConnect = oVelveRexGlobalSettings.BelroLorDSN
+        End If
+
         Dim objectDB As New SqlDatabase(strConnect)
         intReturn = objectDB.ExecuteNonQuery(CommandType.Text, strSQL)
 
@@ -107,9 +111,9 @@ Public Class user_list
 
             strFullname = "" & objItem("LastName") & ", " & objItem("FirstName")
 
-            Dim strFullnamecleaned As String = Replace(strFullname, "'", "\'")
+            Dim strFullnamecleaned As String = HttpUtility.JavaScriptStringEncode(strFullname)
 
-            objHyper.Text = strFullname
+            objHyper.Text = HttpUtility.HtmlEncode(strFullname)
 
             objArgs.Item.Attributes("onclick") = "cmdSelect(this, '" & intUserID.ToString & "', '" & strFullnamecleaned & "');"
 

@@ -75,7 +75,7 @@ Public Class wsCheckContact
                     End If
                 Else
                     ' This is the case for un-identified user (manually entered text in an input box).
-                    strXML = strXML & "<Table><ContactID/><FirstName/><MiddleName/><LastName/><AddressID/><OrganizationID/><OrganizationName/><UnknownUser>" & oContactIDAndAddressID(0) & "</UnknownUser></Table>"
+                    strXML = strXML & "<Table><ContactID/><FirstName/><MiddleName/><LastName/><AddressID/><OrganizationID/><OrganizationName/><UnknownUser>" & System.Security.SecurityElement.Escape(oContactIDAndAddressID(0)) & "</UnknownUser></Table>"
                 End If
             Next intCounter
             strXML = strXML & "</NewDataSet>"
@@ -146,8 +146,6 @@ Public Class wsCheckContact
         Dim intCounter As Integer
         Dim oXML As XmlDocument = New XmlDocument
         Dim strXML As String = "<NewDataSet><NotFound /></NewDataSet>"
-
-        strFullName = Replace(strFullName, "&", "&amp;")
 
         strSQL = "Select DISTINCT tbl_VCRMContact.ContactID, FirstName, MiddleName, LastName, tbl_VCRMAddresses.AddressID, tbl_VCRMOrganization.OrganizationID, tbl_VCRMOrganization.Name1 As OrganizationName, tbl_VCRMContact.ToBeDeleted" & _
            " FROM tbl_VCRMContact" & _
@@ -222,9 +220,6 @@ Public Class wsCheckContact
         Dim oXML As XmlDocument = New XmlDocument
         Dim strXML As String = "<NewDataSet><NotFound /></NewDataSet>"
 
-        FirstName = Replace(FirstName, "&", "&amp;")
-        MiddleName = Replace(MiddleName, "&", "&amp;")
-        LastName = Replace(LastName, "&", "&amp;")
         strSQL = "Select ContactID From tbl_VCRMContact " & _
                  " Where FirstName = @FirstName And LastName = @LastName"
         If MiddleName <> "" Then
@@ -299,6 +294,7 @@ Public Class wsCheckContact
         oAdd.AddInParameter(cmdExists, "ContactID", SqlDbType.NVarChar, ContactID)
         oAdd.AddInParameter(cmdExists, "OrganizationID", SqlDbType.NVarChar, OrganizationID)
         drExists = CType(oAdd.ExecuteReader(cmdExists), SqlClient.SqlDataReader)
+        Try
 
         If Not drExists.Read() Then
             'does not exist so now add
@@ -311,8 +307,10 @@ Public Class wsCheckContact
             If intRowsEffected <> 0 Then AddNewContactOrganization = True
         End If
 
-        drExists.Close()
-        drExists = Nothing
+        Finally
+            drExists.Close()
+            drExists = Nothing
+        End Try
 
 
     End Function

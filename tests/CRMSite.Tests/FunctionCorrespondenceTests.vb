@@ -57,6 +57,8 @@ Public Class FunctionCorrespondenceTests
         Assert.Equal("1 Quay St", objFields("txtStreet1"))
         Assert.Equal("2", objFields("selStates"))
         Assert.Contains("value=""" & strVenueID & """>Quay Hall " & strTag & "<", objBrowser.Get("VenueSelection.aspx?updateField=txtVenue").Html)
+        ' Saved and left open, it keeps the state chosen, which the next save stores.
+        Assert.Equal("4", objBrowser.PostBack(objPage, "selStates", "4", "hdnSave", "1").Fields()("selStates"))
 
         objPage = objBrowser.PostBack(objBrowser.Get("manageVenues.aspx"), "hdnVenueID", strVenueID, "hdnDelete", "1")
         Assert.Equal("/ManageVenues.aspx", New Uri(objPage.Location).AbsolutePath)
@@ -114,6 +116,10 @@ Public Class FunctionCorrespondenceTests
         Assert.Equal("1", objPage.Text("lblNumRecords"))
         Assert.Contains(">Gala " & strTag & "<", objPage.Html)
         objPage = objBrowser.Post("MainFunction.aspx", New Dictionary(Of String, String) From {{"hdnKeywords", "Ballroom " & strTag}, {"hdnUsing", "0"}, {"hdnSearchWithin", "2"},
+                                                                                             {"hdnDateField", "1"}, {"hdnSDate", strFutureDate}, {"hdnEDate", strFutureDate}})
+        Assert.Contains(">Gala " & strTag & "<", objPage.Html)
+        ' Any word: the second word finds it when the first finds nothing.
+        objPage = objBrowser.Post("MainFunction.aspx", New Dictionary(Of String, String) From {{"hdnKeywords", "Nomatch Ballroom"}, {"hdnUsing", "0"}, {"hdnSearchWithin", "2"},
                                                                                              {"hdnDateField", "1"}, {"hdnSDate", strFutureDate}, {"hdnEDate", strFutureDate}})
         Assert.Contains(">Gala " & strTag & "<", objPage.Html)
     End Sub
