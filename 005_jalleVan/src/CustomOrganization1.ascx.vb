@@ -369,28 +369,4 @@ Public Class CustomOrganization1
         drTradePositions.Close()
         drTradePositions = Nothing
     End Sub
-    ''' <summary>
-    ''' Returns the highest stored membership number plus 1, or 1 when there is none. With stored
-    ''' numbers 4 and 9 it returns 10.
-    ''' </summary>
-    Public Function GetNextMembershipID() As Integer
-        Dim intReturn As Integer = 0
-
-        Dim drMembershipID As SqlDataReader
-        Dim strSearchCriteria As String = ""
-        strSearchCriteria = "Select MAX(MembershipID) As RecNum From tbl_OBTAFENOrganizationExtend "
-        drMembershipID = SqlHelper.ExecuteReader(_strConnect, CommandType.Text, strSearchCriteria)
-
-        If drMembershipID.Read Then
-            If Not IsDBNull(drMembershipID("RecNum")) Then
-                intReturn = CInt(drMembershipID("RecNum")) + 1
-            Else
-                intReturn = 1
-            End If
-        End If
-        drMembershipID.Close()
-        drMembershipID = Nothing
-
-        GetNextMembershipID = intReturn
-    End Function
 End Class
