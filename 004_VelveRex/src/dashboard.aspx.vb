@@ -192,7 +192,8 @@ Public Class reporting_dashboard : Inherits System.Web.UI.Page
             intCurrentDay = CInt(DateAndTime.Day(CDate(strEndDate1)))
             Set_Date(2, intCurrentDay, intCurrentMonth, intCurrentYear)
 
-            strReport = Request.Form("txtReport")
+            ' The report box is read-only for others, so only an administrator's posted report runs.
+            If func_op_dashboard.IsAdministrator = True Then strReport = Request.Form("txtReport")
             For i = 1 To intMaxParameters 'Get the values of all hidden report fields
                 strParam(i) = Request.Form("lstParam" & CStr(i))
             Next

@@ -52,10 +52,15 @@ Public Class ReportToolTests
     Public Sub Report_WritingQueryIsInvalidAndUserCannotSaveReports()
         Dim strLastName As String = "Del" & Guid.NewGuid().ToString("N").Substring(0, 8)
         StandIn.RunSql(objSite.ConnectionString, "INSERT INTO tbl_VCRMContact (ContactID, FirstName, LastName, DateEntered, LastUpdated) VALUES (NEWID(), 'Kept', @p0, GETDATE(), GETDATE())", strLastName)
-        Dim objBrowser As Browser = objSite.Browser("user", "user")
-        Dim objPage As WebPage = objBrowser.PostBack(objBrowser.Get("dashboard.aspx"), "txtReport", "<SystemReport><Report><Query>DELETE FROM tbl_VCRMContact WHERE LastName = '" & strLastName & "'</Query></Report></SystemReport>", "startDate", "2026-01-01", "endDate", "2026-02-01")
+        Dim objAdmin As Browser = objSite.Browser("admin", "admin")
+        Dim objPage As WebPage = objAdmin.PostBack(objAdmin.Get("dashboard.aspx"), "txtReport", "<SystemReport><Report><Query>DELETE FROM tbl_VCRMContact WHERE LastName = '" & strLastName & "'</Query></Report></SystemReport>", "startDate", "2026-01-01", "endDate", "2026-02-01")
         Assert.Contains("Invalid Report", objPage.Html)
         Assert.Equal("Kept", StandIn.RunSql(objSite.ConnectionString, "SELECT FirstName FROM tbl_VCRMContact WHERE LastName = @p0", strLastName))
+        ' A user's report box is read-only, so a report that he posts does not run.
+        Dim objBrowser As Browser = objSite.Browser("user", "user")
+        objPage = objBrowser.PostBack(objBrowser.Get("dashboard.aspx"), "txtReport", "<SystemReport><Report><Query>SELECT FirstName FROM tbl_VCRMContact WHERE LastName = '" & strLastName & "'</Query></Report></SystemReport>", "startDate", "2026-01-01", "endDate", "2026-02-01")
+        Assert.Contains("Invalid Report", objPage.Html)
+        Assert.DoesNotContain(">Kept<", objPage.Html)
 
         objPage = objBrowser.Get("manage_report.aspx?reportid=0")
         Assert.Contains("disabled=""disabled""", objPage.Html)
