@@ -35,6 +35,8 @@ Public Class attachments : Inherits System.Web.UI.Page
 #End Region
 
     Private Sub Page_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+        Dim objUserDetails As Object = Nothing
+        If Not New SecurityCheck().RunCheck(objUserDetails) Then Response.Redirect("Denied.aspx?ErrorID=1001")
         strCorrespondenceID = ""
         strUpdateGUID = ""
         If Not (Page.IsPostBack) Then

@@ -39,6 +39,10 @@ Public Class getattachment
         Dim bDownloadThumbNail As Boolean = False
 
 
+        Dim objUserDetails As Object = Nothing
+        bAttachmentDenied = Not New SecurityCheck().RunCheck(objUserDetails)
+        If bAttachmentDenied Then Response.Redirect("Denied.aspx?ErrorID=1001")
+
         If Not Page.IsPostBack Then
 
             If IsNumeric(Request.QueryString("SeqNum")) Then

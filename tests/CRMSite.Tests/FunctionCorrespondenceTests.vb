@@ -171,6 +171,9 @@ Public Class FunctionCorrespondenceTests
         Dim strLink As String = WebUtility.HtmlDecode(Regex.Match(objBrowser.Get("attachments.aspx?CorrespondenceID=" & strCorrespondenceID & "&UpdateGuid=" & strUpdateGuid).Html, "href=""(getattachment[^""]*)"">Quote " & strTag & ".pdf<").Groups(1).Value)
         Assert.Equal("getattachment.aspx?updateGUID=" & strUpdateGuid & "&SeqNum=1", strLink)
         Assert.Equal(bytFile, Download(objBrowser, strLink))
+        ' Without a logon neither the list nor the file is sent.
+        Assert.Equal("/Denied.aspx?ErrorID=1001", objSite.Browser().Get(strLink).Location)
+        Assert.Equal("/Denied.aspx?ErrorID=1001", objSite.Browser().Get("attachments.aspx?UpdateGuid=" & strUpdateGuid).Location)
     End Sub
 
     <Fact>
