@@ -53,6 +53,13 @@ Public Class TableEditMain
 
         oSecurityCheck.ConnectionString = oVelveRexGlobalSettings.ConnectionString
 
+        Dim objUserDetails As Object = Nothing
+        If Not oSecurityCheck.RunCheck(objUserDetails) Then
+            Response.Redirect("denied.aspx?ErrorID=1001")
+        ElseIf Not oSecurityCheck.IsAdministrator Then
+            Response.Redirect("denied.aspx")
+        End If
+
         '------------------------------------------------------------------------------
 
 

@@ -55,6 +55,14 @@ Public Class TableEditRecordList
 
     Private Sub Page_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
 
+        Dim oSecurityCheck As New SecurityCheck
+        Dim objUserDetails As Object = Nothing
+        If Not oSecurityCheck.RunCheck(objUserDetails) Then
+            Response.Redirect("denied.aspx?ErrorID=1001")
+        ElseIf Not oSecurityCheck.IsAdministrator Then
+            Response.Redirect("denied.aspx")
+        End If
+
         intSysTableID = 0
 
         If Me.Page.IsPostBack = False Then

@@ -130,7 +130,7 @@ Public Class AdministrationTests
     <Fact>
     Public Sub AdministratorPages_OrdinaryUser_IsSentToDenied()
         Dim objBrowser As Browser = objSite.Browser("user", "user")
-        For Each strPath As String In {"manage_user_details.aspx?userid=1", "secprofile_settings.aspx?spid=1", "ManagePrimaryCategory.aspx?ParentTypeID=1"}
+        For Each strPath As String In {"manage_user_details.aspx?userid=1", "secprofile_settings.aspx?spid=1", "ManagePrimaryCategory.aspx?ParentTypeID=1", "TableEditMain.aspx", "TableEditRecordList.aspx?systableid=1"}
             Dim objPage As WebPage = objBrowser.Get(strPath)
             Assert.Equal(302, objPage.Status)
             Assert.Equal("/denied.aspx", objPage.Location)
