@@ -88,9 +88,10 @@ Public Class Logon1
 
                 If Not IsDBNull(oDataReader("Password")) Then
 
-                    strTemp = UCase(oDataReader("Password"))
+                    strTemp = oDataReader("Password")
 
-                    If strTemp = strPassword.ToUpper Then
+                    ' Option Compare Text would make = ignore case, so the password is compared ordinally.
+                    If String.Equals(strTemp, strPassword) Then
                         intUserID = oDataReader("UserID")
 
                         If oDataReader("LogonStatus") Then

@@ -27,6 +27,8 @@ Public Class StartPageTests
         Dim objPage As WebPage = objSite.Browser().Logon("admin", "wrong")
         Assert.Equal(200, objPage.Status)
         Assert.Equal("Invalid credentials, please re-enter.", objPage.Text("lblLabel1"))
+        ' The password's case counts.
+        Assert.Equal("Invalid credentials, please re-enter.", objSite.Browser().Logon("admin", "ADMIN").Text("lblLabel1"))
     End Sub
 
     <Fact>
