@@ -394,7 +394,7 @@ Public Class ReplicationService
                     If blnInsert = True Then
 
                         'String for Columns for Insert - Calls
-                        strSQLFields = "(CallID, CallPID, SiteID, SysReplication, HDUserID, DateEntered, LastUpdated, DateStarted, ElapsedTime, CallType, ReceivedBy, CallStatusID, Subject, Description, SolutionTypeID, Solution, PriorityID, Key1, Key2, Key3, QueueID, GroupID, UserID, CompanyID, ContactID, CompanyIDGUID, ContactIDGUID, CompanyName, FirstName, LastName, Email, Username, Phone, Division, Department, Location, Computer, ReqCompanyID, ReqContactID, ReqCompanyIDGUID, ReqContactIDGUID, ReqCompanyName, ReqFirstName, ReqLastName, ReqEmail, ReqUsername, ReqPhone, ReqDivision, ReqDepartment, ReqLocation, ReqComputer, Notification, EmailNotification, OpenNotificationOnLog, CloseNotificationOnLog, ClosedOnCall, Closed, PerformedOn, ResUserID, DueDate, EstSolDate)"
+                        strSQLFields = "(CallID, CallPID, SiteID, SysReplication, HDUserID, DateEntered, LastUpdated, DateStarted, ElapsedTime, CallType, ReceivedBy, CallStatusID, Subject, Description, SolutionTypeID, Solution, PriorityID, Key1, Key2, Key3, QueueID, GroupID, UserID, CompanyID, ContactID, CompanyIDGUID, ContactIDGUID, CompanyName, FirstName, LastName, Email, Username, Phone, Division, Department, Location, Computer, ReqCompanyID, ReqContactID, ReqCompanyIDGUID, ReqContactIDGUID, ReqCompanyName, ReqFirstName, ReqLastName, ReqEmail, ReqUsername, ReqPhone, ReqDivision, ReqDepartment, ReqLocation, ReqComputer, Notification, EmailNotification, OpenNotificationOnLog, CloseNotificationOnLog, ClosedOnCall, Closed, PerformedOn, ResUserID, DueDate, EstSolDate, DueDateNotification, EstSolDateNotification)"
 
                         'String for Values for Insert
                         strSQLValues = "(" & intCallID.ToString & ", " & _
@@ -457,7 +457,9 @@ Public Class ReplicationService
                         strPerformedOn & ", " & _
                         intResUserID.ToString & ", " & _
                         strDueDate & ", " & _
-                        strEstSolDate & ")"
+                        strEstSolDate & ", " & _
+                        intDueDateNotification.ToString & ", " & _
+                        intEstSolDateNotification.ToString & ")"
 
                         'Call Log Insert string
                         SQLIUD = "INSERT INTO tbl_Calls " & strSQLFields & " VALUES " & strSQLValues
@@ -876,7 +878,8 @@ Public Class ReplicationService
                 If intRowsAffected > 0 Then blnSetAuditLogAttachmentAndBLOB = True
 
             Catch ex As Exception
-                blnSetAuditLogAttachmentAndBLOB = False
+                ' Leaving before Complete rolls back the delete.
+                Return CInt(False)
             End Try
 
             ts.Complete()
@@ -965,7 +968,8 @@ Public Class ReplicationService
                 intRowsAffected = objDatabase.UpdateDataSet(dsDestinationDBTableDataSet, DestinationDT.TableName, InsertCommand, Nothing, Nothing, Microsoft.Practices.EnterpriseLibrary.Data.UpdateBehavior.Standard)
 
             Catch ex As Exception
-                intRowsAffected = -99
+                ' Leaving before Complete rolls back the delete.
+                Return -99
             End Try
 
             ts.Complete()

@@ -175,6 +175,9 @@ Public Class WebServicesTests
         Assert.Equal("Pass 2", RunSql("SELECT Description FROM tbl_CallAudit WHERE ActionCount = 80001"))
         Assert.Equal("log2.txt", RunSql("SELECT Filename FROM tbl_CallAuditAttach WHERE ActionCount = 80001 AND SeqNum = 1"))
         Assert.Equal("Pass 2", RunSql("SELECT Subject FROM tbl_Calls WHERE CallID = 80000"))
+        ' A new call keeps its notification flags.
+        Assert.Equal("true", Soap(strReplication, "Set_Call", "intCallID", "80003", "intSiteID", "2", "intDueDateNotification", "1", "intEstSolDateNotification", "1").InnerText)
+        Assert.Equal(2, CInt(RunSql("SELECT DueDateNotification + EstSolDateNotification FROM tbl_Calls WHERE CallID = 80003")))
         Assert.Equal(2, RunSql("SELECT Trigger10 FROM tbl_CallEscalations WHERE CallID = 80000"))
         Assert.Equal("Pass 2", RunSql("SELECT Notes FROM tbl_Billing WHERE CallID = 80000 AND Charge = 2.5"))
         Assert.Equal(2, RunSql("SELECT Removed FROM tbl_CallAssets WHERE CallID = 80000 AND AssetID = 9"))
@@ -223,5 +226,10 @@ Public Class WebServicesTests
 
         Assert.Equal(3, CInt(RunSql("SELECT COUNT(*) FROM tbl_QueueWatchers")))
         Assert.Equal(3, CInt(RunSql("SELECT COUNT(*) FROM tbl_QueueWatchers WHERE Email IN ('ops@localhost', 'desk@localhost', 'night@localhost')")))
+
+        ' Rows that cannot be copied leave the table as it was.
+        Assert.Equal("-99", Soap(strReplication, "Manage_DBRecords", "strTableName", "tbl_QueueWatchers", "intAppend", "0",
+            "objSourceDBTableDataSet", DataSetXml("QueueID", {4})).InnerText)
+        Assert.Equal(3, CInt(RunSql("SELECT COUNT(*) FROM tbl_QueueWatchers")))
     End Sub
 End Class
