@@ -550,7 +550,8 @@ Partial Public Class Service1
                 'Matching queue found and enabled then
                 Logging.WriteToLogFile(strDebugLogFileName, Now() & ">> Determine if an open confirmation email is to be sent to the requestor(s)")
                 blnOpenConfirmation = False
-                If Not IsDBNull(objQDataSet.Tables("SysQueues").Rows(intQDSIndexValue)("OpenConfirmationOnAutoLog")) Then
+                ' With no queue found (-1) the call is not logged, and there is no queue row to read.
+                If intQDSIndexValue <> -1 AndAlso Not IsDBNull(objQDataSet.Tables("SysQueues").Rows(intQDSIndexValue)("OpenConfirmationOnAutoLog")) Then
                     blnOpenConfirmation = CType(objQDataSet.Tables("SysQueues").Rows(intQDSIndexValue)("OpenConfirmationOnAutoLog"), Boolean)
                 End If
                 If blnSetQueueToChkCustomRule = True Then

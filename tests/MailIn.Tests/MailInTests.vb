@@ -195,7 +195,7 @@ Public Class MailInTests
     End Sub
 
     <Fact>
-    Public Sub MailToAnUnknownAddressWithNoDefaultQueue_StopsTheServiceAndStaysInTheMailbox()
+    Public Sub MailToAnUnknownAddressWithNoDefaultQueue_LogsNoCallAndLeavesTheMailbox()
         Using oRun As New ServiceRun("007_WindowsService1/src/bin/Debug", "BelroLorMailIn.exe", MailInService.strConnect)
             Dim strLog As String = Path.Combine(oRun.Folder, "BelroLorMailInLog.txt")
             ' Its settings are read once, at its start: one mailbox, no default queue.
@@ -206,9 +206,10 @@ Public Class MailInTests
             oRun.Start()
             Dim strSubject As String = Send("john.doe@example.com", "nobody@elsewhere.test", "Where does this go?", "Unknown address.", strBcc:="stray@localhost")
 
-            oRun.WaitFor(Function() File.Exists(strLog) AndAlso File.ReadAllText(strLog).Contains("Service Stopping - Unhandled Critical Error"), 60, "the service to stop")
+            oRun.WaitFor(Function() File.Exists(strLog) AndAlso File.ReadAllText(strLog).Contains("Unable To Map Email To Queue") _
+                             AndAlso Not oService.Mail.Messages("stray@localhost").Any(Function(s) s.Contains(strSubject)), 60, "the mail to be read and deleted")
             Assert.Null(Row("SELECT CallID FROM tbl_Calls WHERE Subject = @p0", strSubject))
-            Assert.Contains(oService.Mail.Messages("stray@localhost"), Function(s) s.Contains(strSubject))
+            Assert.DoesNotContain("Unhandled Critical Error", File.ReadAllText(strLog))
         End Using
     End Sub
 End Class
