@@ -319,12 +319,13 @@ Partial Public Class Contact
 
         If hdnContactID.Value <> "" Then
 
-            strSQL = "Select RecordLockedBy From tbl_VCRMContact  WHERE (RecordLockedBy IS NOT NULL AND RecordLockedBy <> 0) AND (ContactID = @ContactID)"
+            strSQL = "Select RecordLockedBy From tbl_VCRMContact  WHERE (RecordLockedBy IS NOT NULL AND RecordLockedBy <> 0 AND RecordLockedBy <> @UserID) AND (ContactID = @ContactID)"
 
             Dim db As New SqlDatabase(strConnect)
 
             Dim objDbCommand As DbCommand = db.GetSqlStringCommand(strSQL)
             db.AddInParameter(objDbCommand, "ContactID", SqlDbType.NVarChar, hdnContactID.Value)
+            db.AddInParameter(objDbCommand, "UserID", SqlDbType.Int, objUserDetails.UserID)
 
             objResults = db.ExecuteReader(objDbCommand)
 
@@ -335,7 +336,7 @@ Partial Public Class Contact
 
             Else
 
-                SQLcommand = "Update tbl_VCRMContact Set RecordLockedBy = @UserID WHERE ContactID = @ContactID AND (RecordLockedBy IS NULL OR RecordLockedBy = 0)"
+                SQLcommand = "Update tbl_VCRMContact Set RecordLockedBy = @UserID WHERE ContactID = @ContactID AND (RecordLockedBy IS NULL OR RecordLockedBy = 0 OR RecordLockedBy = @UserID)"
                 Dim objUpdateCommand As DbCommand = db.GetSqlStringCommand(SQLcommand)
                 db.AddInParameter(objUpdateCommand, "UserID", SqlDbType.Int, objUserDetails.UserID)
                 db.AddInParameter(objUpdateCommand, "ContactID", SqlDbType.NVarChar, hdnContactID.Value)

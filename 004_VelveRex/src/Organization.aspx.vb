@@ -294,20 +294,21 @@ Public Class Organization
     End Sub
 
     ''' <summary>
-    ''' Any non-zero RecordLockedBy makes the page read-only, including a lock held by the current
-    ''' user. NULL and 0 both mean unlocked, and in that case the current user takes the lock.
+    ''' A non-zero RecordLockedBy of another user makes the page read-only. NULL and 0 both mean
+    ''' unlocked, and in that case, as with the user's own lock, the current user takes the lock.
     ''' </summary>
     Public Sub CheckRecordLocked()
         If hdnOrganizationID.Value <> "" Then
-            strSQL = "Select RecordLockedBy From tbl_VCRMOrganization  WHERE (RecordLockedBy IS NOT NULL AND RecordLockedBy <> 0) AND (OrganizationID = @OrganizationID)"
+            strSQL = "Select RecordLockedBy From tbl_VCRMOrganization  WHERE (RecordLockedBy IS NOT NULL AND RecordLockedBy <> 0 AND RecordLockedBy <> @UserID) AND (OrganizationID = @OrganizationID)"
             Dim dbSecProfile As New SqlDatabase(strConnect)
             Dim dbCommand As DbCommand = dbSecProfile.GetSqlStringCommand(strSQL)
             dbSecProfile.AddInParameter(dbCommand, "OrganizationID", SqlDbType.VarChar, hdnOrganizationID.Value)
+            dbSecProfile.AddInParameter(dbCommand, "UserID", SqlDbType.Int, oUserDetails.UserID)
             Dim dr As SqlClient.SqlDataReader = dbSecProfile.ExecuteReader(dbCommand)
             If dr.Read Then
                 intReadonly = 1
             Else
-                Dim strUpdate As String = "Update tbl_VCRMOrganization Set RecordLockedBy = @UserID WHERE OrganizationID = @OrganizationID AND (RecordLockedBy IS NULL OR RecordLockedBy = 0)"
+                Dim strUpdate As String = "Update tbl_VCRMOrganization Set RecordLockedBy = @UserID WHERE OrganizationID = @OrganizationID AND (RecordLockedBy IS NULL OR RecordLockedBy = 0 OR RecordLockedBy = @UserID)"
                 dbCommand = dbSecProfile.GetSqlStringCommand(strUpdate)
                 dbSecProfile.AddInParameter(dbCommand, "UserID", SqlDbType.Int, oUserDetails.UserID)
                 dbSecProfile.AddInParameter(dbCommand, "OrganizationID", SqlDbType.VarChar, hdnOrganizationID.Value)

@@ -59,6 +59,8 @@ Public Class ContactTests
         Dim strContactID As String = AddContact(objBrowser, "txtFirstName", "Bo", "txtLastName", strTag, "txtBCity", "Leichhardt")
         Dim objPage As WebPage = objBrowser.Get("Contact.aspx?ContactID=" & strContactID)
         Assert.Contains("var intReadonly = 1;", objSite.Browser("user", "user").Get("Contact.aspx?ContactID=" & strContactID).Html)
+        ' Its holder opens it again to edit.
+        Assert.Contains("var intReadonly = 0;", objBrowser.Get("Contact.aspx?ContactID=" & strContactID).Html)
 
         objPage = objBrowser.PostBack(objPage, "txtBCity", "Glebe")
         Assert.Equal("Glebe", CStr(StandIn.RunSql(objSite.ConnectionString, "SELECT City FROM tbl_VCRMAddresses WHERE ParentID = @p0 AND AddressNumber = 1", strContactID)))

@@ -54,6 +54,7 @@ Public Class OrganizationTests
         Dim strID As String = AddOrganization(objBrowser, "Edit me " & Guid.NewGuid().ToString("N"))
         Dim objPage As WebPage = objBrowser.Get("Organization.aspx?OrganizationID=" & strID)
         Assert.Equal(1, LockedBy(strID))
+        Assert.Contains("var intReadonly = 0;", objBrowser.Get("Organization.aspx?OrganizationID=" & strID).Html)
 
         Dim strName As String = "Edited " & Guid.NewGuid().ToString("N")
         objPage = objBrowser.PostBack(objPage, "txtOrganization", strName, "txtCity", "Botany", "txtDate", "01/15/2031", "radPhone", "radNPhone", "hdnClose", "1")
