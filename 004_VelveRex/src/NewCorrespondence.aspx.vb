@@ -103,6 +103,22 @@ Public Class NewCorrespondence
 
         ElseIf IsNumeric(hdnSave.Value) Then
 
+            ' A saved correspondence keeps the parents and the read-only type that it is stored with.
+            If hdnCorrespondenceID.Value <> "" Then
+                objCorrespondence = New CorrespondenceDetails
+                objCorrespondence.ConnectionString = strConnect
+                objCorrespondence.CorrespondenceID = New Guid(hdnCorrespondenceID.Value)
+                If objCorrespondence.GetCorrespondenceDetails Then
+                    hdnContactID.Value = If(objCorrespondence.ContactID.Equals(Guid.Empty), "", objCorrespondence.ContactID.ToString)
+                    hdnOrganizationID.Value = If(objCorrespondence.OrganizationID.Equals(Guid.Empty), "", objCorrespondence.OrganizationID.ToString)
+                    hdnFunctionID.Value = If(objCorrespondence.ParentID.Equals(Guid.Empty), "", objCorrespondence.ParentID.ToString)
+                    Select Case objCorrespondence.CorrespondenceTypeID
+                        Case 1, 4, 5
+                            intReadonly = 1
+                    End Select
+                End If
+            End If
+
             If UserCreated() = False Then
                 CheckSecurityProfile()
             End If

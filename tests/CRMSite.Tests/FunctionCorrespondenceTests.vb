@@ -174,6 +174,9 @@ Public Class FunctionCorrespondenceTests
         ' Without a logon neither the list nor the file is sent.
         Assert.Equal("/Denied.aspx?ErrorID=1001", objSite.Browser().Get(strLink).Location)
         Assert.Equal("/Denied.aspx?ErrorID=1001", objSite.Browser().Get("attachments.aspx?UpdateGuid=" & strUpdateGuid).Location)
+        ' An e-mail is read-only once saved: saving it again changes nothing.
+        objBrowser.PostBack(objPage, "selType", "4", "selStatus", "9", "txtSubject", "Changed " & strTag, "hdnSave", "1")
+        Assert.Equal("Quote " & strTag, StandIn.RunSql(objSite.ConnectionString, "SELECT Subject FROM tbl_VCRMCorrespondence WHERE CorrespondenceID = @p0", strCorrespondenceID))
     End Sub
 
     <Fact>
